@@ -1,0 +1,8 @@
+Namespace Components
+    ''' <summary>
+    ''' Adds nothing to ArrayList. Readers must cast each item.
+    ''' </summary>
+    Public Class ValviNixHeaders
+        Inherits ArrayList
+    End Class
+End Namespace
