@@ -10,10 +10,10 @@ Public Class ValviNixFriendList
     Inherits System.Web.UI.Page
 
 #Region " Web 窗体设计器生成的代码 "
-    Protected WithEvents MyValviNixHeader As ValviNixHeader
+    Protected WithEvents MyValviNixHeader As Controls.ValviNixHeader
     Protected WithEvents MyValviNixTop As ValviNixTop
-    Protected WithEvents MyValviNixForumNav As ValviNixForumNav
-    Protected WithEvents MyValviNixFriends As ValviNixFriends
+    Protected WithEvents MyValviNixForumNav As Controls.ValviNixForumNav
+    Protected WithEvents MyValviNixFriends As Controls.ValviNixFriends
     Protected WithEvents MyValviNixSplitPage As ValviNixSplitPage
     Protected WithEvents MyValviNixMessage As Controls.ValviNixMessage
     Protected WithEvents MyValviNixFooter As ValviNixFooter

@@ -156,7 +156,7 @@ Public Class ValviNixShowPost
 					Me.MyValviNixForumNav.Stats = "错误消息"
 				Else
 					'开始读取信息
-					Dim ValviNixTopicList As ValviNixTopicList
+					Dim ValviNixTopicList As Components.ValviNixTopicList
 					' A returned TopicID of 0 means no readable topic, reported as locked or
 					' deleted.
 					ValviNixTopicList = ValviNixForumConfig.IIxneTroData.ValviNixGetSingerTopic(ValviNixPostID)

@@ -60,7 +60,7 @@ End Property
 ''' A write splits on commas and replaces the whole array, ignoring I. For example, "1,0,1" makes
 ''' UserGroupSetting(2) return "1".
 ''' </summary>
-Public Property UserGroupSetting(ByVal I As Integer) As String 
+Default Public Property UserGroupSetting(ByVal I As Integer) As String 
 Get
      ' Throws NullReferenceException before the first write, and IndexOutOfRangeException past the
      ' last part.

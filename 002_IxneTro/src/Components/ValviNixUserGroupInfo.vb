@@ -27,7 +27,7 @@ End Property
 ''' Same comma split as ValviNixUserGrade.UserGroupSetting: a write ignores I, and a read before any
 ''' write throws NullReferenceException.
 ''' </summary>
-Public Property UserGroupSetting(ByVal I As Integer) As String 
+Default Public Property UserGroupSetting(ByVal I As Integer) As String 
 Get
      Return Me._UserGroupSetting(I)
 End Get

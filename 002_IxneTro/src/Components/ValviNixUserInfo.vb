@@ -509,6 +509,17 @@ Get
 End Get 
 End Property
 ''' <summary>
+''' The default property: obj(I) reads and writes UserInfo(I).
+''' </summary>
+Default Public Property Item(ByVal I As Integer) As String
+Get
+     Return UserInfo(I)
+End Get
+Set(ByVal Value As String)
+     UserInfo(I) = Value
+End Set
+End Property
+''' <summary>
 ''' A Byte, so values from 0 to 255 are accepted.
 ''' </summary>
 Public Property UserSms() As Byte

@@ -48,10 +48,10 @@ Namespace Controls
         If _Template = "" Then _Template = _ForumConfig.ValviNixSkin.Template & "ValviNixUserReg.ascx"
         Dim ctlHtml As Control = CType(Page, TemplateControl).LoadControl(_Template)
         If Not Page.IsPostBack Then
-            If CType(_ForumConfig.CIxneTro.Default_Setting.Item(5), Integer) = 0 Then
+            If CType(_ForumConfig.CIxneTro.Default_Setting(5), Integer) = 0 Then
                 Dim ValviNixMessages As New ValviNixMessages
                 Dim ValviNixMessage As New Components.ValviNixMessage
-                ValviNixMessage.Message = "本论坛不允许新用户注册，请<a href=""mailto:" & _ForumConfig.CIxneTro.Default_Info.Item(5) & """>联系管理员</a>。"
+                ValviNixMessage.Message = "本论坛不允许新用户注册，请<a href=""mailto:" & _ForumConfig.CIxneTro.Default_Info(5) & """>联系管理员</a>。"
                 ValviNixMessages.Add(ValviNixMessage)
                 CType(Parent.FindControl("MyValviNixMessage"), ValviNixMessage).DataSource = ValviNixMessages
                 Parent.FindControl("MyValviNixMessage").Visible = True
@@ -95,10 +95,10 @@ Namespace Controls
             Dim XmlObj As New DataSet
             XmlObj.ReadXml(HttpContext.Current.Server.MapPath("Xml/RegText.xml"))
             Dim ModuleStr As String = CType(XmlObj.Tables("regtext").Rows(0).Item("text"), String)
-            RegText.Text = ModuleStr.Replace("{$ForumName$}", _ForumConfig.CIxneTro.Default_Info.Item(0))
+            RegText.Text = ModuleStr.Replace("{$ForumName$}", _ForumConfig.CIxneTro.Default_Info(0))
             XmlObj.Clear()
             XmlObj.Dispose()
-            If CType(_ForumConfig.CIxneTro.Default_Setting.Item(10), Integer) = 1 Then
+            If CType(_ForumConfig.CIxneTro.Default_Setting(10), Integer) = 1 Then
                 UserPassword.Text = "Email通知密码"
                 UserPassword.TextMode = TextBoxMode.SingleLine
                 UserPassword.Enabled = False
@@ -124,11 +124,11 @@ Namespace Controls
         Dim ValviNixMessages As New ValviNixMessages
         Dim ValviNixMessage As New Components.ValviNixMessage
         Dim IsErr As Boolean = False
-        If Not IsNothing(Page.Session.Item("RegTime")) Or CType(_ForumConfig.CIxneTro.Default_Setting.Item(8), Integer) > 0 Then
-            If DateDiff("s", HttpContext.Current.Session.Item("RegTime"), Now) < CType(_ForumConfig.CIxneTro.Default_Setting.Item(8), Integer) Then
+        If Not IsNothing(Page.Session.Item("RegTime")) Or CType(_ForumConfig.CIxneTro.Default_Setting(8), Integer) > 0 Then
+            If DateDiff("s", HttpContext.Current.Session.Item("RegTime"), Now) < CType(_ForumConfig.CIxneTro.Default_Setting(8), Integer) Then
                 IsErr = True
                 ValviNixMessage = New Components.ValviNixMessage
-                ValviNixMessage.Message = "本论坛限制每次注册距离时间为" & _ForumConfig.CIxneTro.Default_Setting.Item(8) & "秒，请稍后注册。"
+                ValviNixMessage.Message = "本论坛限制每次注册距离时间为" & _ForumConfig.CIxneTro.Default_Setting(8) & "秒，请稍后注册。"
                 ValviNixMessages.Add(ValviNixMessage)
             End If
         End If
@@ -139,10 +139,10 @@ Namespace Controls
         End If
 
 
-        If HttpContext.Current.Request.Form.Item("UserName").Trim = "" Or HttpContext.Current.Request.Form.Item("UserName").ToCharArray.Length < CType(_ForumConfig.CIxneTro.Default_Setting.Item(6), Integer) Or HttpContext.Current.Request.Form.Item("UserName").ToCharArray.Length > CType(_ForumConfig.CIxneTro.Default_Setting.Item(7), Integer) Then
+        If HttpContext.Current.Request.Form.Item("UserName").Trim = "" Or HttpContext.Current.Request.Form.Item("UserName").ToCharArray.Length < CType(_ForumConfig.CIxneTro.Default_Setting(6), Integer) Or HttpContext.Current.Request.Form.Item("UserName").ToCharArray.Length > CType(_ForumConfig.CIxneTro.Default_Setting(7), Integer) Then
             IsErr = True
             ValviNixMessage = New Components.ValviNixMessage
-            ValviNixMessage.Message = "请输入您的用户名(长度不能大于" & _ForumConfig.CIxneTro.Default_Setting.Item(7) & "小于" & _ForumConfig.CIxneTro.Default_Setting.Item(6) & ")。"
+            ValviNixMessage.Message = "请输入您的用户名(长度不能大于" & _ForumConfig.CIxneTro.Default_Setting(7) & "小于" & _ForumConfig.CIxneTro.Default_Setting(6) & ")。"
             ValviNixMessages.Add(ValviNixMessage)
         End If
 
@@ -165,7 +165,7 @@ Namespace Controls
             Next
 
         End If
-        If CType(_ForumConfig.CIxneTro.Default_Setting.Item(10), Integer) = 1 Then
+        If CType(_ForumConfig.CIxneTro.Default_Setting(10), Integer) = 1 Then
             Dim PassStr As String
             Dim NewPassWord As String = ""
             Dim RandomByte(0) As Byte
@@ -221,8 +221,8 @@ Namespace Controls
             ValviNixMessage.Message = "请输入有效的Email地址。"
             ValviNixMessages.Add(ValviNixMessage)
         Else
-            If _ForumConfig.CIxneTro.Default_Setting.Item(17) <> "" Then
-                Dim UserEmailWord() As String = _ForumConfig.CIxneTro.Default_Setting.Item(17).Split(Chr(124))
+            If _ForumConfig.CIxneTro.Default_Setting(17) <> "" Then
+                Dim UserEmailWord() As String = _ForumConfig.CIxneTro.Default_Setting(17).Split(Chr(124))
                 Dim J As Integer
                 For J = 0 To UBound(UserEmailWord)
                     If UserEmailWord(J) <> "" AndAlso HttpContext.Current.Request.Form.Item("UserEmail").IndexOf(UserEmailWord(J)) >= 0 Then
@@ -241,7 +241,7 @@ Namespace Controls
             GoTo GotoBottom
         End If
 
-        If Not _ForumConfig.IIxneTroData.ValviNixChkUserVoid(HttpContext.Current.Request.Form.Item("UserName"), HttpContext.Current.Request.Form.Item("UserEmail"), CType(_ForumConfig.CIxneTro.Default_Setting.Item(9), Byte)) Then
+        If Not _ForumConfig.IIxneTroData.ValviNixChkUserVoid(HttpContext.Current.Request.Form.Item("UserName"), HttpContext.Current.Request.Form.Item("UserEmail"), CType(_ForumConfig.CIxneTro.Default_Setting(9), Byte)) Then
             ValviNixMessage = New Components.ValviNixMessage
             ValviNixMessage.Message = "您填写的用户名或者Email地址已经被注册。"
             ValviNixMessages.Add(ValviNixMessage)
@@ -257,12 +257,12 @@ Namespace Controls
         ValviNixUser.UserQuestion = HttpContext.Current.Request.Form.Item("UserQuestion").Replace("'", "")
         ValviNixUser.UserAnswer = UserAnswer
         ValviNixUser.UserEmail = HttpContext.Current.Request.Form.Item("UserEmail")
-        If CType(_ForumConfig.CIxneTro.Default_Setting.Item(11), Byte) = 1 Then ValviNixUser.UserIsLocked = 3
+        If CType(_ForumConfig.CIxneTro.Default_Setting(11), Byte) = 1 Then ValviNixUser.UserIsLocked = 3
         ValviNixUser.UserFace = HttpContext.Current.Request.Form.Item("UserFace")
-        ValviNixUser.FaceWidth = CType(_ForumConfig.CIxneTro.Default_Setting.Item(23), Byte)
-        ValviNixUser.FaceHeight = CType(_ForumConfig.CIxneTro.Default_Setting.Item(24), Byte)
-        ValviNixUser.UserMoney = CType(_ForumConfig.CIxneTro.Default_UserSetting.Item(0), Integer)
-        ValviNixUser.UserExperience = CType(_ForumConfig.CIxneTro.Default_UserSetting.Item(1), Integer)
+        ValviNixUser.FaceWidth = CType(_ForumConfig.CIxneTro.Default_Setting(23), Byte)
+        ValviNixUser.FaceHeight = CType(_ForumConfig.CIxneTro.Default_Setting(24), Byte)
+        ValviNixUser.UserMoney = CType(_ForumConfig.CIxneTro.Default_UserSetting(0), Integer)
+        ValviNixUser.UserExperience = CType(_ForumConfig.CIxneTro.Default_UserSetting(1), Integer)
         Dim UserID As Integer = _ForumConfig.IIxneTroData.ValviNixNewUser(ValviNixUser)
         If UserID <= 0 Then
             ValviNixMessage = New Components.ValviNixMessage
@@ -273,7 +273,7 @@ Namespace Controls
             GoTo GotoBottom
         End If
         ValviNixUser.UserID = UserID
-        If CType(_ForumConfig.CIxneTro.Default_Setting.Item(10), Integer) = 1 Then
+        If CType(_ForumConfig.CIxneTro.Default_Setting(10), Integer) = 1 Then
             ValviNixMessage = New Components.ValviNixMessage
             ValviNixMessage.Message = "你已经成功注册为本论坛用户，但还需要管理员的认证，请在管理员认证后登陆。"
             ValviNixMessages.Add(ValviNixMessage)
@@ -288,7 +288,7 @@ Namespace Controls
             WriteCookies(ValviNixUser)
         End If
         Dim SendMailResult As String
-        If CType(_ForumConfig.CIxneTro.Default_Setting.Item(18), Integer) = 1 Then
+        If CType(_ForumConfig.CIxneTro.Default_Setting(18), Integer) = 1 Then
             Dim XmlObj As New DataSet
             XmlObj.ReadXml(HttpContext.Current.Server.MapPath("Xml/RegMailBody.xml"))
             Dim ModuleStr As String = CType(XmlObj.Tables("mailtext").Rows(0).Item("text"), String)
@@ -299,18 +299,18 @@ Namespace Controls
             ModuleStr = ModuleStr.Replace("{$Copyright$}", _ForumConfig.CIxneTro.Default_Copyright)
             ModuleStr = ModuleStr.Replace("{$Version$}", "Power By：<a href=""http://www.ixnetro.com/ValviNixNewVer.aspx"">IxneTro Version 3.0.0</a>")
             Dim ValviNixMail As New ValviNixMail.ValviNixMail
-            ValviNixMail.MailDomain = _ForumConfig.CIxneTro.Default_Info.Item(6)
-            ValviNixMail.MailServerUserName = _ForumConfig.CIxneTro.Default_Info.Item(7)
-            ValviNixMail.MailServerPassWord = _ForumConfig.CIxneTro.Default_Info.Item(8)
-            ValviNixMail.From = _ForumConfig.CIxneTro.Default_Info.Item(5)
-            ValviNixMail.FromName = _ForumConfig.CIxneTro.Default_Info.Item(0)
+            ValviNixMail.MailDomain = _ForumConfig.CIxneTro.Default_Info(6)
+            ValviNixMail.MailServerUserName = _ForumConfig.CIxneTro.Default_Info(7)
+            ValviNixMail.MailServerPassWord = _ForumConfig.CIxneTro.Default_Info(8)
+            ValviNixMail.From = _ForumConfig.CIxneTro.Default_Info(5)
+            ValviNixMail.FromName = _ForumConfig.CIxneTro.Default_Info(0)
             ValviNixMail.ReceiveName = ValviNixUser.UserName
             ValviNixMail.AddReceiveName(ValviNixUser.UserEmail)
             ValviNixMail.IsHtml = True
-            ValviNixMail.Subject = "您在" & _ForumConfig.CIxneTro.Default_Info.Item(0) & "的注册资料"
+            ValviNixMail.Subject = "您在" & _ForumConfig.CIxneTro.Default_Info(0) & "的注册资料"
             ValviNixMail.Body = ModuleStr
             If ValviNixMail.Send Then
-                If CType(_ForumConfig.CIxneTro.Default_Setting.Item(10), Integer) = 1 Then
+                If CType(_ForumConfig.CIxneTro.Default_Setting(10), Integer) = 1 Then
                     SendMailResult = "您的注册信息和密码已经发往您的邮箱，请使用系统给您的密码登陆。"
                 Else
                     SendMailResult = "您的注册信息已经发往您的邮箱，请注意查收。"
@@ -324,17 +324,17 @@ Namespace Controls
         ValviNixMessage = New Components.ValviNixMessage
         ValviNixMessage.Message = SendMailResult
         ValviNixMessages.Add(ValviNixMessage)
-        If CType(_ForumConfig.CIxneTro.Default_Setting.Item(12), Integer) = 1 Then
+        If CType(_ForumConfig.CIxneTro.Default_Setting(12), Integer) = 1 Then
             Dim XmlObj As New DataSet
             XmlObj.ReadXml(HttpContext.Current.Server.MapPath("Xml/SmsBody.xml"))
             Dim ModuleStr As String = CType(XmlObj.Tables("smstext").Rows(0).Item("text"), String)
             XmlObj.Clear()
             XmlObj.Dispose()
-            ModuleStr = ModuleStr.Replace("{$Sender$}", _ForumConfig.CIxneTro.Default_Info.Item(0))
-            Dim ValviNixSms As New ValviNixSms
-            ValviNixSms.Author = _ForumConfig.CIxneTro.Default_Info.Item(0)
+            ModuleStr = ModuleStr.Replace("{$Sender$}", _ForumConfig.CIxneTro.Default_Info(0))
+            Dim ValviNixSms As New Components.ValviNixSms
+            ValviNixSms.Author = _ForumConfig.CIxneTro.Default_Info(0)
             ValviNixSms.Incept = ValviNixUser.UserName
-            ValviNixSms.SmsTitle = _ForumConfig.CIxneTro.Default_Info.Item(0) & "欢迎您的到来"
+            ValviNixSms.SmsTitle = _ForumConfig.CIxneTro.Default_Info(0) & "欢迎您的到来"
             ValviNixSms.SmsContent = ModuleStr
             ValviNixSms.IsRead = False
             ValviNixSms.IsSend = True
@@ -347,7 +347,7 @@ Namespace Controls
         CType(Parent.FindControl("MyValviNixMessage"), ValviNixMessage).MessageType = 1
         Parent.FindControl("MyValviNixMessage").Visible = True
         If IsGoToAdv.Checked Then
-            If CType(_ForumConfig.CIxneTro.Default_Setting.Item(10), Integer) = 1 Then
+            If CType(_ForumConfig.CIxneTro.Default_Setting(10), Integer) = 1 Then
                 HttpContext.Current.Response.Write("<meta HTTP-EQUIV=REFRESH CONTENT='2; URL=IxneTro.aspx'>")
             Else
                 HttpContext.Current.Response.Write("<meta HTTP-EQUIV=REFRESH CONTENT='2; URL=ValviNixUserModify.aspx'>")

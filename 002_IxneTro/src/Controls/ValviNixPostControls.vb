@@ -20,7 +20,7 @@ Namespace Controls
         ''' This is Shared, so every instance reads the value set last by any instance.
         ''' </summary>
         Private Shared _ForumConfig As ForumConfig
-        Private _Topic As ValviNixTopicList
+        Private _Topic As Components.ValviNixTopicList
         Public Property Template() As String
             Get
                 Return _Template
@@ -34,8 +34,8 @@ Namespace Controls
                 _ForumConfig = Value
             End Set
         End Property
-        Public WriteOnly Property Topic() As ValviNixTopicList
-            Set(ByVal Value As ValviNixTopicList)
+        Public WriteOnly Property Topic() As Components.ValviNixTopicList
+            Set(ByVal Value As Components.ValviNixTopicList)
                 _Topic = Value
             End Set
         End Property

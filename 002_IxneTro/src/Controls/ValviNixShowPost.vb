@@ -19,7 +19,7 @@ Namespace Controls
         ''' This is Shared, so every instance reads the value set last by any instance.
         ''' </summary>
         Private Shared _ForumConfig As ForumConfig
-        Private _Topic As ValviNixTopicList
+        Private _Topic As Components.ValviNixTopicList
         Private MyValviNixCommon As ValviNixCommon
         Private MyValviNixShowVote As ValviNixShowVote
         Private MyValviNixSplitPage As ValviNixSplitPage2
@@ -40,8 +40,8 @@ Namespace Controls
                 _ForumConfig = Value
             End Set
         End Property
-        Public WriteOnly Property Topic() As ValviNixTopicList
-            Set(ByVal Value As ValviNixTopicList)
+        Public WriteOnly Property Topic() As Components.ValviNixTopicList
+            Set(ByVal Value As Components.ValviNixTopicList)
                 _Topic = Value
             End Set
         End Property

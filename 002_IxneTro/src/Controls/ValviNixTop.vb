@@ -44,7 +44,7 @@ Public Class ValviNixTop
     End Sub
 
     Private Sub InitializeTemplate(ByVal Ctl As Control)
-        Dim ValviNixHeader As ValviNixHeader = New ValviNixHeader
+        Dim ValviNixHeader As Components.ValviNixHeader = New Components.ValviNixHeader
         Dim ValviNixHeaders As ValviNixHeaders = New ValviNixHeaders
         Dim MyRepeater As System.Web.UI.WebControls.Repeater
 

@@ -42,6 +42,69 @@ Partial Public Class IxneTroData
         cmd.ExecuteNonQuery()
     End Sub
 
+    ''' <summary>
+    ''' One page of the log rows of one type, newest first; LogCount is the number of rows of that
+    ''' type.
+    ''' </summary>
+    Function ValviNix_GetLog(ByVal LogType As Byte, ByVal PageSize As Integer, ByVal CurrentPage As Integer) As ValviNixLogs _
+            Implements IIxneTroData.ValviNix_GetLog
+        _SQLQuery += 1
+        Dim MyValviNixLogs As New ValviNixLogs
+        Dim ds As New DataSet()
+        Dim dao As New OleDbDataAdapter("Select LogID,PostID,ForumID,OObject,Author,Content,PublicTime,AuthorIP,LogType From [ValviNixLog] Where LogType=? Order By LogID Desc", ValviNixCheck.ForumConfig.Conn)
+        dao.SelectCommand.Parameters.AddWithValue("?", LogType)
+        dao.Fill(ds, (CurrentPage - 1) * PageSize, PageSize, "TempLogList")
+        For Each Row As DataRow In ds.Tables("TempLogList").Rows
+            Dim MyValviNixLog As New ValviNixLog
+            MyValviNixLog.LogID = Row(0)
+            MyValviNixLog.PostID = Row(1)
+            MyValviNixLog.ForumID = Row(2)
+            MyValviNixLog.OObject = If(IsDBNull(Row(3)), "", Row(3))
+            MyValviNixLog.Author = If(IsDBNull(Row(4)), "", Row(4))
+            MyValviNixLog.Content = If(IsDBNull(Row(5)), "", Row(5))
+            MyValviNixLog.PublicTime = Row(6)
+            MyValviNixLog.AuthorIP = If(IsDBNull(Row(7)), "", Row(7))
+            MyValviNixLog.LogType = Row(8)
+            MyValviNixLogs.Add(MyValviNixLog)
+        Next
+        ds.Dispose()
+        dao.Dispose()
+        Dim cmd As New OleDbCommand("Select Count(*) From [ValviNixLog] Where LogType=?", ValviNixCheck.ForumConfig.Conn)
+        cmd.Parameters.AddWithValue("?", LogType)
+        MyValviNixLogs.LogCount = CInt(cmd.ExecuteScalar())
+        cmd.Dispose()
+        Return MyValviNixLogs
+    End Function
+
+    ''' <summary>
+    ''' Deletes the log rows whose LogID is in the comma list, such as "3,17,42".
+    ''' </summary>
+    Function ValviNix_DelLogs(ByVal LogID As String) As Boolean _
+            Implements IIxneTroData.ValviNix_DelLogs
+        _SQLQuery += 1
+        Dim LogIDs() As String = LogID.Split(","c)
+        Dim cmd As New OleDbCommand("Delete From [ValviNixLog] Where LogID In (" & String.Join(",", System.Linq.Enumerable.Repeat("?", LogIDs.Length)) & ")", ValviNixCheck.ForumConfig.Conn)
+        For Each ID As String In LogIDs
+            cmd.Parameters.AddWithValue("?", CInt(ID))
+        Next
+        cmd.ExecuteNonQuery()
+        cmd.Dispose()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Deletes every log row of one type.
+    ''' </summary>
+    Function ValviNix_DelLogs(ByVal LogType As Byte) As Boolean _
+            Implements IIxneTroData.ValviNix_DelLogs
+        _SQLQuery += 1
+        Dim cmd As New OleDbCommand("Delete From [ValviNixLog] Where LogType=?", ValviNixCheck.ForumConfig.Conn)
+        cmd.Parameters.AddWithValue("?", LogType)
+        cmd.ExecuteNonQuery()
+        cmd.Dispose()
+        Return True
+    End Function
+
 
     Function ValviNix_Login(ByVal ValviNixAdmin As ValviNixAdmin) As Boolean _
         Implements IIxneTroData.ValviNix_Login
@@ -128,7 +191,7 @@ Partial Public Class IxneTroData
                 BaseInfo.TodayCount = CType(reader("TodayCount"), Integer)
                 BaseInfo.YesterDayCount = CType(reader("YesterDayCount"), Integer)
                 BaseInfo.LastUser = CType(reader("LastUser"), String)
-                BaseInfo.LastPostInfo = CType(reader("LastPostInfo"), String)
+                BaseInfo.LastPostInfo(0) = CType(reader("LastPostInfo"), String)
             End If
             reader.Close()
 

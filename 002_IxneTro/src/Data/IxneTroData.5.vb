@@ -10,6 +10,75 @@ Implements Components.IIxneTroData
 
 #Region " Forum "
     ''' <summary>
+    ''' Adds a board under ParentID, after the parent's subtree in its class, or, with ParentID 0,
+    ''' a new class at the end. The parent and every ancestor count one more descendant in
+    ''' ForumChild. The settings columns take the table's defaults.
+    ''' </summary>
+    Public Function ValviNix_AddForum(ByVal ValviNixForum As Components.ValviNixForum) As Boolean Implements Components.IIxneTroData.ValviNix_AddForum
+        _SQLQuery += 1
+        Dim ooCmd As OleDbCommand
+        Dim ooRead As OleDbDataReader
+        Dim ParentStr As String = "0"
+        Dim ForumDepth As Integer = 0
+        Dim ClassOrders As Integer
+        Dim ForumOrders As Integer = 0
+        Dim ClassParentID As Integer = 0
+
+        If ValviNixForum.ParentID > 0 Then
+            ooCmd = New OleDbCommand("Select ParentStr,ForumDepth,ClassOrders,ForumOrders,ForumChild,ClassParentID From [ValviNixForum] Where ForumID=?", ValviNixCheck.ForumConfig.Conn)
+            ooCmd.Parameters.AddWithValue("?", ValviNixForum.ParentID)
+            ooRead = ooCmd.ExecuteReader()
+            If Not ooRead.Read() Then
+                ooRead.Close()
+                Return False
+            End If
+            ParentStr = ooRead.Item("ParentStr") & "|" & ValviNixForum.ParentID
+            ForumDepth = ooRead.Item("ForumDepth") + 1
+            ClassOrders = ooRead.Item("ClassOrders")
+            ForumOrders = ooRead.Item("ForumOrders") + ooRead.Item("ForumChild") + 1
+            ClassParentID = ooRead.Item("ClassParentID")
+            ooRead.Close()
+            ooCmd = New OleDbCommand("Update [ValviNixForum] Set ForumOrders=ForumOrders+1 Where ClassOrders=? And ForumOrders>=?", ValviNixCheck.ForumConfig.Conn)
+            ooCmd.Parameters.AddWithValue("?", ClassOrders)
+            ooCmd.Parameters.AddWithValue("?", ForumOrders)
+            ooCmd.ExecuteNonQuery()
+            For Each AncestorID As String In ParentStr.Split("|"c)
+                ooCmd = New OleDbCommand("Update [ValviNixForum] Set ForumChild=ForumChild+1 Where ForumID=?", ValviNixCheck.ForumConfig.Conn)
+                ooCmd.Parameters.AddWithValue("?", CInt(AncestorID))
+                ooCmd.ExecuteNonQuery()
+            Next
+        Else
+            ooCmd = New OleDbCommand("Select Max(ClassOrders) From [ValviNixForum]", ValviNixCheck.ForumConfig.Conn)
+            ClassOrders = CInt(If(ooCmd.ExecuteScalar(), 0)) + 1
+        End If
+
+        ooCmd = New OleDbCommand("Insert Into [ValviNixForum] (ForumName,ParentID,ForumDepth,ClassOrders,ForumOrders,ForumChild,ForumReadme,ForumPic,SkinID,ParentStr,ClassParentID) Values (?,?,?,?,?,0,?,?,?,?,?)", ValviNixCheck.ForumConfig.Conn)
+        ooCmd.Parameters.AddWithValue("?", If(ValviNixForum.ForumName, ""))
+        ooCmd.Parameters.AddWithValue("?", ValviNixForum.ParentID)
+        ooCmd.Parameters.AddWithValue("?", ForumDepth)
+        ooCmd.Parameters.AddWithValue("?", ClassOrders)
+        ooCmd.Parameters.AddWithValue("?", ForumOrders)
+        ooCmd.Parameters.AddWithValue("?", If(ValviNixForum.ForumReadme, ""))
+        ooCmd.Parameters.AddWithValue("?", If(ValviNixForum.ForumPic, ""))
+        ooCmd.Parameters.AddWithValue("?", ValviNixForum.SkinID)
+        ooCmd.Parameters.AddWithValue("?", ParentStr)
+        ooCmd.Parameters.AddWithValue("?", ClassParentID)
+        ooCmd.ExecuteNonQuery()
+        ' A new class heads itself: its ClassParentID is its own ForumID.
+        If ValviNixForum.ParentID = 0 Then
+            ooCmd = New OleDbCommand("Update [ValviNixForum] Set ClassParentID=ForumID Where ClassParentID=0 And ParentID=0", ValviNixCheck.ForumConfig.Conn)
+            ooCmd.ExecuteNonQuery()
+        End If
+        ooCmd.Dispose()
+
+        Dim ValviNixCache As System.Web.Caching.Cache = HttpContext.Current.Cache
+        ValviNixCache.Remove("GetAllForum")
+        ValviNixCache.Remove("GetAllForumLastPost")
+        ValviNixCache.Remove("ValviNixJumpForums")
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Saves name, readme, skin and picture, and moves the forum with its whole subtree when
     ''' ParentID changes. Returns False, writing nothing, when ForumID has no row or the target
     ''' parent is refused. The statements run without a transaction, so an exception partway leaves

@@ -146,12 +146,6 @@ Namespace Data
             Return ValviNixReturn
         End Function
 
-        Private Shared Sub AddTextParameter(ByVal Command As OleDbCommand, ByVal Value As Object)
-            Dim Text As String = ""
-            If Value IsNot Nothing Then Text = CStr(Value)
-            Command.Parameters.AddWithValue("?", Text)
-        End Sub
-
 #End Region
 
         '修改个人资料，获取用户资料
@@ -202,7 +196,7 @@ Namespace Data
                     .UserTopicNum = ValviNixDataRead.GetInt32(33)
                     .UserMoney = ValviNixDataRead.GetInt32(34)
                     .UserExperience = ValviNixDataRead.GetInt32(35)
-                    If Not ValviNixDataRead.IsDBNull(36) Then .UserInfo = ValviNixDataRead.GetString(36)
+                    If Not ValviNixDataRead.IsDBNull(36) Then .UserInfo(0) = ValviNixDataRead.GetString(36)
                 End With
             Else
                 ValviNixUser.UserID = 0

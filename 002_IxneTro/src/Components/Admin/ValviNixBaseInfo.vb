@@ -100,16 +100,16 @@ End Property
 ''' <summary>
 ''' The index is used only when reading. A write ignores it and replaces the whole array.
 ''' </summary>
-Public Property LastPostInfo(ByVal i As Integer) As String 
+Default Public Property LastPostInfo(ByVal i As Integer) As String 
 Get
      ' Throws NullReferenceException before the first write, and IndexOutOfRangeException for an
      ' index past the last part.
      Return(Me._LastPostInfo(i))
 End Get
 Set(ByVal Value As String )
-    ' Splits on either NUL or "|", so "7|Title|Bob" gives three parts and LastPostInfo(2) returns
-    ' "Bob". A Nothing value throws here.
-    Me._LastPostInfo=Value.Split(Chr(0), Char.Parse("|"))
+    ' Splits on "|$", as the fields are stored, so "7|$Title|$Bob" gives three parts and
+    ' LastPostInfo(2) returns "Bob". A Nothing value throws here.
+    Me._LastPostInfo=Split(Value, "|$")
 End Set
 End Property
 Public Property MaxPostCount() As Integer

@@ -1,0 +1,32 @@
+' Stand-in for the outside editor control ValviNixEditors.ValviNixEditor (not to be had here):
+' a plain textarea named by the control's ID, so that the upload page's script can write into
+' parent.Form1.MyValviNixEditor; the posted text comes back in Text.
+Imports System.Web
+Imports System.Web.UI
+
+Namespace ValviNixEditors
+
+    Public Class ValviNixEditor
+        Inherits System.Web.UI.WebControls.WebControl
+
+        Private _Text As String
+        Public IsHtml As Boolean
+        Public UbbPath As String
+
+        Public Property Text() As String
+            Get
+                If _Text Is Nothing AndAlso Not Page Is Nothing AndAlso Page.IsPostBack Then _Text = Page.Request.Form(ID)
+                Return If(_Text, "")
+            End Get
+            Set(ByVal Value As String)
+                _Text = Value
+            End Set
+        End Property
+
+        Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
+            writer.Write("<textarea name=""" & ID & """ id=""" & ID & """ rows=""14"" cols=""90"">" & HttpUtility.HtmlEncode(Text) & "</textarea>")
+        End Sub
+
+    End Class
+
+End Namespace
