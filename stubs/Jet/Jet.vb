@@ -135,6 +135,7 @@ Namespace IxneTro
         End Property
         Default Public ReadOnly Property Item(name As String) As Object
             Get
+                If Not T.Columns.Contains(name) Then Throw New IndexOutOfRangeException(name)
                 Return T.Rows(Pos)(name)
             End Get
         End Property
