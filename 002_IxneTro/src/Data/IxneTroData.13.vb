@@ -180,7 +180,7 @@ Partial Public Class IxneTroData
                     TempCommand.ExecuteNonQuery()
 
                     '修改该用户的资料
-                    TempCommandText = "Update [ValviNixUser] Set UserTopicNum=UserTopic - " + TotalNum.ToString + _
+                    TempCommandText = "Update [ValviNixUser] Set UserTopicNum=UserTopicNum - " + TotalNum.ToString + _
                     ",UserMoney=UserMoney - " + (TotalNum * UserMoney).ToString + _
                     ",UserExperience=UserExperience - " + (TotalNum * UserExperience).ToString + _
                      " Where UserName=?"
@@ -257,7 +257,7 @@ Partial Public Class IxneTroData
                         TempCommand = New OleDbCommand(TempCommandText, ValviNixCheck.ForumConfig.Conn)
                         AddTextParameter(TempCommand, UserNameDS.Tables("TempTable").Rows(TempI).Item(0))
                         TempCommand.ExecuteNonQuery()
-                        TempCommandText = "Delete From [HDLaFriendGroup] Where UserName=?"
+                        TempCommandText = "Delete From [ValviNixFriendGroup] Where UserName=?"
                         TempCommand = New OleDbCommand(TempCommandText, ValviNixCheck.ForumConfig.Conn)
                         AddTextParameter(TempCommand, UserNameDS.Tables("TempTable").Rows(TempI).Item(0))
                         TempCommand.ExecuteNonQuery()

@@ -358,7 +358,7 @@ Partial Public Class IxneTroData
 
 
         ' Group 4's name is written as a fixed literal rather than read from ValviNixUserGroup.
-        ValviNix_Str = "Update [ValviNixUser] Set UserGroupID=4,UserGroupName='注册用户',UserGrade=" & ValviNix_UserGrade & ",UserGradeName='" & Replace(ValviNix_UserGradeName, "'", "''") & "',UserGradePic='" & Replace(ValviNix_UserGradePic, "'", "''") & "' Where UserGroupID=" & UserGroupID
+        ValviNix_Str = "Update [ValviNixUser] Set UserGroupID=4,UserGroup='注册用户',UserGrade=" & ValviNix_UserGrade & ",UserGradeName='" & Replace(ValviNix_UserGradeName, "'", "''") & "',UserGradePic='" & Replace(ValviNix_UserGradePic, "'", "''") & "' Where UserGroupID=" & UserGroupID
         ValviNix_Cmd = New OleDbCommand(ValviNix_Str, ForumConfig.Conn)
         ValviNix_Cmd.ExecuteNonQuery()
 

@@ -452,7 +452,6 @@ Partial Public Class IxneTroData
             singerinfo.LinkUrl = CType(reader("LinkUrl"), String)
             singerinfo.LogoUrl = CType(reader("LogoUrl"), String)
             singerinfo.IsLogo = CType(reader("IsLogo"), Boolean)
-            singerinfo.IsFriend = CType(reader("IsFriend"), Boolean)
         End While
         reader.Close()
         cmd.Dispose()

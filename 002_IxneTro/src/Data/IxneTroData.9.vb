@@ -92,10 +92,10 @@ Partial Public Class IxneTroData
                 End If
             Case 6 '搜索精华
                 If ValviNixSearch.SearchForum = "" Then
-                    SqlString = "Select PostID,ForumID,RootID As TopicID,Title,Expression,Author,PublicTime As LastPostTime From ValviNixBest " + ValviNixSearch.KeyWord + " Order By BestID Desc"
+                    SqlString = "Select PostID,ForumID,RootID As TopicID,Title,Expression,Author As TopicAuthor,PublicTime As LastPostTime From ValviNixBest " + ValviNixSearch.KeyWord + " Order By BestID Desc"
                     SqlTopicCount = "Select Count(*) From ValviNixBest " + ValviNixSearch.KeyWord + ""
                 Else
-                    SqlString = "Select PostID,ForumID,RootID As TopicID,Title,Expression,Author,PublicTime As LastPostTime From ValviNixBest Where " + Replace(ValviNixSearch.SearchForum, "And", "") + " " + ValviNixSearch.KeyWord + " Order By BestID Desc"
+                    SqlString = "Select PostID,ForumID,RootID As TopicID,Title,Expression,Author As TopicAuthor,PublicTime As LastPostTime From ValviNixBest Where " + Replace(ValviNixSearch.SearchForum, "And", "") + " " + ValviNixSearch.KeyWord + " Order By BestID Desc"
                     SqlTopicCount = "Select Count(*) From [ValviNixBest] Where " + Replace(ValviNixSearch.SearchForum, "And", "") + " " + ValviNixSearch.KeyWord + ""
                 End If
         End Select
