@@ -70,6 +70,6 @@ Public Class Browser
     ''' <summary>Logs in on the front end through the login page.</summary>
     Public Function Login(ByVal UserName As String, ByVal Password As String) As String
         GetPage("ValviNixLogin.aspx")
-        Return Post("ValviNixLogin.aspx", "UserName", UserName, "UserPassword", Password)
+        Return Post("ValviNixLogin.aspx", "UserName", UserName, "UserPassword", Password, "CookieDate", "0", "UserHidden", "2", "Submit_Login", "登录")
     End Function
 End Class

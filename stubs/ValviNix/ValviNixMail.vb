@@ -29,6 +29,12 @@ Namespace ValviNixMail
                     Message.IsBodyHtml = IsHtml
                     Message.BodyEncoding = System.Text.Encoding.UTF8
                     Dim Client As New SmtpClient()
+                    ' Mono's SmtpClient takes only the host from mailSettings: take the pickup folder from there too.
+                    Dim Smtp As Configuration.SmtpSection = CType(System.Web.Configuration.WebConfigurationManager.GetSection("system.net/mailSettings/smtp"), Configuration.SmtpSection)
+                    If Smtp IsNot Nothing AndAlso Smtp.DeliveryMethod = SmtpDeliveryMethod.SpecifiedPickupDirectory Then
+                        Client.DeliveryMethod = Smtp.DeliveryMethod
+                        Client.PickupDirectoryLocation = Smtp.SpecifiedPickupDirectory.PickupDirectoryLocation
+                    End If
                     If Client.DeliveryMethod = SmtpDeliveryMethod.Network AndAlso MailDomain <> "" Then
                         Client.Host = MailDomain
                         If MailServerUserName <> "" Then Client.Credentials = New NetworkCredential(MailServerUserName, MailServerPassWord)

@@ -126,7 +126,7 @@ Namespace Controls
 
             If ValviNixUserID > 0 Then
                 ValviNixUser = _ForumConfig.IIxneTroData.ValviNixGetUser(ValviNixUserID, UserName.Text, ValviNixUserPassword, _
-                                    ValviNixUser.UserHidden, 0, CType(_ForumConfig.CIxneTro.Default_Setting(37), Integer), False)
+                                    ValviNixUser.UserHidden, 0, CType(_ForumConfig.CIxneTro.Default_Setting(37), Integer), True)
                 If _IsQuickLogin Then
                     ValviNixUser.UserCookies = CType(QCookieDate.SelectedItem.Value, Integer)
                     ValviNixUser.UserHidden = CType(QUserHidden.SelectedItem.Value, Integer)
