@@ -4,6 +4,8 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Web
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' A browser for the tests: keeps its own cookies, follows redirects, and posts forms back with
 ''' the hidden fields (__VIEWSTATE …) of the page they came from.
