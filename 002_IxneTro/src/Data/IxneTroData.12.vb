@@ -195,7 +195,7 @@ Namespace Data
 				GetSignerForum(CInt(Forums(i)))
 			Next
 		End If
-		Query.Dispose()
+		If Query IsNot Nothing Then Query.Dispose()
 		Return True
 	End Function
 

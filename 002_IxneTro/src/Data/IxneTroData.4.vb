@@ -43,15 +43,16 @@ Partial Public Class IxneTroData
     End Sub
 
     ''' <summary>
-    ''' One page of the log rows of one type, newest first; LogCount is the number of rows of that
-    ''' type.
+    ''' One page of the log rows of one type (0: every type), newest first; LogCount is the number
+    ''' of those rows.
     ''' </summary>
     Function ValviNix_GetLog(ByVal LogType As Byte, ByVal PageSize As Integer, ByVal CurrentPage As Integer) As ValviNixLogs _
             Implements IIxneTroData.ValviNix_GetLog
         _SQLQuery += 1
         Dim MyValviNixLogs As New ValviNixLogs
         Dim ds As New DataSet()
-        Dim dao As New OleDbDataAdapter("Select LogID,PostID,ForumID,OObject,Author,Content,PublicTime,AuthorIP,LogType From [ValviNixLog] Where LogType=? Order By LogID Desc", ValviNixCheck.ForumConfig.Conn)
+        Dim dao As New OleDbDataAdapter("Select LogID,PostID,ForumID,OObject,Author,Content,PublicTime,AuthorIP,LogType From [ValviNixLog] Where ?=0 Or LogType=? Order By LogID Desc", ValviNixCheck.ForumConfig.Conn)
+        dao.SelectCommand.Parameters.AddWithValue("?", LogType)
         dao.SelectCommand.Parameters.AddWithValue("?", LogType)
         dao.Fill(ds, (CurrentPage - 1) * PageSize, PageSize, "TempLogList")
         For Each Row As DataRow In ds.Tables("TempLogList").Rows
@@ -69,7 +70,8 @@ Partial Public Class IxneTroData
         Next
         ds.Dispose()
         dao.Dispose()
-        Dim cmd As New OleDbCommand("Select Count(*) From [ValviNixLog] Where LogType=?", ValviNixCheck.ForumConfig.Conn)
+        Dim cmd As New OleDbCommand("Select Count(*) From [ValviNixLog] Where ?=0 Or LogType=?", ValviNixCheck.ForumConfig.Conn)
+        cmd.Parameters.AddWithValue("?", LogType)
         cmd.Parameters.AddWithValue("?", LogType)
         MyValviNixLogs.LogCount = CInt(cmd.ExecuteScalar())
         cmd.Dispose()
@@ -93,12 +95,13 @@ Partial Public Class IxneTroData
     End Function
 
     ''' <summary>
-    ''' Deletes every log row of one type.
+    ''' Deletes every log row of one type (0: every type).
     ''' </summary>
     Function ValviNix_DelLogs(ByVal LogType As Byte) As Boolean _
             Implements IIxneTroData.ValviNix_DelLogs
         _SQLQuery += 1
-        Dim cmd As New OleDbCommand("Delete From [ValviNixLog] Where LogType=?", ValviNixCheck.ForumConfig.Conn)
+        Dim cmd As New OleDbCommand("Delete From [ValviNixLog] Where ?=0 Or LogType=?", ValviNixCheck.ForumConfig.Conn)
+        cmd.Parameters.AddWithValue("?", LogType)
         cmd.Parameters.AddWithValue("?", LogType)
         cmd.ExecuteNonQuery()
         cmd.Dispose()
