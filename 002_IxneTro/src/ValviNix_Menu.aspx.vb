@@ -35,11 +35,6 @@ Public Class ValviNix_Menu
 
         Dim MyValviNixForumConfig As New IxneTro.ValviNixCheck.ForumConfig("未知")
 
-        If Not (MyValviNixForumConfig.ValviNixUser.Master And MyValviNixForumConfig.IIxneTroData.ValviNixChkMaster(Request.CurrentExecutionFilePath.ToString.Replace("'", "").Trim)) Then
-            Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrType=1")
-            Exit Sub
-        End If
-
         Dim Tmp_ClassOrders As Integer
         If Request.QueryString("ClassOrders") = "" Then
             Tmp_ClassOrders = 0
