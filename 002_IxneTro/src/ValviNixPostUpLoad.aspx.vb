@@ -32,6 +32,7 @@ Public Class ValviNixPostUpLoad
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim ValviNixForumConfig As New ValviNixCheck.ForumConfig("上传文件")
 
+        MyValviNixHeader.ForumConfig = ValviNixForumConfig
         MyElsaFen.ForumConfig = ValviNixForumConfig
 
         ValviNixForumConfig = Nothing

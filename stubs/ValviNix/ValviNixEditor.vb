@@ -8,6 +8,7 @@ Namespace ValviNixEditors
 
     Public Class ValviNixEditor
         Inherits System.Web.UI.WebControls.WebControl
+        Implements IPostBackDataHandler
 
         Private _Text As String
         Public IsHtml As Boolean
@@ -22,6 +23,20 @@ Namespace ValviNixEditors
                 _Text = Value
             End Set
         End Property
+
+        ' As a real editor does, the posted text replaces a Text set while the page was built.
+        Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+            MyBase.OnPreRender(e)
+            If Page IsNot Nothing Then Page.RegisterRequiresPostBack(Me)
+        End Sub
+
+        Public Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As System.Collections.Specialized.NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
+            If postCollection(ID) IsNot Nothing Then _Text = postCollection(ID)
+            Return False
+        End Function
+
+        Public Sub RaisePostDataChangedEvent() Implements IPostBackDataHandler.RaisePostDataChangedEvent
+        End Sub
 
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
             writer.Write("<textarea name=""" & ID & """ id=""" & ID & """ rows=""14"" cols=""90"">" & HttpUtility.HtmlEncode(Text) & "</textarea>")

@@ -448,6 +448,7 @@ Namespace Controls
                     Case "DelTopic"
 
                     Case "MoveTopic"
+                        ValviNixPostings.TopForumID = HttpContext.Current.Request.Form("ForumID")
                     Case "TopTopic"
                         Dim chk As CheckBox = MyValviNixTopTopic.Controls(0).FindControl("IsZTop")
                         If chk.Checked Then
@@ -534,6 +535,7 @@ Namespace Controls
 
             Me.Visible = False
             Dim MyValviNixMessageControl As ValviNixMessage = Page.FindControl("MyValviNixMessage")
+            MyValviNixMessageControl.MessageType = 1
             MyValviNixMessageControl.Visible = True
             MyValviNixMessageControl.DataSource = MyValviNixMessages
 

@@ -56,8 +56,8 @@ Namespace Controls
 
         Private Sub InitializeTemplate(ByVal Ctl As Control)
             ShowTitle = CType(Ctl.FindControl("ShowTitle"), System.Web.UI.WebControls.Literal)
-            ' The title is HTML-encoded before it goes into the Literal.
-            ShowTitle.Text = HttpUtility.HtmlEncode(_Topic.Title)
+            ' The page has HTML-encoded the title already and wrapped it in its type's colour.
+            ShowTitle.Text = _Topic.Title
 
             MyValviNixCommon = CType(Ctl.FindControl("MyValviNixCommon"), ValviNixCommon)
             ' A single value, so only the first OldText entry given by the template is replaced.

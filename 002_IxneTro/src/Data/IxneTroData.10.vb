@@ -146,16 +146,34 @@ Namespace Data
                         Comm = New OleDbCommand(SqlString, ValviNixCheck.ForumConfig.Conn)
                         Comm.ExecuteNonQuery()
 
-                    ' DelTopic, MoveTopic and CopyPost change nothing in the database here. They
-                    ' only set the action name for the log and message, and LogType keeps the
-                    ' value ValviNixLog starts with.
+                    ' DelTopic and MoveTopic keep the LogType ValviNixLog starts with. CopyPost
+                    ' changes nothing in the database here; it only sets the action name.
                     Case Is = "DelTopic"
                         '删除主题
                         ActionName = "删除主题"
+                        ' The topic goes with every post under it.
+                        Comm = New OleDbCommand("Delete From [" & PostExpression & "] Where RootID=?", ValviNixCheck.ForumConfig.Conn)
+                        Comm.Parameters.AddWithValue("?", ValviNixPosting.TopicID)
+                        Comm.ExecuteNonQuery()
+                        Comm = New OleDbCommand("Delete From [ValviNixTopic] Where TopicID=?", ValviNixCheck.ForumConfig.Conn)
+                        Comm.Parameters.AddWithValue("?", ValviNixPosting.TopicID)
+                        Comm.ExecuteNonQuery()
 
                     Case Is = "MoveTopic"
                         '移动主题
                         ActionName = "移动主题"
+                        ' TopForumID carries the board chosen in the move form; the topic and its
+                        ' posts go there.
+                        If IsNumeric(ValviNixPosting.TopForumID) Then
+                            Comm = New OleDbCommand("Update [ValviNixTopic] Set ForumID=? Where TopicID=?", ValviNixCheck.ForumConfig.Conn)
+                            Comm.Parameters.AddWithValue("?", CInt(ValviNixPosting.TopForumID))
+                            Comm.Parameters.AddWithValue("?", ValviNixPosting.TopicID)
+                            Comm.ExecuteNonQuery()
+                            Comm = New OleDbCommand("Update [" & PostExpression & "] Set ForumID=? Where RootID=?", ValviNixCheck.ForumConfig.Conn)
+                            Comm.Parameters.AddWithValue("?", CInt(ValviNixPosting.TopForumID))
+                            Comm.Parameters.AddWithValue("?", ValviNixPosting.TopicID)
+                            Comm.ExecuteNonQuery()
+                        End If
                     Case Is = "TopTopic"
                         '固定主题  
                         ActionName = "固顶操作"

@@ -228,6 +228,7 @@ Partial Public Class IxneTroData
 	Public Function ValviNixSavePost(ByVal ValviNixPost As ValviNixPost) As ValviNixGoto Implements IIxneTroData.ValviNixSavePost
 		Dim ValviNixGoto As New ValviNixGoto
 		_SQLQuery += 1
+		ValviNixPost.AuthorIP = HttpContext.Current.Request.UserHostAddress.Replace("'", "")
 
         Dim SQLQueryString As String
         SQLQueryString = "Insert Into [ValviNixTopic](Title,ForumID,ReplyCount,TopicAuthor,PublicTime,ReadCount,Expression,VoteCount,LastPostTime,PostTable,TopicType,TopicScore,IsTop,IsLocked,IsBest,IsVote,IsPassed,TopicMode)" _

@@ -316,6 +316,11 @@ Namespace Data
             Next
             SQLDataRow = Nothing
             SQLDataSet.Clear() : SQLDataSet = Nothing
+            ' The pager's total: every topic the query above pages through.
+            Dim CountCommand As New OleDbCommand("Select Count(*) From [ValviNixTopic] Where ForumID=? And IsTop=0" & If(TopicMode = 0, "", " And TopicMode=?"), ValviNixCheck.ForumConfig.Conn)
+            CountCommand.Parameters.AddWithValue("?", ForumID)
+            If TopicMode <> 0 Then CountCommand.Parameters.AddWithValue("?", TopicMode)
+            TopicList.TopicCount = CInt(CountCommand.ExecuteScalar())
             Return TopicList
         End Function
 
@@ -421,6 +426,11 @@ Namespace Data
                 PostListGroup.Add(PostListC)
             Next
             ValviNixUbb = Nothing
+            ' The pager's total: every post of the topic, on all pages.
+            Dim CountCommand As New OleDbCommand("Select Count(*) From [" & PostTable & "] Where ForumID=? And RootID=?", ValviNixCheck.ForumConfig.Conn)
+            CountCommand.Parameters.AddWithValue("?", ForumID)
+            CountCommand.Parameters.AddWithValue("?", TopicID)
+            PostListGroup.PostCount = CInt(CountCommand.ExecuteScalar())
             Return PostListGroup
         End Function
     End Class
