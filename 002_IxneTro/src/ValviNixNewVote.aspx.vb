@@ -41,7 +41,7 @@ Public Class ValviNixNewVote
 		MyValviNixForumNav.ForumConfig = ValviNixForumConfig
 		' A board ID of zero or less stops here with a parameter error, before ChkLogin is
 		' called.
-		If ValviNixForumConfig.ValviNixForum.ForumID <= 0 Then
+		If ValviNixForumConfig.ForumID <= 0 OrElse ValviNixForumConfig.ValviNixForum.ForumID <= 0 Then
 			Dim ValviNixMessages As New IxneTro.Components.ValviNixMessages
 			Dim ValviNixMessage As New IxneTro.Components.ValviNixMessage
 			ValviNixMessage.Message = "请指定正确的参数。"

@@ -39,7 +39,7 @@ Public Class ValviNixReply
         MyValviNixForumNav.ForumConfig = ValviNixForumConfig
         ' Only the looked-up board's ID is tested here. ChkLogin still guards its board rules with
         ' ForumConfig.ForumID greater than 0.
-        If ValviNixForumConfig.ValviNixForum.ForumID <= 0 Then
+        If ValviNixForumConfig.ForumID <= 0 OrElse ValviNixForumConfig.ValviNixForum.ForumID <= 0 Then
             Dim MyErrorMessages As New Components.ValviNixMessages
             Dim MyErrorMessage1 As New Components.ValviNixMessage
             MyErrorMessage1.Message = "请指定正确的参数。"

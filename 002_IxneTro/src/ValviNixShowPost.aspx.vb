@@ -151,6 +151,7 @@ Public Class ValviNixShowPost
 					End If
 				End If
 				If Err = True Then
+					Me.MyValviNixPostControls.Visible = False
 					Me.MyValviNixMessage.Visible = True
 					Me.MyValviNixMessage.DataSource = ValviNixMessages
 					Me.MyValviNixForumNav.Stats = "错误消息"
@@ -165,6 +166,7 @@ Public Class ValviNixShowPost
 						ValviNixMessage = New ValviNixMessage
 						ValviNixMessage.Message = "该帖子可能已经被锁定或者已经被管理员删除。"
 						ValviNixMessages.Add(ValviNixMessage)
+						Me.MyValviNixPostControls.Visible = False
 						Me.MyValviNixMessage.Visible = True
 						Me.MyValviNixMessage.DataSource = ValviNixMessages
 						Me.MyValviNixForumNav.Stats = "错误消息"

@@ -51,7 +51,7 @@ Public Class ValviNixEditPost
 
         ' With no valid board ID, the user's rights are not checked at all. Only a "specify
         ' correct parameters" message is shown.
-        If ValviNixForumConfig.ValviNixForum.ForumID <= 0 Then
+        If ValviNixForumConfig.ForumID <= 0 OrElse ValviNixForumConfig.ValviNixForum.ForumID <= 0 Then
             Dim ValviNixMessages As New IxneTro.Components.ValviNixMessages
             Dim ValviNixMessage As New IxneTro.Components.ValviNixMessage
             ValviNixMessage.Message = "请指定正确的参数。"

@@ -18,7 +18,7 @@ Namespace Components
         Private _ForumMaster As String
         Private _ForumPic As String
         Private _SkinID As Integer
-        Private _ForumAds As String()
+        Private _ForumAds As String() = {""}
         Private _ParentStr As String
         Private _ClassParentID As Integer
         Private _AreaTopList As String
@@ -257,6 +257,8 @@ Namespace Components
         End Property
         Default Public ReadOnly Property Item(ByVal I As Integer) As String
             Get
+                ' A board that was not found has no settings: every field reads as Nothing.
+                If _Forum_SettingArray Is Nothing Then Return Nothing
                 Return _Forum_SettingArray(I)
             End Get
         End Property
