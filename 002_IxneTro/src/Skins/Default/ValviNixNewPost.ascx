@@ -1,5 +1,5 @@
 <%@ Control %>
-<%@ Register TagPrefix="uc" TagName="TopicMode" Src="~/ValviNixTopicMode.ascx" %>
+<%@ Register TagPrefix="uc" TagName="TopicMode" Src="~/Controls/ValviNixTopicMode.ascx" %>
 <table width="100%" border="1" cellpadding="3">
 <tr><th colspan="2" align="left"><asp:Literal ID="LitActionName" runat="server" /></th></tr>
 <tr><td>用户名</td><td><asp:Literal ID="UserName" runat="server" /></td></tr>

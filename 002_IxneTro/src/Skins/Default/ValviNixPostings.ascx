@@ -1,5 +1,5 @@
 <%@ Control %>
-<%@ Register TagPrefix="uc" TagName="TopicMode" Src="~/ValviNixTopicMode.ascx" %>
+<%@ Register TagPrefix="uc" TagName="TopicMode" Src="~/Controls/ValviNixTopicMode.ascx" %>
 <table width="100%" border="1" cellpadding="3">
 <tr><th colspan="2" align="left"><asp:Literal ID="ActionName" runat="server" /></th></tr>
 <tr><td>专题</td><td><uc:TopicMode ID="TopicMode" runat="server" Visible="False" DefaultText="不设专题" />

@@ -1,5 +1,5 @@
 <%@ Control %>
-<%@ Register TagPrefix="uc" TagName="SplitPage2" Src="~/ValviNixSplitPage2.ascx" %>
+<%@ Register TagPrefix="uc" TagName="SplitPage2" Src="~/Controls/ValviNixSplitPage2.ascx" %>
 <table width="100%" border="0"><tr><td><uc:SplitPage2 ID="MyValviNixSplitPage" runat="server" /></td>
 <td align="right"><a href="ValviNixNewPost.aspx?ForumID=<%= Server.UrlEncode(Request.QueryString.Get("ForumID")) %>">发表新主题</a> <a href="ValviNixReply.aspx?ForumID=<%= Server.UrlEncode(Request.QueryString.Get("ForumID")) %>&TopicID=<%= Server.UrlEncode(Request.QueryString.Get("TopicID")) %>">回复主题</a></td></tr></table>
 <table width="100%" border="1" cellpadding="3">

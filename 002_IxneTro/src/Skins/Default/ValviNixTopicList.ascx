@@ -1,5 +1,5 @@
 <%@ Control %>
-<%@ Register TagPrefix="uc" TagName="SplitPage" Src="~/ValviNixSplitPage.ascx" %>
+<%@ Register TagPrefix="uc" TagName="SplitPage" Src="~/Controls/ValviNixSplitPage.ascx" %>
 <table width="100%" border="0"><tr>
 <td><asp:Literal ID="TopicMode" runat="server" /></td>
 <td align="right"><a href="ValviNixNewPost.aspx?ForumID=<%= Server.UrlEncode(Request.QueryString.Get("ForumID")) %>">发表新主题</a> <a href="ValviNixNewVote.aspx?ForumID=<%= Server.UrlEncode(Request.QueryString.Get("ForumID")) %>">发起新投票</a></td>
