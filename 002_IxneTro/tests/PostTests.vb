@@ -4,7 +4,6 @@ Imports System.Text.RegularExpressions
 
 ' The forum's controls keep the request's ForumConfig in Shared fields (Top, Header, NewPost, …), so
 ' two requests at once can render with each other's config: the tests run one at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Boards and posts: the topic list, reading a thread, new topics and polls, replies and quotes,
