@@ -1,0 +1,9 @@
+<%@ Page AutoEventWireup="false" Inherits="IxneTro.ValviNixUserModify" %>
+<ValviNix:ValviNixHeader ID="MyValviNixHeader" runat="server" Template="ValviNixHeader.ascx" />
+<form id="Form1" runat="server">
+<ValviNix:ValviNixTop ID="MyValviNixTop" runat="server" Template="ValviNixTop.ascx" />
+<ValviNix:ValviNixForumNav ID="MyValviNixForumNav" runat="server" />
+<ValviNix:ValviNixMessage ID="MyValviNixMessage" runat="server" />
+<ValviNix:ValviNixUserModify ID="MyValviNixUserModify" runat="server" Template="ValviNixUserModify.ascx" />
+</form>
+<ValviNix:ValviNixFooter ID="MyValviNixFooter" runat="server" />
