@@ -65,7 +65,7 @@ Public Class ValviNixFriendList
         'Start----------------------------------------------------
         'Comment:判断打开/关闭 Friends控件。
         Dim MyValviNixMessages As ValviNixMessages
-        Dim MyValviNixMessageItem As Components.ValviNixMessage
+        Dim MyValviNixMessageItem As New Components.ValviNixMessage
         If MyValviNixConfiguration.ValviNixUser.UserID = 0 Then                               'UserID为0，用户尚未登陆
             MyValviNixMessageItem.Message = "你无权查看此页，请登陆或者联系管理员。"       '用户友好提示
             MyValviNixMessages = New ValviNixMessages                                         '定义 Messages 实例
@@ -103,12 +103,13 @@ Public Class ValviNixFriendList
             '进行常规配置
             MyValviNixFriends.ForumConfig = MyValviNixConfiguration
             ' The list is looked up by group and by user name, not by UserID.
-            MyValviNixFriends.DataSource = MyValviNixConfiguration.IIxneTroData.ValviNixFriendList(MyValviNixFGroupID, MyValviNixConfiguration.ValviNixUser.UserName)
+            Dim MyValviNixFriendsList As Components.ValviNixFriends = MyValviNixConfiguration.IIxneTroData.ValviNixFriendList(MyValviNixFGroupID, MyValviNixConfiguration.ValviNixUser.UserName)
+            MyValviNixFriends.DataSource = MyValviNixFriendsList
             ' Page size comes from setting 32, which must be numeric text or CInt throws.
             MyValviNixSplitPage.EveryPage = CInt(MyValviNixConfiguration.CIxneTro.Default_Setting(32))
             MyValviNixSplitPage.CurrentPage = MyValviNixCurrentPage
-            MyValviNixSplitPage.TotalRec = 20
-            MyValviNixSplitPage.FileUrl = "ValviNixSmsList.aspx?Action="
+            MyValviNixSplitPage.TotalRec = MyValviNixFriendsList.Count
+            MyValviNixSplitPage.FileUrl = "ValviNixFriendList.aspx?FGroupID=" & MyValviNixFGroupID
         End If
         '-----------------------------------Start--------------------------------------
         'Comment:Header、Top、Footer加载部分

@@ -42,8 +42,8 @@ Public Class ValviNixSms
         MyValviNixMessage.SucTemplate = ValviNixForumConfig.ValviNixSkin.Template & "ValviNixSuccess.ascx"
         MyValviNixMessage.ErrControls = "ValviNixError"
         MyValviNixMessage.SucControls = "ValviNixSuccess"
-        ' A UserID of 0 means no signed-in member. The message control is then left without a
-        ' ForumConfig.
+        ' A UserID of 0 means no signed-in member. The message control then gets no ForumConfig,
+        ' so it is hidden.
         If ValviNixForumConfig.ValviNixUser.UserID = 0 Then
             Dim Message As New IxneTro.Components.ValviNixMessage
             Dim Messages As New IxneTro.Components.ValviNixMessages
@@ -51,6 +51,7 @@ Public Class ValviNixSms
             Messages.Add(Message)
             MyValviNixMessage.Visible = True
             MyValviNixMessage.DataSource = Messages
+            MyValviNixSms.Visible = False
         Else
             MyValviNixSms.ForumConfig = ValviNixForumConfig
         End If

@@ -53,7 +53,7 @@ Namespace Controls
             ' calls DoTitle.
             If _IsInsert Then
                 strbuilder.Append(ClientScript)
-                strbuilder.Append("<select onchange=""DoTitle(this,this.options[this.selectedIndex].value)"">")
+                strbuilder.Append("<select onchange=""DoTitle('" & _InsertControl & "',this.options[this.selectedIndex].value)"">")
             Else
                 strbuilder.Append("<select>")
             End If
@@ -75,7 +75,7 @@ Namespace Controls
         ''' entry contains it and has the same length, which means an exact match.
         ''' </summary>
         Private Function ClientScript() As String
-            Dim str As String = "<script language=""javascipt"">" & _
+            Dim str As String = "<script language=""javascript"">" & _
                                 "function DoTitle(obj,addTitle) {  var revisedTitle;  var currentTitle = document.getElementById(obj).value;" & _
                                 "if(currentTitle==" & """" & "" & """" & ") revisedTitle = addTitle; else { var arr = currentTitle.split(" & """" & "," & """" & "); for (var i=0; i < arr.length; i++) { if( addTitle.indexOf(arr[i]) >=0 && arr[i].length==addTitle.length ) return; }revisedTitle = currentTitle+" & """" & "," & """" & "+addTitle;}" & _
                                 "document.getElementById(obj).value=revisedTitle;  document.getElementById(obj).focus(); return;} " & _

@@ -403,7 +403,7 @@ Namespace Controls
                     End If
                 End If
                 MyValviNixUser.UserQuestion = UserQuestion.Text
-                If Not LCase(Mid(HashPasswordForStoringInConfigFile(UserAnswer.Text, "md5"), 9, 16)) = UserHAnswer.Value Then
+                If Not UserAnswer.Text = UserHAnswer.Value Then
                     MyValviNixUser.UserAnswer = LCase(Mid(HashPasswordForStoringInConfigFile(UserAnswer.Text, "md5"), 9, 16))
                 Else
                     MyValviNixUser.UserAnswer = UserHAnswer.Value

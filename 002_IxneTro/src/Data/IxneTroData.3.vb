@@ -28,7 +28,10 @@ Partial Public Class IxneTroData
         UserIDArray(3) = ValviNixUserOnline.ForumID
         HttpContext.Current.Session("UserID") = UserIDArray
 
-        IsMoving = IsMoving And (DateDiff("s", UserIDArray(1), Now()) < 120) And (UserIDArray(3) = ValviNixUserOnline.ForumID.ToString)
+        ' The session's time and forum were set just above (and by ForumConfig, and for a guest anew on
+        ' every request), so this test always held once the counts were cached and no later visitor
+        ' was recorded: every request records its visitor and counts afresh.
+        IsMoving = False
 
         If IsMoving Then
 
@@ -81,6 +84,10 @@ Partial Public Class IxneTroData
                 ValviNixCom = New OleDbCommand(strSql, ValviNixCheck.ForumConfig.Conn)
                 ValviNixCom.ExecuteNonQuery()
             End If
+
+            ValviNixCom = New OleDbCommand("Delete From [ValviNixOnline] Where DateDiff('n',LastTime,Now())>?", ValviNixCheck.ForumConfig.Conn)
+            ValviNixCom.Parameters.AddWithValue("?", Default_Setting37)
+            ValviNixCom.ExecuteNonQuery()
 
             Dim outAllOnline As Integer
 

@@ -195,6 +195,9 @@ Public Class ForumConfig
         ValviNixOnline.UserHidden = _ValviNixUser.UserHidden
         ValviNixOnline.ForumID = _ForumID
         ValviNixOnline.UserStats = UserStats
+        ValviNixOnline.OnlineID = Val(SeesionUserID(0))
+        ValviNixOnline.UserIP = System.Web.HttpContext.Current.Request.UserHostAddress
+        ValviNixOnline.Browser = System.Web.HttpContext.Current.Request.UserAgent
         _ValviNixOnlines = _IIxneTroData.ValviNixOnline(ValviNixOnline, _CIxneTro.MaxOnline, _CIxneTro.Default_Setting(37))
     End Sub
     Private Sub WriteGuestSession()
