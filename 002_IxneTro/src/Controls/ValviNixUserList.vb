@@ -65,7 +65,7 @@ Namespace Controls
                 MyValviNixSplitPage = CType(Ctl.FindControl("MyValviNixSplitPage"), ValviNixSplitPage2)
                 MyValviNixSplitPage.TotalRec = _DataSource.UserCount
                 MyValviNixSplitPage.CurrentPage = CurrentPage()
-                MyValviNixSplitPage.FileUrl = "ValviNix_User.aspx"
+                MyValviNixSplitPage.FileUrl = "ValviNix_User.aspx?ActionType=" & HttpContext.Current.Request.QueryString("ActionType") & "&SearchType=" & HttpContext.Current.Request.QueryString("SearchType")
             End If
 
             Dim MyValviNixRepeater As Repeater

@@ -261,9 +261,7 @@ Implements Components.IIxneTroData
                     End If
 
                     If ClassOrders = OldClassOrders2 Then
-                        ' The ParentID filter skips this update when the new parent is a top-level
-                        ' row.
-                        SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild+1+" & oldForumChild & " Where (Not ParentID=0) And ForumID=" & ValviNixForum.ParentID
+                        SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild+1+" & oldForumChild & " Where ForumID=" & ValviNixForum.ParentID
                         ooCmd = New OleDbCommand(SQLQuery, ValviNixCheck.ForumConfig.Conn)
                         ooCmd.ExecuteNonQuery()
 
@@ -279,7 +277,7 @@ Implements Components.IIxneTroData
                             ooCmd.ExecuteNonQuery()
                         Next
 
-                        SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild-1-" & oldForumChild & " Where (Not ParentID=0) And ForumID=" & oldParentID
+                        SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild-1-" & oldForumChild & " Where ForumID=" & oldParentID
                         ooCmd = New OleDbCommand(SQLQuery, ValviNixCheck.ForumConfig.Conn)
                         ooCmd.ExecuteNonQuery()
 
@@ -295,7 +293,7 @@ Implements Components.IIxneTroData
                             ooCmd.ExecuteNonQuery()
                         Next
                     Else
-                        SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild+1+" & oldForumChild & " Where (Not ParentID=0) And ForumID=" & ValviNixForum.ParentID
+                        SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild+1+" & oldForumChild & " Where ForumID=" & ValviNixForum.ParentID
                         ooCmd = New OleDbCommand(SQLQuery, ValviNixCheck.ForumConfig.Conn)
                         ooCmd.ExecuteNonQuery()
 
@@ -309,7 +307,7 @@ Implements Components.IIxneTroData
                             ooCmd.ExecuteNonQuery()
                         Next
 
-                        SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild-1-" & oldForumChild & " Where (Not ParentID=0) And ForumID=" & oldParentID
+                        SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild-1-" & oldForumChild & " Where ForumID=" & oldParentID
                         ooCmd = New OleDbCommand(SQLQuery, ValviNixCheck.ForumConfig.Conn)
                         ooCmd.ExecuteNonQuery()
 
@@ -369,7 +367,7 @@ Implements Components.IIxneTroData
                         Next
                     End If
 
-                    SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild+1+" & oldForumChild & " Where (Not ParentID=0) And ForumID=" & ValviNixForum.ParentID
+                    SQLQuery = "Update [ValviNixForum] Set ForumChild=ForumChild+1+" & oldForumChild & " Where ForumID=" & ValviNixForum.ParentID
                     ooCmd = New OleDbCommand(SQLQuery, ValviNixCheck.ForumConfig.Conn)
                     ooCmd.ExecuteNonQuery()
 

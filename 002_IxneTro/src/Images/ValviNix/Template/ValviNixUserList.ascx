@@ -1,0 +1,8 @@
+<%@ Control %>
+<asp:Repeater id="ValviNixUserList" runat="server">
+<HeaderTemplate><table border="1"><tr><th>选择</th><th>编号</th><th>用户名</th><th>Email</th><th>最后登录</th><th>最后IP</th><th>帖子</th><th>用户组</th><th>操作</th></tr></HeaderTemplate>
+<ItemTemplate><tr><td><input type="checkbox" name="UserID" value="<%# DataBinder.Eval(Container.DataItem, "UserID") %>"></td><td><%# DataBinder.Eval(Container.DataItem, "UserID") %></td><td><%# DataBinder.Eval(Container.DataItem, "UserName") %></td><td><%# DataBinder.Eval(Container.DataItem, "UserEmail") %></td><td><%# DataBinder.Eval(Container.DataItem, "UserLastLogin") %></td><td><%# DataBinder.Eval(Container.DataItem, "UserLastIP") %></td><td><%# DataBinder.Eval(Container.DataItem, "UserTopicNum") %></td><td><%# DataBinder.Eval(Container.DataItem, "UserGroupID") %></td><td><a href="ValviNix_User.aspx?ActionType=UserModify&UserName=<%# DataBinder.Eval(Container.DataItem, "UserName") %>">修改（锁定）</a> <a href="ValviNix_User.aspx?ActionType=UserPermission&UserName=<%# DataBinder.Eval(Container.DataItem, "UserName") %>&UserID=<%# DataBinder.Eval(Container.DataItem, "UserID") %>">版面权限</a> <a href="ValviNix_User.aspx?ActionType=FixUserData&UserName=<%# DataBinder.Eval(Container.DataItem, "UserName") %>">修复数据</a></td></tr></ItemTemplate>
+<FooterTemplate></table></FooterTemplate>
+</asp:Repeater>
+<p><ValviNix:ValviNixSplitPage2 id="MyValviNixSplitPage" runat="server" DefaultText="用户数" /></p>
+<p>对所选用户：<select name="UserAction"><option value="">请选择</option><option value="1">删除用户</option><option value="2">移动到用户组</option><option value="3">删除全部帖子</option></select> <ValviNix:ValviNixUserGroups id="MyValviNixUserGroups" runat="server" IsMove="True" /> <asp:Button id="Submit_Action" runat="server" Text="执行" /></p>
