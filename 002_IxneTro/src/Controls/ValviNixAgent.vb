@@ -674,7 +674,7 @@ Public Class ValviNixUpdate
     End Sub
 
     Public Sub Submit_UpdateForum_Click(ByVal sender As Object, ByVal e As EventArgs)
-        HttpContext.Current.Server.Transfer("ValviNix_ShowUpdate.aspx?ActionType=UpdateForum")
+        HttpContext.Current.Server.Transfer("ValviNix_ShowUpdate.aspx?ActionType=UpdateForum&ForumID=" & HttpContext.Current.Request.QueryString("ForumID"))
     End Sub
 
     Public Sub Submit_UpdateAll_Click(ByVal sender As Object, ByVal e As EventArgs)

@@ -496,6 +496,8 @@ Partial Public Class IxneTroData
         '缓存HDLab_BaseInfo以加快访问速度
         TempCache.Remove("ValviNix_BaseInfo")
         ValviNixBaseInfo()
+        ' New topics take the default table from the cached site settings.
+        TempCache.Remove("GetDefaultInfo")
 
         TempCommand.Dispose()
 

@@ -1,0 +1,6 @@
+<%@ Control %>
+<table>
+<tr><th colspan="2">更新帖子UBB</th></tr>
+<tr><td>帖子ID</td><td><asp:TextBox id="BeginID" runat="server" Columns="6" /> 到 <asp:TextBox id="EndID" runat="server" Columns="6" /></td></tr>
+<tr><td colspan="2"><asp:Button id="Submit_UpdateUBB" runat="server" Text="开始更新" /></td></tr>
+</table>

@@ -1,0 +1,1 @@
+<%@ Page AutoEventWireup="false" Inherits="IxneTro.ValviNix_ShowUpdate" %>
