@@ -1,0 +1,399 @@
+Imports System.Text.RegularExpressions
+Imports System.Web
+
+''' <summary>
+''' The admin area, part 2, as the seeded admin runs it: boards and their settings, members,
+''' groups, grades, member classes, post tables, recounts, and the admin controls' host pages.
+''' </summary>
+Public Class AdminPart2Tests
+    Private Shared Function Admin() As Browser
+        Dim B As New Browser
+        B.Login("admin", "admin123")
+        B.GetPage("ValviNix_Login.aspx")
+        B.Post("ValviNix_Login.aspx", "UserName", "admin", "Password", "admin123", "VerifyCode", Regex.Match(B.Page, "VerifyCodeShow"">(\d+)").Groups(1).Value)
+        Return B
+    End Function
+
+    Private Shared Function NewName(ByVal Prefix As String) As String
+        Return Prefix & Guid.NewGuid.ToString("N").Substring(0, 8)
+    End Function
+
+    ''' <summary>
+    ''' Posts the current page's form as a browser would: text boxes, text areas, checked boxes and
+    ''' selected options as shown, with Fields (ID, value, …) changed or added.
+    ''' </summary>
+    Private Shared Function Submit(ByVal B As Browser, ByVal Path As String, ByVal ParamArray Fields() As String) As String
+        Dim Form As New List(Of String)
+        For Each M As Match In Regex.Matches(B.Page, "<input[^>]*>|<textarea[^>]*>[^<]*</textarea>|<select[^>]*>.*?</select>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
+            Dim Name As String = Regex.Match(M.Value, "name=""([^""]*)""").Groups(1).Value
+            Dim Value As String = Nothing
+            If M.Value.StartsWith("<textarea") Then
+                Value = Regex.Match(M.Value, ">\n?([^<]*)<").Groups(1).Value
+            ElseIf M.Value.ToLower.StartsWith("<select") Then
+                Dim Chosen As Match = Regex.Match(M.Value, "<option selected=""selected"" value=""([^""]*)""|<option value=""([^""]*)"" selected>", RegexOptions.IgnoreCase)
+                If Not Chosen.Success Then Chosen = Regex.Match(M.Value, "<option()[^>]*value=""([^""]*)""", RegexOptions.IgnoreCase)
+                If Chosen.Success Then Value = Chosen.Groups(1).Value & Chosen.Groups(2).Value
+            ElseIf Not Regex.IsMatch(M.Value, "type=""?(submit|hidden|radio|checkbox)") OrElse M.Value.Contains("checked") Then
+                Value = Regex.Match(M.Value, "value=""([^""]*)""").Groups(1).Value
+                If Value = "" And M.Value.Contains("checkbox") Then Value = "on"
+            End If
+            If Name <> "" And Value IsNot Nothing Then Form.Add(Name) : Form.Add(HttpUtility.HtmlDecode(Value))
+        Next
+        For I As Integer = 0 To Fields.Length - 1 Step 2
+            Dim Name As String = B.FieldName(Fields(I))
+            Dim At As Integer = Form.IndexOf(Name)
+            If At >= 0 And At Mod 2 = 0 Then Form(At + 1) = Fields(I + 1) Else Form.Add(Name) : Form.Add(Fields(I + 1))
+        Next
+        Return B.Post(Path, Form.ToArray)
+    End Function
+
+    ''' <summary>The ForumID of the named board in the admin board tree.</summary>
+    Private Shared Function ForumID(ByVal B As Browser, ByVal Name As String) As String
+        Return Regex.Match(B.GetPage("ValviNix_Forum.aspx"), Regex.Escape(Name) & "(（\d+）)?(</B>)?</td><td[^>]*><a href=ValviNix_Forum.aspx\?ActionType=Add&ForumID=(\d+)>").Groups(3).Value
+    End Function
+
+    Private Shared Function AddForum(ByVal B As Browser, ByVal Name As String, ByVal ParentID As String) As String
+        B.GetPage("ValviNix_Forum.aspx?ActionType=Add")
+        Return B.Post("ValviNix_Forum.aspx?ActionType=Add", "NewForumName", Name, "NewForumReadme", "介绍" & Name, "NewParentID", ParentID, "NewSkinID", "1", "NewForumPic", "", "Submit_AddForum", "添加")
+    End Function
+
+    ''' <summary>The order boxes (name, value) of the order page Path, with the values of A and B swapped.</summary>
+    Private Shared Function SwapOrders(ByVal B As Browser, ByVal Path As String, ByVal Box As String, ByVal A As String, ByVal C As String) As String
+        Dim Rows As MatchCollection = Regex.Matches(B.GetPage(Path), ">(?:<[^>]*>)*([^<>（]+)(?:（\d+）)?(?:</B>)?</td><td[^>]*><input type=text name=""" & Box & """ size=4 value=""(\d+)""")
+        Dim Orders As New Dictionary(Of String, String)
+        For Each Row As Match In Rows
+            Orders(Row.Groups(1).Value.Trim("　"c)) = Row.Groups(2).Value
+        Next
+        Dim Fields As New List(Of String)
+        For Each Row As Match In Rows
+            Dim Name As String = Row.Groups(1).Value.Trim("　"c)
+            Fields.Add(Box) : Fields.Add(Orders(If(Name = A, C, If(Name = C, A, Name))))
+        Next
+        Return B.Post(Path, Fields.ToArray)
+    End Function
+
+    <Fact>
+    Public Sub BoardsAreAddedOrderedEditedAndDeletedAndTheFrontEndFollows()
+        Dim B As Browser = Admin()
+        Dim Name As String = NewName("F")
+        Assert.Contains("成功", AddForum(B, Name & "C1", "0"))
+        Assert.Contains("成功", AddForum(B, Name & "C2", "0"))
+        Dim C1 As String = ForumID(B, Name & "C1"), C2 As String = ForumID(B, Name & "C2")
+        Assert.Contains("成功", AddForum(B, Name & "B1", C1))
+        Assert.Contains("成功", AddForum(B, Name & "B2", C1))
+        Assert.Contains("论坛名称不能为空", AddForum(B, "", C1))
+        Dim Home As String = New Browser().GetPage("IxneTro.aspx")
+        Assert.True(Home.IndexOf(Name & "C1") < Home.IndexOf(Name & "B1") And Home.IndexOf(Name & "B1") < Home.IndexOf(Name & "B2") And Home.IndexOf(Name & "B2") < Home.IndexOf(Name & "C2"))
+        Assert.Contains("子版面分类排序成功", SwapOrders(B, "ValviNix_Forum.aspx?ActionType=ForumOrders&ForumID=" & C1, "ForumOrdersID", Name & "B1", Name & "B2"))
+        Assert.Contains("一级分类排序", SwapOrders(B, "ValviNix_Forum.aspx?ActionType=ClassOrders", "ClassOrdersID", Name & "C1", Name & "C2"))
+        Home = New Browser().GetPage("IxneTro.aspx")
+        Assert.True(Home.IndexOf(Name & "C2") < Home.IndexOf(Name & "C1") And Home.IndexOf(Name & "B2") < Home.IndexOf(Name & "B1"))
+        Dim B1 As String = ForumID(B, Name & "B1")
+        B.GetPage("ValviNix_Forum.aspx?ActionType=Edit&ForumID=" & B1)
+        Assert.Contains("修改论坛版面<b>[" & Name & "B3]</b>成功", Submit(B, "ValviNix_Forum.aspx?ActionType=Edit&ForumID=" & B1, "EditForumName", Name & "B3", "EditParentID", C2, "Button1", "保存"))
+        Home = New Browser().GetPage("IxneTro.aspx")
+        Assert.True(Home.IndexOf(Name & "C2") < Home.IndexOf(Name & "B3") And Home.IndexOf(Name & "B3") < Home.IndexOf(Name & "C1"))
+        ' The class the board left counts one board less, so once that board is gone it may go.
+        Assert.Contains("失败", B.GetPage("ValviNix_Forum.aspx?ActionType=Del&ForumID=" & C1))
+        Assert.Contains("成功", B.GetPage("ValviNix_Forum.aspx?ActionType=Del&ForumID=" & ForumID(B, Name & "B2")))
+        Assert.Contains("成功", B.GetPage("ValviNix_Forum.aspx?ActionType=Del&ForumID=" & C1))
+        Home = New Browser().GetPage("IxneTro.aspx")
+        Assert.DoesNotContain(Name & "C1", Home)
+        Assert.Contains(Name & "B3", Home)
+    End Sub
+
+    <Fact>
+    Public Sub BoardSettingsAndModeratorsAreSavedAndShown()
+        Dim B As Browser = Admin()
+        Dim Name As String = NewName("S")
+        AddForum(B, Name, "1")
+        Dim ID As String = ForumID(B, Name)
+        For Each Topic As String In {"公告", "讨论"}
+            B.GetPage("ValviNix_ForumSetting.aspx?ForumID=" & ID)
+            Assert.Contains("进行高级设置成功", Submit(B, "ValviNix_ForumSetting.aspx?ForumID=" & ID, "Forum_Setting6", "1", "ForumTopic", Topic, "TopicPic", Topic & ".gif", "TopicModeID", "1"))
+        Next
+        B.GetPage("ValviNix_ForumSetting.aspx?ForumID=" & ID)
+        Assert.Contains("name=""ForumTopic"" value=""公告""", B.Page)
+        Assert.Contains("name=""ForumTopic"" value=""讨论""", B.Page)
+        Assert.Matches(Name & "</a>\s*（本版面已锁定）", New Browser().GetPage("IxneTro.aspx"))
+        Dim M1 As String = FrontDoorTests.Register(New Browser, "secret12"), M2 As String = FrontDoorTests.Register(New Browser, "secret12")
+        Dim Add As String = "ValviNix_ForumSetting.aspx?ActionType=AddMaster&ForumID=" & ID
+        For Each Row As String() In {({M1, "0"}), ({M2, "1"})}
+            B.GetPage(Add)
+            Assert.Contains("添加版主<b>[" & Row(0) & "]</b>资料成功", B.Post(Add, "UserName", Row(0), "IsMainMaster", "0", "IsPassed", Row(1), "ReadMe", "介绍" & Row(0), "Submit", "添加"))
+        Next
+        B.GetPage(Add)
+        Assert.Contains("请输入版主介绍", B.Post(Add, "UserName", M1, "IsMainMaster", "0", "IsPassed", "0", "ReadMe", "", "Submit", "添加"))
+        Dim List As String = B.GetPage("ValviNix_ForumSetting.aspx?ActionType=ForumMaster&ForumID=" & ID)
+        Dim Master1 As String = Regex.Match(List, "<td>(\d+)</td><td>" & M1 & "</td>").Groups(1).Value
+        Dim Master2 As String = Regex.Match(List, "<td>(\d+)</td><td>" & M2 & "</td>").Groups(1).Value
+        B.GetPage("ValviNix_ForumSetting.aspx?ActionType=ModifyMaster&ForumID=" & ID & "&ID=" & Master1)
+        Assert.Contains("成功", Submit(B, "ValviNix_ForumSetting.aspx?ActionType=ModifyMaster&ForumID=" & ID & "&ID=" & Master1, "ReadMe", "主版主", "IsMainMaster", "1", "Submit", "更新"))
+        Assert.Contains("成功", B.GetPage("ValviNix_ForumSetting.aspx?ActionType=PassMaster&ForumID=" & ID & "&ID=" & Master1))
+        Assert.Contains("成功", B.GetPage("ValviNix_ForumSetting.aspx?ActionType=DelForumMaster&ForumID=" & ID & "&ID=" & Master2))
+        Assert.Contains("请指定正确的参数", B.GetPage("ValviNix_ForumSetting.aspx?ActionType=DelForumMaster&ForumID=" & ID & "&ID=x"))
+        Assert.Matches("<td>" & M1 & "</td><td>True</td><td>True</td><td>[^<]*</td><td>主版主</td>", B.GetPage("ValviNix_ForumSetting.aspx?ActionType=ForumMaster&ForumID=" & ID))
+        Assert.DoesNotContain(M2, B.Page)
+        Dim Home As String = New Browser().GetPage("IxneTro.aspx")
+        Assert.Matches(Name & "</a>[^\n]*\n?[^\n]*>" & M1 & "</a>", Home)
+        Assert.DoesNotContain("UserName=" & M2 & ">", Home)
+    End Sub
+
+    <Fact>
+    Public Sub MembersAreListedSearchedModifiedFixedAndDeleted()
+        Dim B As Browser = Admin()
+        Dim Name As String = NewName("u")
+        FrontDoorTests.Register(New Browser, "secret12", Name & "a")
+        FrontDoorTests.Register(New Browser, "secret12", Name & "b")
+        Dim List As String = B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1")
+        Do While CInt(Regex.Match(List, "用户数<b>(\d+)").Groups(1).Value) <= 20
+            FrontDoorTests.Register(New Browser, "secret12")
+            List = B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1")
+        Loop
+        Dim IDa As String = Regex.Match(List, "<td>(\d+)</td><td>" & Name & "a</td>").Groups(1).Value
+        Dim IDb As String = Regex.Match(List, "<td>(\d+)</td><td>" & Name & "b</td>").Groups(1).Value
+        Assert.Contains("<a href='ValviNix_User.aspx?ActionType=UserSearch&SearchType=1&Page=2'>[2]</a>", List)
+        Dim Page2 As MatchCollection = Regex.Matches(B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1&Page=2"), "name=""UserID"" value=""(\d+)""")
+        Assert.True(Page2.Count > 0 AndAlso CInt(Page2(0).Groups(1).Value) < CInt(Regex.Matches(List, "name=""UserID"" value=""(\d+)""")(19).Groups(1).Value))
+        B.GetPage("ValviNix_User.aspx")
+        Dim Found As String = Submit(B, "ValviNix_User.aspx", "UserName", Name, "Submit_Search", "搜索")
+        Assert.Contains("<td>" & Name & "a</td>", Found)
+        Assert.Contains("<td>" & Name & "b</td>", Found)
+        Assert.DoesNotContain("<td>alice</td>", Found)
+        Dim Modify As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name & "a"
+        B.GetPage(Modify)
+        Assert.Contains("修改用户" & Name & "a资料成功", Submit(B, Modify, "UserIsLocked", "1", "UserTopicNum", "50", "UserSign", "签名" & Name, "Submit_Update", "修改资料"))
+        Assert.Contains("<td>" & Name & "a</td>", B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=9"))
+        Assert.Contains("已被管理员锁定", New Browser().Login(Name & "a", "secret12"))
+        Assert.Contains("value=""50"" size=""5"" name=""MyValviNixUserModify$ctl00$UserTopicNum""", B.GetPage(Modify))
+        Assert.Contains("签名" & Name, B.Page)
+        Assert.Contains("修复用户<b>" & Name & "a</b>的数据成功", B.GetPage("ValviNix_User.aspx?ActionType=FixUserData&UserName=" & Name & "a"))
+        Assert.Contains("value=""0"" size=""5"" name=""MyValviNixUserModify$ctl00$UserTopicNum""", B.GetPage(Modify))
+        Assert.Contains("找不到该用户", B.GetPage("ValviNix_User.aspx?ActionType=FixUserData&UserName=" & Name & "z"))
+        Assert.Contains(Name & "a 的版面权限", B.GetPage("ValviNix_User.aspx?ActionType=UserPermission&UserName=" & Name & "a&UserID=" & IDa))
+        Assert.Contains("默认版面", B.Page)
+        B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1")
+        Assert.Contains("请选择你要操作的对象（用户）", B.Post("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1", "UserAction", "1", "ValviNixUserGroup", "4", "Submit_Action", "执行"))
+        B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1")
+        Assert.Contains("操作成功", B.Post("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1", "UserID", IDb, "UserAction", "1", "ValviNixUserGroup", "4", "Submit_Action", "执行"))
+        Found = B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1")
+        Assert.DoesNotContain("<td>" & Name & "b</td>", Found)
+        Assert.Contains("<td>" & Name & "a</td>", Found)
+    End Sub
+
+    <Fact>
+    Public Sub GroupsAreListedAddedEditedAndDeletedAboveSeven()
+        Dim B As Browser = Admin()
+        Dim Name As String = NewName("G")
+        For Each Row As String In {"1", "2"}
+            B.GetPage("ValviNix_UserGroup.aspx?ActionType=Add")
+            Assert.Contains("添加论坛用户组成功", Submit(B, "ValviNix_UserGroup.aspx?ActionType=Add", "UserGroupName", Name & Row, "Submit", "保存"))
+        Next
+        B.GetPage("ValviNix_UserGroup.aspx?ActionType=Add")
+        Assert.Contains("用户组名称不能为空", Submit(B, "ValviNix_UserGroup.aspx?ActionType=Add", "UserGroupName", " ", "Submit", "保存"))
+        Dim List As String = B.GetPage("ValviNix_UserGroup.aspx")
+        Assert.Matches("<td[^>]*>管理员</td><td[^>]*>\d+</td><td[^>]*><a href=""ValviNix_UserGroup.aspx\?ActionType=Edit&UserGroupID=1&[^""]*"">编辑</a></td>", List)
+        Dim ID As String = Regex.Match(List, Name & "1</td><td[^>]*>0</td><td[^>]*><a href=""ValviNix_UserGroup.aspx\?ActionType=Edit&UserGroupID=(\d+)").Groups(1).Value
+        Assert.Contains(Name & "2</td><td", List)
+        Dim Edit As String = HttpUtility.HtmlDecode(Regex.Match(List, "ValviNix_UserGroup.aspx\?ActionType=Edit&UserGroupID=" & ID & "&[^""]*").Value)
+        B.GetPage(Edit)
+        Assert.Contains("更新用户组", Submit(B, Edit, "UserGroupSetting10", "77", "Submit", "保存"))
+        Assert.Contains("value=""77"" size=""6"" name=""MyValviNixEditGroup$ctl00$UserGroupSetting10""", B.GetPage(Edit))
+        Assert.Contains("默认用户组不允许删除", B.GetPage("ValviNix_UserGroup.aspx?ActionType=Del&UserGroupID=4"))
+        Assert.Contains("删除<b>" & ID & "</b>用户组成功", B.GetPage("ValviNix_UserGroup.aspx?ActionType=Del&UserGroupID=" & ID))
+        List = B.GetPage("ValviNix_UserGroup.aspx")
+        Assert.DoesNotContain(Name & "1<", List)
+        Assert.Contains(Name & "2<", List)
+    End Sub
+
+    <Fact>
+    Public Sub GradesAreEditedAddedAndGivenPermissions()
+        Dim B As Browser = Admin()
+        Dim Name As String = NewName("R")
+        For Each Row As String In {"1", "2"}
+            B.GetPage("ValviNix_UserGrade.aspx?ActionType=Add")
+            Assert.Contains("添加用户等级<b>" & Name & Row & "</b>成功", Submit(B, "ValviNix_UserGrade.aspx?ActionType=Add", "UserGradeName", Name & Row, "LeastPost", "900" & Row, "UserGradePic", "level3.gif", "UserGroupID", "4", "Submit_Add", "添加"))
+        Next
+        B.GetPage("ValviNix_UserGrade.aspx?ActionType=Add")
+        Assert.Contains("用户等级最少发帖数必须为整数", Submit(B, "ValviNix_UserGrade.aspx?ActionType=Add", "UserGradeName", Name, "LeastPost", "many", "UserGradePic", "x.gif", "UserGroupID", "4", "Submit_Add", "添加"))
+        B.GetPage("ValviNix_UserGrade.aspx")
+        B.Page = B.Page.Replace("value=""" & Name & "1"" name=""UserGradeName""", "value=""" & Name & "3"" name=""UserGradeName""")
+        Assert.Contains("更新用户等级成功", Submit(B, "ValviNix_UserGrade.aspx"))
+        Dim Grades As String = B.GetPage("ValviNix_UserGrade.aspx")
+        Assert.Contains("value=""" & Name & "3"" name=""UserGradeName""", Grades)
+        Assert.Contains("value=""" & Name & "2"" name=""UserGradeName""", Grades)
+        Assert.Contains("value=""论坛新手"" name=""UserGradeName""", Grades)
+        Dim ID As String = Regex.Match(Grades, "value=""(\d+)"" name=""UserGradeID""><input size=20 value=""" & Name & "3""").Groups(1).Value
+        B.GetPage("ValviNix_UserGrade.aspx?ActionType=Perss&UserGradeID=" & ID)
+        Assert.Contains("更新论坛用户等级<b>" & ID & "</b>成功", Submit(B, "ValviNix_UserGrade.aspx?ActionType=Perss&UserGradeID=" & ID, "UserGroupSetting11", "66", "UserGroupSetting1", "0", "Submit", "保存"))
+        B.GetPage("ValviNix_UserGrade.aspx?ActionType=Perss&UserGradeID=" & ID)
+        Assert.Contains("value=""66"" size=""6""", B.Page)
+        Assert.Contains("name=""MyValviNixPerss$ctl00$UserGroupSetting1"" value=""0"" checked=""checked""", B.Page)
+    End Sub
+
+    <Fact>
+    Public Sub MemberClassesAreAddedRenamedAndDeleted()
+        Dim B As Browser = Admin()
+        Dim Name As String = NewName("K")
+        For Each Row As String In {"1", "2"}
+            B.GetPage("ValviNix_UserClass.aspx?Action=Add")
+            Assert.Contains("添加论坛门派成功", B.Post("ValviNix_UserClass.aspx?Action=Add", "UserClassName", Name & Row))
+        Next
+        B.GetPage("ValviNix_UserClass.aspx")
+        Assert.Contains("请输入论坛门派名称", B.Post("ValviNix_UserClass.aspx", "UserClassName", " "))
+        Dim List As String = B.GetPage("ValviNix_UserClass.aspx")
+        Dim ID As String = Regex.Match(List, "UserClassID=(\d+)"">修改</a> \| <a[^>]*>删除</a> \| " & Name & "1<").Groups(1).Value
+        Assert.Contains("value=""" & Name & "1""", B.GetPage("ValviNix_UserClass.aspx?Action=Edit&UserClassID=" & ID))
+        Assert.Contains("修改论坛门派<b>[" & Name & "3]</b>成功", B.Post("ValviNix_UserClass.aspx?Action=Edit&UserClassID=" & ID, "UserClassName", Name & "3"))
+        Assert.Contains("删除论坛门派成功", B.GetPage("ValviNix_UserClass.aspx?Action=Del&UserClassID=" & Regex.Match(List, "UserClassID=(\d+)"">修改</a> \| <a[^>]*>删除</a> \| " & Name & "2<").Groups(1).Value))
+        List = B.GetPage("ValviNix_UserClass.aspx")
+        Assert.Contains("| " & Name & "3<", List)
+        Assert.DoesNotContain(Name & "2<", List)
+        Assert.Contains("无门无派", List)
+    End Sub
+
+    <Fact>
+    Public Sub PostTablesAreAddedAndOneMadeTheDefault()
+        Dim B As Browser = Admin()
+        Dim Name As String = NewName("ValviNixPost")
+        Dim Path As String = "ValviNix_PostData.aspx?Action=DefaultTable"
+        B.GetPage(Path)
+        Assert.Contains("添加数据表<b>" & Name & "</b>成功", B.Post(Path, "ValviNixName", Name, "ValviNixReadMe", "测试表", "Submit_Add", "添加"))
+        B.GetPage(Path)
+        Assert.Contains("此数据表已经存在", B.Post(Path, "ValviNixName", Name, "ValviNixReadMe", "again", "Submit_Add", "添加"))
+        Try
+            B.GetPage(Path)
+            Assert.Contains("设置默认数据表<b>" & Name & "</b>成功", B.Post(Path, "IsDefault", Name, "Submit_Default", "设为默认数据表"))
+            Dim List As String = B.GetPage(Path)
+            Assert.Matches("<td>ValviNixPost1</td><td>[^<]*</td><td>\d+</td><td>0</td>", List)
+            Assert.Contains("<td>" & Name & "</td><td>测试表</td><td>0</td><td>1</td>", List)
+        Finally
+            B.GetPage(Path)
+            B.Post(Path, "IsDefault", "ValviNixPost1", "Submit_Default", "设为默认数据表")
+        End Try
+        Assert.Contains("Submit_Move", B.GetPage("ValviNix_PostData.aspx"))
+    End Sub
+
+    Private Shared Function Recount(ByVal B As Browser, ByVal What As String, ByVal BeginID As Integer, ByVal EndID As Integer) As String
+        Dim Path As String = "ValviNix_Update.aspx?ActionType=UpdateUser", Prefix As String = "MyValviNixUpdateUser" & What & "$ctl00$"
+        B.GetPage(Path)
+        Return B.Post(Path, Prefix & "BeginID", CStr(BeginID), Prefix & "EndID", CStr(EndID), Prefix & "Submit_ReCount" & What, "开始计算")
+    End Function
+
+    <Fact>
+    Public Sub RecountsSetTheBoardsAndTheMembersFigures()
+        Dim B As Browser = Admin()
+        B.GetPage("ValviNix_Update.aspx?ActionType=Update&ForumID=2")
+        Assert.Contains("更新ID号为<b>2</b>的论坛版面成功", B.Post("ValviNix_Update.aspx?ActionType=Update&ForumID=2", "Submit_UpdateForum", "更新版面数据"))
+        Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
+        Dim Modify As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name
+        B.GetPage(Modify)
+        Submit(B, Modify, "UserTopicNum", "60", "UserMoney", "999", "Submit_Update", "修改资料")
+        Dim ID As Integer = CInt(Regex.Match(B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1"), "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value)
+        Assert.Contains("开始用户ID必须小于结束用户ID", Recount(B, "Grade", ID, ID - 1))
+        Recount(B, "Grade", ID - 1, ID)
+        Assert.Contains("<Option Value=""2"" Selected>初级会员</Option>", B.GetPage(Modify))
+        Recount(B, "Post", ID, ID)
+        Recount(B, "Money", ID, ID)
+        B.GetPage(Modify)
+        Assert.Contains("value=""0"" size=""5"" name=""MyValviNixUserModify$ctl00$UserTopicNum""", B.Page)
+        Assert.Matches("value=""\d"" size=""8"" name=""MyValviNixUserModify\$ctl00\$UserMoney""", B.Page)
+    End Sub
+
+    <Fact>
+    Public Sub AdminsAreAddedEditedAndGivenMenuRights()
+        Dim B As Browser = Admin()
+        Dim Member As String = FrontDoorTests.Register(New Browser, "secret12"), Name As String = NewName("A")
+        B.GetPage("ValviNix_Admin.aspx?ActionType=Add")
+        Assert.Contains("请输入完整的管理员信息", B.Post("ValviNix_Admin.aspx?ActionType=Add", "AdminName", Name, "AdminPassword", "", "FrontUser", Member, "Submit", "添加"))
+        B.GetPage("ValviNix_Admin.aspx?ActionType=Add")
+        Assert.Contains("添加管理员<b>" & Name & "</b>成功", B.Post("ValviNix_Admin.aspx?ActionType=Add", "AdminName", Name, "AdminPassword", "adminpw1", "FrontUser", Member, "Submit", "添加"))
+        Dim List As String = B.GetPage("ValviNix_Admin.aspx")
+        Assert.Contains("<td>admin</td>", List)
+        Dim Edit As String = "ValviNix_Admin.aspx?ActionType=Edit&AdminID=" & Regex.Match(List, "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value
+        B.GetPage(Edit)
+        Assert.Contains("更新管理员<b>" & Name & "x</b>的数据成功", Submit(B, Edit, "AdminName", Name & "x", "Submit", "更新"))
+        Dim Press As String = Edit.Replace("Edit", "Press")
+        B.GetPage(Press)
+        Assert.Contains("更新管理员<b>" & Name & "x</b>的权限成功", B.Post(Press, "AdminFlag", "1,24", "Submit", "保存权限"))
+        Dim M As New Browser
+        M.Login(Member, "secret12")
+        M.GetPage("ValviNix_Login.aspx")
+        M.Post("ValviNix_Login.aspx", "UserName", Name & "x", "Password", "adminpw1", "VerifyCode", Regex.Match(M.Page, "VerifyCodeShow"">(\d+)").Groups(1).Value)
+        Dim Menu As String = M.GetPage("ValviNix_Index.aspx?Frame=Menu")
+        Assert.Contains("<a href=""ValviNix_User.aspx"" target=""Main"">", Menu)
+        Assert.DoesNotContain("ValviNix_Setting.aspx", Menu)
+        Assert.Contains("所有用户", M.GetPage("ValviNix_User.aspx"))
+        Assert.Contains("本页面为管理员专用", M.GetPage("ValviNix_Setting.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub LockedAddressesAreRefusedUntilUnlocked()
+        Dim B As Browser = Admin()
+        Try
+            For Each Range As String() In {({"10.1.2.0", "10.1.2.255"}), ({"192.168.7.1", "192.168.7.9"})}
+                B.GetPage("ValviNix_LockIP.aspx")
+                Assert.Contains("限制IP<b>" & Range(0) & "--" & Range(1) & "</b>成功", B.Post("ValviNix_LockIP.aspx", "BeginIP", Range(0), "EndIP", Range(1), "Submit", "限制"))
+            Next
+            B.GetPage("ValviNix_LockIP.aspx")
+            Assert.Contains("请输入结束IP", B.Post("ValviNix_LockIP.aspx", "BeginIP", "10.0.0.1", "EndIP", "", "Submit", "限制"))
+            Assert.Contains("论坛首页", New Browser().GetPage("IxneTro.aspx"))
+            B.GetPage("ValviNix_LockIP.aspx")
+            B.Post("ValviNix_LockIP.aspx", "BeginIP", "127.0.0.1", "EndIP", "127.0.0.1", "Submit", "限制")
+            Assert.Contains("您的IP已被管理员锁定", New Browser().GetPage("IxneTro.aspx"))
+            Assert.Contains("<td>10.1.2.0</td><td>10.1.2.255</td>", B.GetPage("ValviNix_LockIP.aspx"))
+            Assert.Contains("<td>127.0.0.1</td><td>127.0.0.1</td>", B.Page)
+        Finally
+            Dim IDs As New List(Of String)
+            For Each M As Match In Regex.Matches(B.GetPage("ValviNix_LockIP.aspx"), "name=""ID"" value=""(\d+)""")
+                IDs.Add(M.Groups(1).Value)
+            Next
+            B.Post("ValviNix_LockIP.aspx", "ID", String.Join(",", IDs), "Submit_UnLock", "解除限制")
+        End Try
+        Assert.Contains("解除限制IP", B.Page)
+        Assert.Contains("论坛首页", New Browser().GetPage("IxneTro.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub LinksAreAddedEditedDeletedAndShownOnTheHomePage()
+        Dim B As Browser = Admin()
+        Dim Name As String = NewName("L")
+        For Each Row As String In {"1", "2"}
+            B.GetPage("ValviNix_Link.aspx")
+            Assert.Contains("保存友情链接<b>" & Name & Row & "</b>成功", B.Post("ValviNix_Link.aspx", "LinkName", Name & Row, "LinkReadMe", "介绍", "LinkUrl", "http://" & Name & Row & ".example/", "LogoUrl", ""))
+        Next
+        B.GetPage("ValviNix_Link.aspx")
+        Assert.Contains("请输入链接名称和地址", B.Post("ValviNix_Link.aspx", "LinkName", "", "LinkReadMe", "", "LinkUrl", "http://x.example/", "LogoUrl", ""))
+        Dim List As String = B.GetPage("ValviNix_Link.aspx")
+        Dim Edit As String = "ValviNix_Link.aspx?ActionType=Edit&LinkID=" & Regex.Match(List, "<td>(\d+)</td><td>" & Name & "1</td>").Groups(1).Value
+        B.GetPage(Edit)
+        Assert.Contains("成功", Submit(B, Edit, "LinkName", Name & "3"))
+        Assert.Contains("成功", B.GetPage("ValviNix_Link.aspx?ActionType=Del&LinkID=" & Regex.Match(List, "<td>(\d+)</td><td>" & Name & "2</td>").Groups(1).Value))
+        Dim Home As String = New Browser().GetPage("IxneTro.aspx")
+        Assert.Contains("<a href=""http://" & Name & "1.example/"" Target=""_blank"" Title=""" & Name & "3---介绍"">" & Name & "3</a>", Home)
+        Assert.DoesNotContain(Name & "2", Home)
+    End Sub
+
+    <Fact>
+    Public Sub BulkDeleteAndMoveRefuseMistakesAndTheHostPagesAreInTheMenuForAdminsOnly()
+        Dim B As Browser = Admin()
+        Dim Menu As String = B.GetPage("ValviNix_Index.aspx?Frame=Menu")
+        Dim Member As New Browser
+        Member.Login("alice", "alice123")
+        For Each Page As String In {"ValviNix_Admin.aspx", "ValviNix_LockIP.aspx", "ValviNix_Link.aspx", "ValviNix_AllDel.aspx", "ValviNix_AllMove.aspx"}
+            Assert.Contains("<a href=""" & Page & """ target=""Main"">", Menu)
+            Assert.Contains("本页面为管理员专用", Member.GetPage(Page))
+        Next
+        Assert.Contains("<a href=""ValviNix_SystemInfo.aspx"" target=""Main"">", Menu)
+        Assert.Contains("您的IP：127.0.0.1", B.GetPage("ValviNix_SystemInfo.aspx"))
+        Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
+        For Each Row As String() In {({"TimeLimited", "many", "请指定正确的参数"}), ({"TimeLimited", "3650", "删除<b>3650天前</b>的帖子数据成功"}), ({"UserName", "admin", "版主以上级别"}), ({"UserName", Name & "z", "没有你要删除的用户"}), ({"UserName", Name, "删除用户<b>" & Name & "</b>的帖子数据成功"})}
+            B.GetPage("ValviNix_AllDel.aspx")
+            Assert.Contains(Row(2), B.Post("ValviNix_AllDel.aspx", Row(0), Row(1), "ForumID", "2", "ForumID2", "2", "Submit_" & Row(0), "删除"))
+        Next
+        For Each Row As String() In {({"TimeLimited", "3650", "2", "移动<b>3650天前</b>的帖子数据成功"}), ({"TimeLimited", "3650", "1", "不能在同一版面进行移动操作"}), ({"UserName", Name & "z", "2", "没有你要移动的用户"}), ({"UserName", Name, "2", "移动用户<b>" & Name & "</b>的帖子数据成功"})}
+            B.GetPage("ValviNix_AllMove.aspx")
+            Assert.Contains(Row(3), B.Post("ValviNix_AllMove.aspx", Row(0), Row(1), "OldForumID", "1", "NewForumID", Row(2), "OldForumID1", "1", "NewForumID1", Row(2), "Submit_" & Row(0), "移动"))
+        Next
+    End Sub
+End Class
