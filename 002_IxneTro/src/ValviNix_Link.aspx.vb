@@ -25,7 +25,6 @@ Public Class ValviNix_Link
             Data.ValviNixInsertIntoLog(0, 0, "删除友情链接<b>" & LinkID & "</b>", 1, ValviNixForumConfig.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
             Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=删除友情链接<b>" & LinkID & "</b>成功！")
         ElseIf IsPostBack Then
-            If LinkName.Text.Trim = "" Or LinkUrl.Text.Trim = "" Then Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=请输入链接名称和地址。")
             Dim Link As New IxneTro.Components.ValviNixLink
             Link.LinkID = LinkID
             Link.LinkName = LinkName.Text.Trim

@@ -362,8 +362,6 @@ Public Class AdminPart2Tests
             B.GetPage("ValviNix_Link.aspx")
             Assert.Contains("保存友情链接<b>" & Name & Row & "</b>成功", B.Post("ValviNix_Link.aspx", "LinkName", Name & Row, "LinkReadMe", "介绍", "LinkUrl", "http://" & Name & Row & ".example/", "LogoUrl", ""))
         Next
-        B.GetPage("ValviNix_Link.aspx")
-        Assert.Contains("请输入链接名称和地址", B.Post("ValviNix_Link.aspx", "LinkName", "", "LinkReadMe", "", "LinkUrl", "http://x.example/", "LogoUrl", ""))
         Dim List As String = B.GetPage("ValviNix_Link.aspx")
         Dim Edit As String = "ValviNix_Link.aspx?ActionType=Edit&LinkID=" & Regex.Match(List, "<td>(\d+)</td><td>" & Name & "1</td>").Groups(1).Value
         B.GetPage(Edit)

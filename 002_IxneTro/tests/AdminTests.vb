@@ -171,10 +171,12 @@ Public Class AdminTests
     <Fact>
     Public Sub LogsArePagedDeletedAndClearedByType()
         Dim B As Browser = Admin()
+        Dim Saves As Integer = 0
         Do
             B.GetPage("ValviNix_BadWords.aspx")
             Submit(B, "ValviNix_BadWords.aspx")
-        Loop Until CInt(Regex.Match(B.GetPage("ValviNix_Event.aspx?LogType=1"), "日志数<b>(\d+)").Groups(1).Value) > 20
+            Saves += 1
+        Loop Until Saves >= 2 AndAlso CInt(Regex.Match(B.GetPage("ValviNix_Event.aspx?LogType=1"), "日志数<b>(\d+)").Groups(1).Value) > 20
         Assert.Matches("name=""LogID"" value=""\d+""", B.GetPage("ValviNix_Event.aspx?LogType=1&Page=2"))
         Dim IDs As MatchCollection = Regex.Matches(B.GetPage("ValviNix_Event.aspx?LogType=0"), "value=""(\d+)""></td><td>\d+</td><td>admin</td><td>更新论坛过滤字符设置<")
         Assert.Contains("删除论坛日志成功", B.Post("ValviNix_Event.aspx?LogType=0", "LogID", IDs(0).Groups(1).Value & "," & IDs(1).Groups(1).Value, "Submit_Del", "删 除"))
