@@ -6,45 +6,8 @@ Imports System.Web
 ''' groups, grades, member classes, post tables, recounts, and the admin controls' host pages.
 ''' </summary>
 Public Class AdminPart2Tests
-    Private Shared Function Admin() As Browser
-        Dim B As New Browser
-        B.Login("admin", "admin123")
-        B.GetPage("ValviNix_Login.aspx")
-        B.Post("ValviNix_Login.aspx", "UserName", "admin", "Password", "admin123", "VerifyCode", Regex.Match(B.Page, "VerifyCodeShow"">(\d+)").Groups(1).Value)
-        Return B
-    End Function
-
     Private Shared Function NewName(ByVal Prefix As String) As String
         Return Prefix & Guid.NewGuid.ToString("N").Substring(0, 8)
-    End Function
-
-    ''' <summary>
-    ''' Posts the current page's form as a browser would: text boxes, text areas, checked boxes and
-    ''' selected options as shown, with Fields (ID, value, …) changed or added.
-    ''' </summary>
-    Private Shared Function Submit(ByVal B As Browser, ByVal Path As String, ByVal ParamArray Fields() As String) As String
-        Dim Form As New List(Of String)
-        For Each M As Match In Regex.Matches(B.Page, "<input[^>]*>|<textarea[^>]*>[^<]*</textarea>|<select[^>]*>.*?</select>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
-            Dim Name As String = Regex.Match(M.Value, "name=""([^""]*)""").Groups(1).Value
-            Dim Value As String = Nothing
-            If M.Value.StartsWith("<textarea") Then
-                Value = Regex.Match(M.Value, ">\n?([^<]*)<").Groups(1).Value
-            ElseIf M.Value.ToLower.StartsWith("<select") Then
-                Dim Chosen As Match = Regex.Match(M.Value, "<option selected=""selected"" value=""([^""]*)""|<option value=""([^""]*)"" selected>", RegexOptions.IgnoreCase)
-                If Not Chosen.Success Then Chosen = Regex.Match(M.Value, "<option()[^>]*value=""([^""]*)""", RegexOptions.IgnoreCase)
-                If Chosen.Success Then Value = Chosen.Groups(1).Value & Chosen.Groups(2).Value
-            ElseIf Not Regex.IsMatch(M.Value, "type=""?(submit|hidden|radio|checkbox)") OrElse M.Value.Contains("checked") Then
-                Value = Regex.Match(M.Value, "value=""([^""]*)""").Groups(1).Value
-                If Value = "" And M.Value.Contains("checkbox") Then Value = "on"
-            End If
-            If Name <> "" And Value IsNot Nothing Then Form.Add(Name) : Form.Add(HttpUtility.HtmlDecode(Value))
-        Next
-        For I As Integer = 0 To Fields.Length - 1 Step 2
-            Dim Name As String = B.FieldName(Fields(I))
-            Dim At As Integer = Form.IndexOf(Name)
-            If At >= 0 And At Mod 2 = 0 Then Form(At + 1) = Fields(I + 1) Else Form.Add(Name) : Form.Add(Fields(I + 1))
-        Next
-        Return B.Post(Path, Form.ToArray)
     End Function
 
     ''' <summary>The ForumID of the named board in the admin board tree.</summary>
@@ -74,7 +37,7 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub BoardsAreAddedOrderedEditedAndDeletedAndTheFrontEndFollows()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("F")
         Assert.Contains("成功", AddForum(B, Name & "C1", "0"))
         Assert.Contains("成功", AddForum(B, Name & "C2", "0"))
@@ -90,7 +53,7 @@ Public Class AdminPart2Tests
         Assert.True(Home.IndexOf(Name & "C2") < Home.IndexOf(Name & "C1") And Home.IndexOf(Name & "B2") < Home.IndexOf(Name & "B1"))
         Dim B1 As String = ForumID(B, Name & "B1")
         B.GetPage("ValviNix_Forum.aspx?ActionType=Edit&ForumID=" & B1)
-        Assert.Contains("修改论坛版面<b>[" & Name & "B3]</b>成功", Submit(B, "ValviNix_Forum.aspx?ActionType=Edit&ForumID=" & B1, "EditForumName", Name & "B3", "EditParentID", C2, "Button1", "保存"))
+        Assert.Contains("修改论坛版面<b>[" & Name & "B3]</b>成功", B.Submit("ValviNix_Forum.aspx?ActionType=Edit&ForumID=" & B1, "EditForumName", Name & "B3", "EditParentID", C2, "Button1", "保存"))
         Home = New Browser().GetPage("IxneTro.aspx")
         Assert.True(Home.IndexOf(Name & "C2") < Home.IndexOf(Name & "B3") And Home.IndexOf(Name & "B3") < Home.IndexOf(Name & "C1"))
         ' The class the board left counts one board less, so once that board is gone it may go.
@@ -104,13 +67,13 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub BoardSettingsAndModeratorsAreSavedAndShown()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("S")
         AddForum(B, Name, "1")
         Dim ID As String = ForumID(B, Name)
         For Each Topic As String In {"公告", "讨论"}
             B.GetPage("ValviNix_ForumSetting.aspx?ForumID=" & ID)
-            Assert.Contains("进行高级设置成功", Submit(B, "ValviNix_ForumSetting.aspx?ForumID=" & ID, "Forum_Setting6", "1", "ForumTopic", Topic, "TopicPic", Topic & ".gif", "TopicModeID", "1"))
+            Assert.Contains("进行高级设置成功", B.Submit("ValviNix_ForumSetting.aspx?ForumID=" & ID, "Forum_Setting6", "1", "ForumTopic", Topic, "TopicPic", Topic & ".gif", "TopicModeID", "1"))
         Next
         B.GetPage("ValviNix_ForumSetting.aspx?ForumID=" & ID)
         Assert.Contains("name=""ForumTopic"" value=""公告""", B.Page)
@@ -128,7 +91,7 @@ Public Class AdminPart2Tests
         Dim Master1 As String = Regex.Match(List, "<td>(\d+)</td><td>" & M1 & "</td>").Groups(1).Value
         Dim Master2 As String = Regex.Match(List, "<td>(\d+)</td><td>" & M2 & "</td>").Groups(1).Value
         B.GetPage("ValviNix_ForumSetting.aspx?ActionType=ModifyMaster&ForumID=" & ID & "&ID=" & Master1)
-        Assert.Contains("成功", Submit(B, "ValviNix_ForumSetting.aspx?ActionType=ModifyMaster&ForumID=" & ID & "&ID=" & Master1, "ReadMe", "主版主", "IsMainMaster", "1", "Submit", "更新"))
+        Assert.Contains("成功", B.Submit("ValviNix_ForumSetting.aspx?ActionType=ModifyMaster&ForumID=" & ID & "&ID=" & Master1, "ReadMe", "主版主", "IsMainMaster", "1", "Submit", "更新"))
         Assert.Contains("成功", B.GetPage("ValviNix_ForumSetting.aspx?ActionType=PassMaster&ForumID=" & ID & "&ID=" & Master1))
         Assert.Contains("成功", B.GetPage("ValviNix_ForumSetting.aspx?ActionType=DelForumMaster&ForumID=" & ID & "&ID=" & Master2))
         Assert.Contains("请指定正确的参数", B.GetPage("ValviNix_ForumSetting.aspx?ActionType=DelForumMaster&ForumID=" & ID & "&ID=x"))
@@ -141,7 +104,7 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub MembersAreListedSearchedModifiedFixedAndDeleted()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("u")
         FrontDoorTests.Register(New Browser, "secret12", Name & "a")
         FrontDoorTests.Register(New Browser, "secret12", Name & "b")
@@ -156,13 +119,13 @@ Public Class AdminPart2Tests
         Dim Page2 As MatchCollection = Regex.Matches(B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1&Page=2"), "name=""UserID"" value=""(\d+)""")
         Assert.True(Page2.Count > 0 AndAlso CInt(Page2(0).Groups(1).Value) < CInt(Regex.Matches(List, "name=""UserID"" value=""(\d+)""")(19).Groups(1).Value))
         B.GetPage("ValviNix_User.aspx")
-        Dim Found As String = Submit(B, "ValviNix_User.aspx", "UserName", Name, "Submit_Search", "搜索")
+        Dim Found As String = B.Submit("ValviNix_User.aspx", "UserName", Name, "Submit_Search", "搜索")
         Assert.Contains("<td>" & Name & "a</td>", Found)
         Assert.Contains("<td>" & Name & "b</td>", Found)
         Assert.DoesNotContain("<td>alice</td>", Found)
         Dim Modify As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name & "a"
         B.GetPage(Modify)
-        Assert.Contains("修改用户" & Name & "a资料成功", Submit(B, Modify, "UserIsLocked", "1", "UserTopicNum", "50", "UserSign", "签名" & Name, "Submit_Update", "修改资料"))
+        Assert.Contains("修改用户" & Name & "a资料成功", B.Submit(Modify, "UserIsLocked", "1", "UserTopicNum", "50", "UserSign", "签名" & Name, "Submit_Update", "修改资料"))
         Assert.Contains("<td>" & Name & "a</td>", B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=9"))
         Assert.Contains("已被管理员锁定", New Browser().Login(Name & "a", "secret12"))
         Assert.Contains("value=""50"" size=""5"" name=""MyValviNixUserModify$ctl00$UserTopicNum""", B.GetPage(Modify))
@@ -183,21 +146,21 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub GroupsAreListedAddedEditedAndDeletedAboveSeven()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("G")
         For Each Row As String In {"1", "2"}
             B.GetPage("ValviNix_UserGroup.aspx?ActionType=Add")
-            Assert.Contains("添加论坛用户组成功", Submit(B, "ValviNix_UserGroup.aspx?ActionType=Add", "UserGroupName", Name & Row, "Submit", "保存"))
+            Assert.Contains("添加论坛用户组成功", B.Submit("ValviNix_UserGroup.aspx?ActionType=Add", "UserGroupName", Name & Row, "Submit", "保存"))
         Next
         B.GetPage("ValviNix_UserGroup.aspx?ActionType=Add")
-        Assert.Contains("用户组名称不能为空", Submit(B, "ValviNix_UserGroup.aspx?ActionType=Add", "UserGroupName", " ", "Submit", "保存"))
+        Assert.Contains("用户组名称不能为空", B.Submit("ValviNix_UserGroup.aspx?ActionType=Add", "UserGroupName", " ", "Submit", "保存"))
         Dim List As String = B.GetPage("ValviNix_UserGroup.aspx")
         Assert.Matches("<td[^>]*>管理员</td><td[^>]*>\d+</td><td[^>]*><a href=""ValviNix_UserGroup.aspx\?ActionType=Edit&UserGroupID=1&[^""]*"">编辑</a></td>", List)
         Dim ID As String = Regex.Match(List, Name & "1</td><td[^>]*>0</td><td[^>]*><a href=""ValviNix_UserGroup.aspx\?ActionType=Edit&UserGroupID=(\d+)").Groups(1).Value
         Assert.Contains(Name & "2</td><td", List)
         Dim Edit As String = HttpUtility.HtmlDecode(Regex.Match(List, "ValviNix_UserGroup.aspx\?ActionType=Edit&UserGroupID=" & ID & "&[^""]*").Value)
         B.GetPage(Edit)
-        Assert.Contains("更新用户组", Submit(B, Edit, "UserGroupSetting10", "77", "Submit", "保存"))
+        Assert.Contains("更新用户组", B.Submit(Edit, "UserGroupSetting10", "77", "Submit", "保存"))
         Assert.Contains("value=""77"" size=""6"" name=""MyValviNixEditGroup$ctl00$UserGroupSetting10""", B.GetPage(Edit))
         Assert.Contains("默认用户组不允许删除", B.GetPage("ValviNix_UserGroup.aspx?ActionType=Del&UserGroupID=4"))
         Assert.Contains("删除<b>" & ID & "</b>用户组成功", B.GetPage("ValviNix_UserGroup.aspx?ActionType=Del&UserGroupID=" & ID))
@@ -208,24 +171,24 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub GradesAreEditedAddedAndGivenPermissions()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("R")
         For Each Row As String In {"1", "2"}
             B.GetPage("ValviNix_UserGrade.aspx?ActionType=Add")
-            Assert.Contains("添加用户等级<b>" & Name & Row & "</b>成功", Submit(B, "ValviNix_UserGrade.aspx?ActionType=Add", "UserGradeName", Name & Row, "LeastPost", "900" & Row, "UserGradePic", "level3.gif", "UserGroupID", "4", "Submit_Add", "添加"))
+            Assert.Contains("添加用户等级<b>" & Name & Row & "</b>成功", B.Submit("ValviNix_UserGrade.aspx?ActionType=Add", "UserGradeName", Name & Row, "LeastPost", "900" & Row, "UserGradePic", "level3.gif", "UserGroupID", "4", "Submit_Add", "添加"))
         Next
         B.GetPage("ValviNix_UserGrade.aspx?ActionType=Add")
-        Assert.Contains("用户等级最少发帖数必须为整数", Submit(B, "ValviNix_UserGrade.aspx?ActionType=Add", "UserGradeName", Name, "LeastPost", "many", "UserGradePic", "x.gif", "UserGroupID", "4", "Submit_Add", "添加"))
+        Assert.Contains("用户等级最少发帖数必须为整数", B.Submit("ValviNix_UserGrade.aspx?ActionType=Add", "UserGradeName", Name, "LeastPost", "many", "UserGradePic", "x.gif", "UserGroupID", "4", "Submit_Add", "添加"))
         B.GetPage("ValviNix_UserGrade.aspx")
         B.Page = B.Page.Replace("value=""" & Name & "1"" name=""UserGradeName""", "value=""" & Name & "3"" name=""UserGradeName""")
-        Assert.Contains("更新用户等级成功", Submit(B, "ValviNix_UserGrade.aspx"))
+        Assert.Contains("更新用户等级成功", B.Submit("ValviNix_UserGrade.aspx"))
         Dim Grades As String = B.GetPage("ValviNix_UserGrade.aspx")
         Assert.Contains("value=""" & Name & "3"" name=""UserGradeName""", Grades)
         Assert.Contains("value=""" & Name & "2"" name=""UserGradeName""", Grades)
         Assert.Contains("value=""论坛新手"" name=""UserGradeName""", Grades)
         Dim ID As String = Regex.Match(Grades, "value=""(\d+)"" name=""UserGradeID""><input size=20 value=""" & Name & "3""").Groups(1).Value
         B.GetPage("ValviNix_UserGrade.aspx?ActionType=Perss&UserGradeID=" & ID)
-        Assert.Contains("更新论坛用户等级<b>" & ID & "</b>成功", Submit(B, "ValviNix_UserGrade.aspx?ActionType=Perss&UserGradeID=" & ID, "UserGroupSetting11", "66", "UserGroupSetting1", "0", "Submit", "保存"))
+        Assert.Contains("更新论坛用户等级<b>" & ID & "</b>成功", B.Submit("ValviNix_UserGrade.aspx?ActionType=Perss&UserGradeID=" & ID, "UserGroupSetting11", "66", "UserGroupSetting1", "0", "Submit", "保存"))
         B.GetPage("ValviNix_UserGrade.aspx?ActionType=Perss&UserGradeID=" & ID)
         Assert.Contains("value=""66"" size=""6""", B.Page)
         Assert.Contains("name=""MyValviNixPerss$ctl00$UserGroupSetting1"" value=""0"" checked=""checked""", B.Page)
@@ -233,7 +196,7 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub MemberClassesAreAddedRenamedAndDeleted()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("K")
         For Each Row As String In {"1", "2"}
             B.GetPage("ValviNix_UserClass.aspx?Action=Add")
@@ -254,7 +217,7 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub PostTablesAreAddedAndOneMadeTheDefault()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("ValviNixPost")
         Dim Path As String = "ValviNix_PostData.aspx?Action=DefaultTable"
         B.GetPage(Path)
@@ -282,13 +245,13 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub RecountsSetTheBoardsAndTheMembersFigures()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         B.GetPage("ValviNix_Update.aspx?ActionType=Update&ForumID=2")
         Assert.Contains("更新ID号为<b>2</b>的论坛版面成功", B.Post("ValviNix_Update.aspx?ActionType=Update&ForumID=2", "Submit_UpdateForum", "更新版面数据"))
         Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
         Dim Modify As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name
         B.GetPage(Modify)
-        Submit(B, Modify, "UserTopicNum", "60", "UserMoney", "999", "Submit_Update", "修改资料")
+        B.Submit(Modify, "UserTopicNum", "60", "UserMoney", "999", "Submit_Update", "修改资料")
         Dim ID As Integer = CInt(Regex.Match(B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1"), "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value)
         Assert.Contains("开始用户ID必须小于结束用户ID", Recount(B, "Grade", ID, ID - 1))
         Recount(B, "Grade", ID - 1, ID)
@@ -302,7 +265,7 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub AdminsAreAddedEditedAndGivenMenuRights()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Member As String = FrontDoorTests.Register(New Browser, "secret12"), Name As String = NewName("A")
         B.GetPage("ValviNix_Admin.aspx?ActionType=Add")
         Assert.Contains("请输入完整的管理员信息", B.Post("ValviNix_Admin.aspx?ActionType=Add", "AdminName", Name, "AdminPassword", "", "FrontUser", Member, "Submit", "添加"))
@@ -312,7 +275,7 @@ Public Class AdminPart2Tests
         Assert.Contains("<td>admin</td>", List)
         Dim Edit As String = "ValviNix_Admin.aspx?ActionType=Edit&AdminID=" & Regex.Match(List, "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value
         B.GetPage(Edit)
-        Assert.Contains("更新管理员<b>" & Name & "x</b>的数据成功", Submit(B, Edit, "AdminName", Name & "x", "Submit", "更新"))
+        Assert.Contains("更新管理员<b>" & Name & "x</b>的数据成功", B.Submit(Edit, "AdminName", Name & "x", "Submit", "更新"))
         Dim Press As String = Edit.Replace("Edit", "Press")
         B.GetPage(Press)
         Assert.Contains("更新管理员<b>" & Name & "x</b>的权限成功", B.Post(Press, "AdminFlag", "1,24", "Submit", "保存权限"))
@@ -329,7 +292,7 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub LockedAddressesAreRefusedUntilUnlocked()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Try
             For Each Range As String() In {({"10.1.2.0", "10.1.2.255"}), ({"192.168.7.1", "192.168.7.9"})}
                 B.GetPage("ValviNix_LockIP.aspx")
@@ -356,7 +319,7 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub LinksAreAddedEditedDeletedAndShownOnTheHomePage()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("L")
         For Each Row As String In {"1", "2"}
             B.GetPage("ValviNix_Link.aspx")
@@ -365,7 +328,7 @@ Public Class AdminPart2Tests
         Dim List As String = B.GetPage("ValviNix_Link.aspx")
         Dim Edit As String = "ValviNix_Link.aspx?ActionType=Edit&LinkID=" & Regex.Match(List, "<td>(\d+)</td><td>" & Name & "1</td>").Groups(1).Value
         B.GetPage(Edit)
-        Assert.Contains("成功", Submit(B, Edit, "LinkName", Name & "3"))
+        Assert.Contains("成功", B.Submit(Edit, "LinkName", Name & "3"))
         Assert.Contains("成功", B.GetPage("ValviNix_Link.aspx?ActionType=Del&LinkID=" & Regex.Match(List, "<td>(\d+)</td><td>" & Name & "2</td>").Groups(1).Value))
         Dim Home As String = New Browser().GetPage("IxneTro.aspx")
         Assert.Contains("<a href=""http://" & Name & "1.example/"" Target=""_blank"" Title=""" & Name & "3---介绍"">" & Name & "3</a>", Home)
@@ -374,7 +337,7 @@ Public Class AdminPart2Tests
 
     <Fact>
     Public Sub BulkDeleteAndMoveRefuseMistakesAndTheHostPagesAreInTheMenuForAdminsOnly()
-        Dim B As Browser = Admin()
+        Dim B As Browser = AdminTests.Admin()
         Dim Menu As String = B.GetPage("ValviNix_Index.aspx?Frame=Menu")
         Dim Member As New Browser
         Member.Login("alice", "alice123")

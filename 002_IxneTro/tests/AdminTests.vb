@@ -11,36 +11,12 @@ Public Class AdminTests
         Return B.Post("ValviNix_Login.aspx", "UserName", "admin", "Password", Password, "VerifyCode", If(Code, Regex.Match(B.Page, "VerifyCodeShow"">(\d+)").Groups(1).Value))
     End Function
 
-    Private Shared Function Admin() As Browser
+    ''' <summary>A browser signed in on the front end and in the admin area as the seeded admin.</summary>
+    Public Shared Function Admin() As Browser
         Dim B As New Browser
         B.Login("admin", "admin123")
         SignIn(B)
         Return B
-    End Function
-
-    ''' <summary>
-    ''' Posts the current page's form as a browser would: every field as shown (text boxes, checked
-    ''' boxes, selected options), with Fields (ID, value, …) changed or added.
-    ''' </summary>
-    Private Shared Function Submit(ByVal B As Browser, ByVal Path As String, ByVal ParamArray Fields() As String) As String
-        Dim Form As New Dictionary(Of String, String)
-        For Each M As Match In Regex.Matches(B.Page, "<input[^>]*>")
-            If Regex.IsMatch(M.Value, "type=""text""|checked=") Then
-                Dim Value As String = Regex.Match(M.Value, "value=""([^""]*)""").Groups(1).Value
-                Form(Regex.Match(M.Value, "name=""([^""]*)""").Groups(1).Value) = If(Value = "" And M.Value.Contains("checkbox"), "on", HttpUtility.HtmlDecode(Value))
-            End If
-        Next
-        For Each M As Match In Regex.Matches(B.Page, "<select[^>]*name=""([^""]*)""[^>]*>(?:(?!</select>).)*?<option selected=""selected"" value=""([^""]*)""", RegexOptions.Singleline)
-            Form(M.Groups(1).Value) = M.Groups(2).Value
-        Next
-        For I As Integer = 0 To Fields.Length - 1 Step 2
-            Form(B.FieldName(Fields(I))) = Fields(I + 1)
-        Next
-        Dim All As New List(Of String)
-        For Each Field As KeyValuePair(Of String, String) In Form
-            All.Add(Field.Key) : All.Add(Field.Value)
-        Next
-        Return B.Post(Path, All.ToArray)
     End Function
 
     <Fact>
@@ -103,7 +79,7 @@ Public Class AdminTests
         Next
         Assert.Contains("value=""IxneTro"" name=""Default_Info0""", B.Page)
         Dim Text As String = "Copyright Test " & Guid.NewGuid.ToString("N")
-        Assert.Contains("论坛基本信息设置成功", Submit(B, "ValviNix_Setting.aspx", "Default_Copyright", Text))
+        Assert.Contains("论坛基本信息设置成功", B.Submit("ValviNix_Setting.aspx", "Default_Copyright", Text))
         Assert.Contains(Text, New Browser().GetPage("IxneTro.aspx"))
     End Sub
 
@@ -111,11 +87,11 @@ Public Class AdminTests
     Public Sub BadWordsPointsAndTextsSaveOrShow()
         Dim B As Browser = Admin()
         B.GetPage("ValviNix_BadWords.aspx")
-        Assert.Contains("论坛过滤字符设置成功", Submit(B, "ValviNix_BadWords.aspx", "TxtBadWords", "fuck|shit|darn"))
+        Assert.Contains("论坛过滤字符设置成功", B.Submit("ValviNix_BadWords.aspx", "TxtBadWords", "fuck|shit|darn"))
         Assert.Contains("value=""fuck|shit|darn""", B.GetPage("ValviNix_BadWords.aspx"))
         B.GetPage("ValviNix_Wealth.aspx?ForumID=2")
         Assert.Contains("<option selected=""selected"" value=""2"">", B.Page)
-        Assert.Contains("论坛用户积分设置成功", Submit(B, "ValviNix_Wealth.aspx?ForumID=2", "Default_UserSetting2", "7"))
+        Assert.Contains("论坛用户积分设置成功", B.Submit("ValviNix_Wealth.aspx?ForumID=2", "Default_UserSetting2", "7"))
         Assert.Contains("value=""7"" name=""Default_UserSetting2""", B.GetPage("ValviNix_Wealth.aspx?ForumID=2"))
         Assert.Contains("value=""2"" name=""Default_UserSetting2""", B.GetPage("ValviNix_Wealth.aspx"))
         Assert.Contains("论坛用户积分设置成功", B.Post("ValviNix_Wealth.aspx", "Default_UserSetting2", "8"))
@@ -140,7 +116,7 @@ Public Class AdminTests
         Assert.DoesNotContain("ValviNix_Setting.aspx", List)
         Dim ID As String = Regex.Match(List, "<td>(\d+)</td><td>" & Name & "A<").Groups(1).Value
         B.GetPage("ValviNix_Menu.aspx?ActionType=MenuModify&MenuID=" & ID)
-        Assert.Contains("修改论坛菜单<b>" & Name & "C</b>成功", Submit(B, "ValviNix_Menu.aspx?ActionType=MenuModify&MenuID=" & ID, "MenuName", Name & "C", "IsShow", "0", "Submit", "提交"))
+        Assert.Contains("修改论坛菜单<b>" & Name & "C</b>成功", B.Submit("ValviNix_Menu.aspx?ActionType=MenuModify&MenuID=" & ID, "MenuName", Name & "C", "IsShow", "0", "Submit", "提交"))
         Assert.Contains("删除论坛菜单<b>" & ID & "</b>成功", B.GetPage("ValviNix_Menu.aspx?ActionType=Del&MenuID=" & ID))
         List = B.GetPage("ValviNix_Menu.aspx?ClassOrders=3")
         Assert.DoesNotContain(Name & "C", List)
@@ -159,7 +135,7 @@ Public Class AdminTests
         Assert.Contains("快捷方式图片宽度必须为小于255的数字", B.Post("ValviNix_Quick.aspx?ActionType=Add", "QuickName", Name, "QuickUrl", "x", "QuickPic", "q.gif", "PicWidth", "wide", "PicHeight", "20", "Submit", "提交"))
         Dim ID As String = Regex.Match(B.GetPage("ValviNix_Quick.aspx"), Name & "B</td>.*?QuickID=(\d+)").Groups(1).Value
         B.GetPage("ValviNix_Quick.aspx?ActionType=Modify&QuickID=" & ID)
-        Assert.Contains("修改论坛快捷方式", Submit(B, "ValviNix_Quick.aspx?ActionType=Modify&QuickID=" & ID, "QuickUrl", "ValviNix_Event.aspx?" & Name & "C", "Submit", "提交"))
+        Assert.Contains("修改论坛快捷方式", B.Submit("ValviNix_Quick.aspx?ActionType=Modify&QuickID=" & ID, "QuickUrl", "ValviNix_Event.aspx?" & Name & "C", "Submit", "提交"))
         Assert.Contains("<a href=""ValviNix_Event.aspx?" & Name & "C"" target=""Main"">", B.GetPage("ValviNix_Index.aspx?Frame=Menu"))
         Assert.Contains("删除论坛快捷方式", B.GetPage("ValviNix_Quick.aspx?ActionType=Del&QuickID=" & ID))
         Assert.Contains("失败", B.GetPage("ValviNix_Quick.aspx?ActionType=Del&QuickID=" & ID))
@@ -174,7 +150,7 @@ Public Class AdminTests
         Dim Saves As Integer = 0
         Do
             B.GetPage("ValviNix_BadWords.aspx")
-            Submit(B, "ValviNix_BadWords.aspx")
+            B.Submit("ValviNix_BadWords.aspx")
             Saves += 1
         Loop Until Saves >= 2 AndAlso CInt(Regex.Match(B.GetPage("ValviNix_Event.aspx?LogType=1"), "日志数<b>(\d+)").Groups(1).Value) > 20
         Assert.Matches("name=""LogID"" value=""\d+""", B.GetPage("ValviNix_Event.aspx?LogType=1&Page=2"))

@@ -69,6 +69,37 @@ Public Class Browser
         Return Page
     End Function
 
+    ''' <summary>
+    ''' Posts the current Page's form as a browser would: its text fields, checked boxes, selected
+    ''' options and text areas as shown (Post adds the hidden ones), with Changes (ID, value, …)
+    ''' changed or added.
+    ''' </summary>
+    Public Function Submit(ByVal Path As String, ByVal ParamArray Changes() As String) As String
+        Dim F As New List(Of String)
+        For Each M As Match In Regex.Matches(Page, "<input([^>]*)>", RegexOptions.IgnoreCase)
+            Dim Name As String = Regex.Match(M.Value, "name=""([^""]*)""").Groups(1).Value
+            Dim Type As String = Regex.Match(M.Value, "type=""?(\w+)").Groups(1).Value.ToLower()
+            If Name = "" OrElse {"hidden", "submit", "button", "image"}.Contains(Type) Then Continue For
+            If (Type = "radio" OrElse Type = "checkbox") AndAlso Not M.Value.Contains("checked") Then Continue For
+            Dim Value As String = Regex.Match(M.Value, "value=""([^""]*)""").Groups(1).Value
+            F.AddRange({Name, If(Value = "" And Type = "checkbox", "on", HttpUtility.HtmlDecode(Value))})
+        Next
+        For Each M As Match In Regex.Matches(Page, "<select[^>]*name=""([^""]*)""[^>]*>(.*?)</select>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
+            Dim Opt As Match = Regex.Match(M.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)
+            If Not Opt.Success Then Opt = Regex.Match(M.Groups(2).Value, "<option[^>]*value=""()([^""]*)""", RegexOptions.IgnoreCase)
+            If Opt.Success Then F.AddRange({M.Groups(1).Value, HttpUtility.HtmlDecode(Opt.Groups(1).Value & Opt.Groups(2).Value)})
+        Next
+        For Each M As Match In Regex.Matches(Page, "<textarea[^>]*name=""([^""]*)""[^>]*>(.*?)</textarea>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
+            F.AddRange({M.Groups(1).Value, HttpUtility.HtmlDecode(M.Groups(2).Value).TrimStart(ControlChars.Cr, ControlChars.Lf)})
+        Next
+        For I As Integer = 0 To Changes.Length - 1 Step 2
+            Dim Name As String = FieldName(Changes(I))
+            Dim At As Integer = F.IndexOf(Name)
+            If At >= 0 AndAlso At Mod 2 = 0 Then F(At + 1) = Changes(I + 1) Else F.AddRange({Name, Changes(I + 1)})
+        Next
+        Return Post(Path, F.ToArray())
+    End Function
+
     ''' <summary>Logs in on the front end through the login page.</summary>
     Public Function Login(ByVal UserName As String, ByVal Password As String) As String
         GetPage("ValviNixLogin.aspx")

@@ -13,34 +13,6 @@ Public Class MemberTests
         Return B
     End Function
 
-    ''' <summary>
-    ''' What a browser posts from the current page's form: its text fields, checked boxes, selected
-    ''' options and text areas (Browser.Post adds the hidden ones), with the given fields changed.
-    ''' </summary>
-    Private Shared Function FormFields(ByVal B As Browser, ByVal ParamArray Changes() As String) As String()
-        Dim F As New List(Of String)
-        For Each M As Match In Regex.Matches(B.Page, "<input([^>]*)>", RegexOptions.IgnoreCase)
-            Dim Name As String = Regex.Match(M.Value, "name=""([^""]*)""").Groups(1).Value
-            Dim Type As String = Regex.Match(M.Value, "type=""(\w+)""").Groups(1).Value.ToLower()
-            If Name = "" OrElse {"hidden", "submit", "button", "image"}.Contains(Type) Then Continue For
-            If (Type = "radio" OrElse Type = "checkbox") AndAlso Not M.Value.Contains("checked") Then Continue For
-            F.AddRange({Name, Web.HttpUtility.HtmlDecode(Regex.Match(M.Value, "value=""([^""]*)""").Groups(1).Value)})
-        Next
-        For Each M As Match In Regex.Matches(B.Page, "<select[^>]*name=""([^""]*)""[^>]*>(.*?)</select>", RegexOptions.Singleline)
-            Dim Opt As Match = Regex.Match(M.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)
-            If Not Opt.Success Then Opt = Regex.Match(M.Groups(2).Value, "<option[^>]*value=""()([^""]*)""")
-            F.AddRange({M.Groups(1).Value, Web.HttpUtility.HtmlDecode(Opt.Groups(1).Value & Opt.Groups(2).Value)})
-        Next
-        For Each M As Match In Regex.Matches(B.Page, "<textarea[^>]*name=""([^""]*)""[^>]*>(.*?)</textarea>", RegexOptions.Singleline)
-            F.AddRange({M.Groups(1).Value, Web.HttpUtility.HtmlDecode(M.Groups(2).Value).TrimStart(ControlChars.Cr, ControlChars.Lf)})
-        Next
-        For I As Integer = 0 To Changes.Length - 1 Step 2
-            Dim At As Integer = F.IndexOf(B.FieldName(Changes(I)))
-            If At >= 0 AndAlso At Mod 2 = 0 Then F(At + 1) = Changes(I + 1) Else F.AddRange({Changes(I), Changes(I + 1)})
-        Next
-        Return F.ToArray()
-    End Function
-
     Private Shared Function SendSms(ByVal B As Browser, ByVal Incept As String, ByVal Title As String, ByVal Content As String, Optional ByVal Button As String = "Submit_Send") As String
         B.GetPage("ValviNixSms.aspx")
         Return B.Post("ValviNixSms.aspx", "Incept", Incept, "Title", Title, "Content", Content, Button, "x")
@@ -62,11 +34,11 @@ Public Class MemberTests
         Dim B As New Browser
         Dim Name As String = FrontDoorTests.Register(B, "secret12")
         B.GetPage("ValviNixUserModify.aspx")
-        Assert.Contains("你提供的旧密码和现在的密码不相符", B.Post("ValviNixUserModify.aspx", FormFields(B, "UserOldPassword", "wrong-one", "UserEmail", "x@example.com", "Submit_Update", "修改资料")))
+        Assert.Contains("你提供的旧密码和现在的密码不相符", B.Submit("ValviNixUserModify.aspx", "UserOldPassword", "wrong-one", "UserEmail", "x@example.com", "Submit_Update", "修改资料"))
         B.GetPage("ValviNixUserModify.aspx")
-        Assert.Contains("你必须提供旧密码才可以进行资料修改。", B.Post("ValviNixUserModify.aspx", FormFields(B, "UserEmail", "x@example.com", "Submit_Update", "修改资料")))
+        Assert.Contains("你必须提供旧密码才可以进行资料修改。", B.Submit("ValviNixUserModify.aspx", "UserEmail", "x@example.com", "Submit_Update", "修改资料"))
         B.GetPage("ValviNixUserModify.aspx")
-        Assert.Contains("修改用户资料成功。", B.Post("ValviNixUserModify.aspx", FormFields(B, "UserOldPassword", "secret12", "UserEmail", Name & "@changed.example", "UserSign", "my new sign", "UserInfo0", "Real Name", "Submit_Update", "修改资料")))
+        Assert.Contains("修改用户资料成功。", B.Submit("ValviNixUserModify.aspx", "UserOldPassword", "secret12", "UserEmail", Name & "@changed.example", "UserSign", "my new sign", "UserInfo0", "Real Name", "Submit_Update", "修改资料"))
         Dim Profile As String = New Browser().GetPage("ValviNixShowUser.aspx?UserName=" & Name)
         Assert.Contains("mailto:" & Name & "@changed.example", Profile)
         Assert.Contains("Real Name", Profile)
@@ -74,7 +46,7 @@ Public Class MemberTests
         Dim Form As String = B.GetPage("ValviNixUserModify.aspx")
         Assert.Contains("my new sign", Form)
         Dim Answer As String = Regex.Match(Form, "name=""[^""]*UserHAnswer""[^>]*value=""([^""]*)""").Groups(1).Value
-        B.Post("ValviNixUserModify.aspx", FormFields(B, "UserOldPassword", "secret12", "Submit_Update", "修改资料"))
+        B.Submit("ValviNixUserModify.aspx", "UserOldPassword", "secret12", "Submit_Update", "修改资料")
         Assert.Contains("value=""" & Answer & """", B.GetPage("ValviNixUserModify.aspx"))
         Assert.Contains("此页面要求登陆后才能操作。", New Browser().GetPage("ValviNixUserModify.aspx"))
     End Sub
@@ -170,7 +142,7 @@ Public Class MemberTests
         Dim B As Browser = LoggedIn("alice", "alice123")
         Dim Word As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 9), Body As String = "c" & Guid.NewGuid().ToString("N").Substring(0, 9)
         B.GetPage("ValviNixNewPost.aspx?ForumID=2")
-        B.Post("ValviNixNewPost.aspx?ForumID=2", FormFields(B, "Title", "Topic " & Word, "MyValviNixEditor", "text " & Body, "Submit_Post", "x"))
+        B.Submit("ValviNixNewPost.aspx?ForumID=2", "Title", "Topic " & Word, "MyValviNixEditor", "text " & Body, "Submit_Post", "x")
         Dim Link As String = "<a href=""ValviNixShowPost.aspx\?ForumID=2&TopicID=\d+"">Topic " & Word & "</a>"
         Assert.Matches(Link, Search(B, "keyword", Word, "sType", "2", "pSearch", "1"))
         Assert.Matches(Link, Search(B, "keyword", Body, "sType", "2", "pSearch", "2"))
