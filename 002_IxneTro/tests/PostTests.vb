@@ -159,6 +159,17 @@ Public Class PostTests
     End Sub
 
     <Fact>
+    Public Sub AttachedFileOpensFromTheThreadButAMissingOrUnknownFileIDGivesTheMessage()
+        Dim B As Browser = Member()
+        Dim Tag As String = Regex.Match(Upload(B, "notes.txt", Encoding.UTF8.GetBytes("attached words")), "\[upload=txt\][^\[]+\[/upload\]").Value
+        Dim Topic As String = NewTopic(B, "Attachment topic", Tag)
+        Dim Link As String = Regex.Match(B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic), "href=""(ValviNixViewFile\.aspx\?FileID=[^""]+)""").Groups(1).Value
+        Assert.Equal("attached words", B.GetPage(Link))
+        Assert.Contains("请指定正确的参数。", B.GetPage("ValviNixViewFile.aspx"))
+        Assert.Contains("请指定正确的参数。", B.GetPage("ValviNixViewFile.aspx?FileID=999999"))
+    End Sub
+
+    <Fact>
     Public Sub ModeratorLocksPinsMovesAwardsAndDeletesButAMemberIsRefused()
         Dim Author As Browser = Member()
         Dim Topic As String = NewTopic(Author, "Moderate me " & Guid.NewGuid().ToString("N").Substring(0, 8), "words")

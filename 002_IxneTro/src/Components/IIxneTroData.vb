@@ -173,6 +173,10 @@ Public Interface IIxneTroData
     ''' saved only when FileType is 1.
     ''' </summary>
     Function ValviNixSaveUpLoad(ByVal ValviNixUpFile As ValviNixUpFile) As Integer
+    ''' <summary>
+    ''' The upload row FileID with its FileName, or Nothing when there is no such row.
+    ''' </summary>
+    Function ValviNixGetUpFile(ByVal FileID As Integer) As ValviNixUpFile
 
     ''' <summary>
     ''' Returns String, unlike UserPermission, which takes the same arguments.
