@@ -8,8 +8,8 @@ using Xunit;
 namespace ElsaFen.Tests
 {
 	/// <summary>
-	/// The example page driven as a browser would: get it, choose a file, press the control's button
-	/// (a multipart post back with the page's hidden fields, __VIEWSTATE …).
+	/// The control's page (Upload.aspx, in the example page's frame) driven as a browser would: get it,
+	/// choose a file, press the control's button (a multipart post back with the page's hidden fields, __VIEWSTATE …).
 	/// </summary>
 	public class UploadTests
 	{
@@ -36,7 +36,7 @@ namespace ElsaFen.Tests
 		/// <summary>Uploads a file through a freshly got example page; returns the page that answers.</summary>
 		static string Upload(string fileName, byte[] content)
 		{
-			string page = Send(""), boundary = "----ElsaFen" + Guid.NewGuid().ToString("N");
+			string page = Send("Upload.aspx"), boundary = "----ElsaFen" + Guid.NewGuid().ToString("N");
 			var body = new MemoryStream();
 			Action<string> write = s => { byte[] b = Encoding.UTF8.GetBytes(s); body.Write(b, 0, b.Length); };
 			foreach (Match m in Regex.Matches(page, "<input type=\"hidden\" name=\"([^\"]*)\"[^>]*value=\"([^\"]*)\""))
@@ -46,7 +46,7 @@ namespace ElsaFen.Tests
 			body.Write(content, 0, content.Length);
 			Match button = Regex.Match(page, "type=\"submit\" name=\"([^\"]*)\" value=\"([^\"]*)\"");
 			write($"\r\n--{boundary}\r\nContent-Disposition: form-data; name=\"{button.Groups[1].Value}\"\r\n\r\n{button.Groups[2].Value}\r\n--{boundary}--\r\n");
-			return Send("Default.aspx", "multipart/form-data; boundary=" + boundary, body.ToArray());
+			return Send("Upload.aspx", "multipart/form-data; boundary=" + boundary, body.ToArray());
 		}
 
 		[Fact]
