@@ -55,6 +55,8 @@ Public Class ValviNixSmsList
             Messages.Add(Message)
             MyValviNixMessage.Visible = True
             MyValviNixMessage.DataSource = Messages
+            MyValviNixSmsList.Visible = False
+            MyValviNixSplitPage.Visible = False
         Else
 
             Dim PageID As Integer

@@ -45,6 +45,21 @@ Public Class FrontDoorTests
     End Sub
 
     <Fact>
+    Public Sub ClosedRegistrationShowsItsMessage()
+        Dim Admin As Browser = AdminTests.Admin()
+        Admin.GetPage("ValviNix_Setting.aspx")
+        Admin.Submit("ValviNix_Setting.aspx", "Default_Setting5", "0")
+        Try
+            Dim Page As String = New Browser().GetPage("ValviNixUserReg.aspx")
+            Assert.Contains("本论坛不允许新用户注册", Page)
+            Assert.DoesNotContain("注册即表示您同意", Page)
+        Finally
+            Admin.GetPage("ValviNix_Setting.aspx")
+            Admin.Submit("ValviNix_Setting.aspx", "Default_Setting5", "1")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SignUpRefusesEmptyShortAndTakenNames()
         Dim B As New Browser
         Register(B, "secret12", "")

@@ -52,6 +52,23 @@ Public Class MemberTests
     End Sub
 
     <Fact>
+    Public Sub ProfileSaveAfterAPasswordChangeKeepsTheNewPassword()
+        Dim B As New Browser
+        Dim Name As String = FrontDoorTests.Register(B, "secret12")
+        B.GetPage("ValviNixUserModify.aspx")
+        Assert.Contains("修改用户资料成功。", B.Submit("ValviNixUserModify.aspx", "UserOldPassword", "secret12", "UserPassword", "newpass34", "Submit_Update", "修改资料"))
+        B.GetPage("ValviNixUserModify.aspx")
+        Assert.Contains("修改用户资料成功。", B.Submit("ValviNixUserModify.aspx", "UserOldPassword", "newpass34", "Submit_Update", "修改资料"))
+        Assert.Contains("登陆成功", New Browser().Login(Name, "newpass34"))
+    End Sub
+
+    <Fact>
+    Public Sub ProfileOfAMemberWithNoPostsShowsNoDeletedShare()
+        Dim Page As String = New Browser().GetPage("ValviNixShowUser.aspx?UserName=" & FrontDoorTests.Register(New Browser, "secret12"))
+        Assert.Matches("被删帖</td><td>0（0[.,]00\s?%）", Page)
+    End Sub
+
+    <Fact>
     Public Sub FriendsExchangeMessagesAndStrangersAreRefused()
         Dim Alice As Browser = LoggedIn("alice", "alice123")
         Dim Title As String = "hi " & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -88,6 +105,23 @@ Public Class MemberTests
         Assert.Contains(Title, Bob.GetPage("ValviNixSmsList.aspx?Action=Recycle"))
         Assert.Contains("删除的消息将不可恢复", Bob.Post("ValviNixSmsList.aspx?Action=Recycle", "Submit_DelAll", "清空垃圾箱"))
         Assert.DoesNotContain(Title, Bob.GetPage("ValviNixSmsList.aspx?Action=Recycle"))
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyMessageBoxIsOnePage()
+        Dim B As New Browser
+        FrontDoorTests.Register(B, "secret12")
+        Dim Page As String = B.GetPage("ValviNixSmsList.aspx?Action=Recycle")
+        Assert.Contains("页次：<b>1</b>/<b>1</b>页", Page)
+        Assert.DoesNotContain("&Page=", Page)
+    End Sub
+
+    <Fact>
+    Public Sub GuestGetsOnlyTheNoticeForMessageBoxes()
+        Dim Page As String = New Browser().GetPage("ValviNixSmsList.aspx?Action=InBox")
+        Assert.Contains("你无权查看此页", Page)
+        Assert.DoesNotContain("Submit_Del", Page)
+        Assert.DoesNotContain("页次：", Page)
     End Sub
 
     <Fact>

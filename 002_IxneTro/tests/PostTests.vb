@@ -116,11 +116,11 @@ Public Class PostTests
         Dim B As Browser = Member()
         Dim Path As String = "ValviNixReply.aspx?ForumID=2&TopicID=" & Topic
         B.GetPage(Path)
-        B.Post(Path, "MyValviNixEditor", "a plain reply", "Expression", "1.gif", "Submit_Post", "发 表")
+        B.Post(Path, "MyValviNixEditor", "a plain reply: 1 < 2 & 3", "Expression", "1.gif", "Submit_Post", "发 表")
         Dim ReplyID As String = Regex.Matches(B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic), "ReplyID=(\d+)&Action=Quote")(1).Groups(1).Value
         Path = "ValviNixReply.aspx?ForumID=2&TopicID=" & Topic & "&ReplyID=" & ReplyID & "&Action=Quote"
         Dim Quoted As String = Web.HttpUtility.HtmlDecode(Regex.Match(B.GetPage(Path), "name=""MyValviNixEditor""[^>]*>([^<]*)</textarea>").Groups(1).Value)
-        Assert.Contains("a plain reply", Quoted)
+        Assert.Contains("a plain reply: 1 < 2 & 3", Quoted)
         B.Post(Path, "MyValviNixEditor", Quoted & vbLf & "and my answer", "Expression", "1.gif", "Submit_Post", "发 表")
         Dim Page As String = B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic)
         Assert.Matches("a plain reply[\s\S]*以下是引用[\s\S]*a plain reply[\s\S]*and my answer", Page)
@@ -182,5 +182,21 @@ Public Class PostTests
         Assert.DoesNotContain("TopicID=" & Other & """>", Admin.GetPage("ValviNixTopicList.aspx?ForumID=2"))
         Moderate(Admin, "DelTopic", Topic)
         Assert.Contains("该帖子可能已经被锁定或者已经被管理员删除。", Admin.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic))
+    End Sub
+
+    <Fact>
+    Public Sub ModeratorRepairCountsTheReplies()
+        Dim B As Browser = Member()
+        Dim Title As String = "Repair me " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim Topic As String = NewTopic(B, Title, "words")
+        Dim Path As String = "ValviNixReply.aspx?ForumID=2&TopicID=" & Topic
+        For Each Text As String In {"one reply", "two replies"}
+            B.GetPage(Path)
+            B.Post(Path, "MyValviNixEditor", Text, "Expression", "1.gif", "Submit_Post", "发 表")
+        Next
+        Dim Admin As New Browser
+        Admin.Login("admin", "admin123")
+        Assert.Contains("操作成功", Moderate(Admin, "Repair", Topic))
+        Assert.Matches("TopicID=" & Topic & """>" & Title & "(?:(?!</tr>)[\s\S])*<td>2/", Admin.GetPage("ValviNixTopicList.aspx?ForumID=2"))
     End Sub
 End Class

@@ -39,7 +39,7 @@ Namespace ValviNixEditors
         End Sub
 
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
-            writer.Write("<textarea name=""" & ID & """ id=""" & ID & """ rows=""14"" cols=""90"">" & HttpUtility.HtmlEncode(Text) & "</textarea>")
+            writer.Write("<textarea name=""" & ID & """ id=""" & ID & """ rows=""14"" cols=""90"">" & Text & "</textarea>")
         End Sub
 
     End Class

@@ -108,7 +108,7 @@ Namespace Controls
             MyValviNixText = CType(Ctl.FindControl("UserPostNum"), Literal)
             MyValviNixText.Text = MyValviNixUser.UserTopicNum
             MyValviNixText = CType(Ctl.FindControl("UserDelCount"), Literal)
-            MyValviNixText.Text = FormatPercent(MyValviNixUser.UserDelTopic / MyValviNixUser.UserTopicNum)
+            MyValviNixText.Text = FormatPercent(If(MyValviNixUser.UserTopicNum = 0, 0, MyValviNixUser.UserDelTopic / MyValviNixUser.UserTopicNum))
             MyValviNixText = CType(Ctl.FindControl("UserMoney"), Literal)
             MyValviNixText.Text = MyValviNixUser.UserMoney
             MyValviNixText = CType(Ctl.FindControl("UserLoginNum"), Literal)

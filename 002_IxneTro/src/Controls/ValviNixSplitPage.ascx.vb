@@ -64,16 +64,16 @@ Public Class ValviNixSplitPage
         ' A page size of zero falls back to 20, so the divisions below never divide by zero.
         If _EveryPage = 0 Then _EveryPage = 20
 
-        ' The page count rounds up: 45 records at 20 per page give 3 pages, while 40 give 2.
-        If _TotalRec Mod _EveryPage = 0 Then
+        ' The page count rounds up: 45 records at 20 per page give 3 pages, while 40 give 2, and
+        ' no records give 1.
+        If _TotalRec Mod _EveryPage = 0 AndAlso _TotalRec > 0 Then
             pageCount = _TotalRec \ _EveryPage
         Else
             pageCount = _TotalRec \ _EveryPage + 1
         End If
 
 
-        ' The order of these two checks matters. With no records the page count is 0, so the
-        ' second check lifts the page back to 1 and the bar reads page 1 of 0.
+        ' The current page is kept between 1 and the page count.
         If _CurrentPage > pageCount Then _CurrentPage = pageCount
         If _CurrentPage < 1 Then _CurrentPage = 1
 

@@ -494,6 +494,7 @@ Namespace Controls
                         _ForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "修改用户" & MyValviNixUser.UserName & "资料成功。", 0, MyValviNixUser.UserName, HttpContext.Current.Request.CurrentExecutionFilePath)
                         HttpContext.Current.Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=修改用户" & MyValviNixUser.UserName & "资料成功！")
                     Else
+                        _ForumConfig.IIxneTroData.ValviNixGetUser(0, MyValviNixUser.UserName, MyValviNixUser.UserPassword, 1, 0, 0, True)
                         MyValviNixMessage = New Components.ValviNixMessage
                         MyValviNixMessage.Message = "修改用户资料成功。"
                         MyValviNixMessages.Add(MyValviNixMessage)

@@ -101,12 +101,13 @@ Namespace Data
                         Dim LastPostDate As DateTime
                         ' An aggregate query without Group By always returns one row, so Bl is
                         ' True whenever the query runs. Max is Null when no post has this RootID,
-                        ' which is why the last post time falls back to the current time.
+                        ' which is why the last post time falls back to the current time. The count
+                        ' takes in the opening post, so the replies are one fewer.
                         SqlString = "Select Count(*),Max(PublicTime) From [" & PostExpression & "] Where RootID=" & ValviNixPosting.TopicID
                         Comm = New OleDbCommand(SqlString, ValviNixCheck.ForumConfig.Conn)
                         Read = Comm.ExecuteReader()
                         If Read.Read() Then
-                            ReplyCount = Read.GetInt32(0)
+                            ReplyCount = Read.GetInt32(0) - 1
                             If Not Read.IsDBNull(1) Then
                                 LastPostDate = Read.GetDateTime(1)
                             Else
