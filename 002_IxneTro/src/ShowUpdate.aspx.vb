@@ -67,8 +67,26 @@ Public Class ValviNix_ShowUpdate
 		thisForumConfig = Nothing
 	End Sub
 	Private Sub UpdateUBB(ByVal ValviNixForumConfig As IxneTro.ValviNixCheck.ForumConfig)
+		Dim strMsg As String = "下面开始更新帖子UBB，预计本次共有" & CInt(Request.QueryString("EndID")) - CInt(Request.QueryString("BeginID")) & "个帖子需要更新"
+		Response.Write(ValviNixFlush(strMsg) & vbNewLine)
+		Dim UpdateInt As Integer = ValviNixForumConfig.IIxneTroData.ValviNix_UpdateUBB(CInt(Request.QueryString("BeginID")), CInt(Request.QueryString("EndID")))
+		If UpdateInt > 0 Then
+			ValviNixForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "更新帖子ID在<b>" & CInt(Request.QueryString("BeginID")) & "-" & CInt(Request.QueryString("EndID")) & "</b>之间的UBB数据", 1, ValviNixForumConfig.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
+			Server.Transfer("ValviNix_Update.aspx?ReAction=UpdateUBB&EndID=" & Request.QueryString("EndID"))
+		Else
+			HttpContext.Current.Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=" & "已经到了记录的最尾端，请停止更新。")
+		End If
 	End Sub
 	Private Sub UpdatePost(ByVal ValviNixForumConfig As IxneTro.ValviNixCheck.ForumConfig)
+		Dim strMsg As String = "下面开始修复帖子，预计本次共有" & CInt(Request.QueryString("EndID")) - CInt(Request.QueryString("BeginID")) & "个主题需要修复"
+		Response.Write(ValviNixFlush(strMsg) & vbNewLine)
+		Dim UpdateInt As Integer = ValviNixForumConfig.IIxneTroData.ValviNix_UpdatePost(CInt(Request.QueryString("BeginID")), CInt(Request.QueryString("EndID")))
+		If UpdateInt > 0 Then
+			ValviNixForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "修复主题ID在<b>" & CInt(Request.QueryString("BeginID")) & "-" & CInt(Request.QueryString("EndID")) & "</b>之间的帖子数据", 1, ValviNixForumConfig.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
+			Server.Transfer("ValviNix_Update.aspx?ReAction=UpdatePost&EndID=" & Request.QueryString("EndID"))
+		Else
+			HttpContext.Current.Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=" & "已经到了记录的最尾端，请停止更新。")
+		End If
 	End Sub
 	''' <summary>
 	''' Updates one batch of user IDs, BeginID to EndID, taken from the query string. A

@@ -76,9 +76,11 @@ Public Class ValviNix_Update
 				Dim UserReAction As String = Request.QueryString("ReAction")
 				If UserReAction = "UpdatePost" Then
 					MyValviNixUpdatePost.Visible = True
+					MyValviNixUpdatePost.DBeginID = CInt(Request.QueryString("EndID")) + 1
 					MyValviNixUpdatePost.ForumConfig = thisForumConfig
 				ElseIf UserReAction = "UpdateUBB" Then
 					MyValviNixUpdateUBB.Visible = True
+					MyValviNixUpdateUBB.DBeginID = CInt(Request.QueryString("EndID")) + 1
 					MyValviNixUpdateUBB.ForumConfig = thisForumConfig
 				Else
 					MyValviNixUpdate.Visible = True

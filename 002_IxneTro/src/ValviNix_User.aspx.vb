@@ -125,6 +125,9 @@ Public Class ValviNix_User
             TableAdvSearch.Visible = True
             MyValviNixUserGroups.DataSource = ValviNixForumConfig.IIxneTroData.ValviNixUserGroups()
             MyValviNixUserGrades.DataSource = ValviNixForumConfig.IIxneTroData.ValviNixUserGrades()
+        ElseIf Request.Form(Submit_Search.UniqueID) = "" Then
+            MyValviNixUserList.Visible = True
+            MyValviNixUserList.ForumConfig = ValviNixForumConfig
         Else
             Dim CurPage As Integer
             Dim ValviNixUserSearch As New IxneTro.Components.ValviNixUserSearch

@@ -42,7 +42,12 @@ Public Class ValviNix_UserGrade
                     MyValviNixAddGrade.Visible = True
                     MyValviNixAddGrade.ForumConfig = ValviNixForum
                 Case "Del"
-
+                    If ValviNixForum.IIxneTroData.ValviNix_DelUserGrade(Request.QueryString("UserGradeID")) = 0 Then
+                        ValviNixForum.IIxneTroData.ValviNixInsertIntoLog(0, 0, "删除用户等级", 1, ValviNixForum.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
+                        Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=删除用户等级成功！")
+                    Else
+                        Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=删除用户等级失败！")
+                    End If
                 Case "Perss"
                     MyValviNixPerss.Visible = True
                     MyValviNixPerss.ForumConfig = ValviNixForum

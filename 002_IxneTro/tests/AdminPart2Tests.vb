@@ -195,6 +195,98 @@ Public Class AdminPart2Tests
     End Sub
 
     <Fact>
+    Public Sub AGradeIsDeletedFromItsLink()
+        Dim B As Browser = AdminTests.Admin()
+        Dim Name As String = NewName("D")
+        B.GetPage("ValviNix_UserGrade.aspx?ActionType=Add")
+        B.Submit("ValviNix_UserGrade.aspx?ActionType=Add", "UserGradeName", Name, "LeastPost", "88888", "UserGradePic", "level3.gif", "UserGroupID", "4", "Submit_Add", "添加")
+        Dim Del As String = Regex.Match(B.GetPage("ValviNix_UserGrade.aspx"), "value=""(\d+)"" name=""UserGradeID""><input size=20 value=""" & Name & """").Groups(1).Value
+        Assert.Contains("<a href=""ValviNix_UserGrade.aspx?ActionType=Del&UserGradeID=" & Del & """>删除</a>", B.Page)
+        Assert.Contains("删除用户等级成功", B.GetPage("ValviNix_UserGrade.aspx?ActionType=Del&UserGradeID=" & Del))
+        Assert.DoesNotContain(Name, B.GetPage("ValviNix_UserGrade.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub AnActionReachesTheMembersChosenFromTheAdvancedSearch()
+        Dim B As Browser = AdminTests.Admin()
+        Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
+        B.GetPage("ValviNix_User.aspx")
+        Dim ID As String = Regex.Match(B.Submit("ValviNix_User.aspx", "UserName", Name, "Submit_Search", "搜索"), "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value
+        Assert.Contains("操作成功", B.Submit("ValviNix_User.aspx", "UserID", ID, "UserAction", "2", "ValviNixUserGroup", "7", "Submit_Action", "执行"))
+        Assert.Matches("<td>" & Name & "</td>(<td>[^<]*</td>){4}<td>7</td>", B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1"))
+    End Sub
+
+    <Fact>
+    Public Sub MoneyRecountSetsTheExperienceFromLoginsAndPosts()
+        Dim B As Browser = AdminTests.Admin()
+        Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
+        Dim Modify As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name
+        B.GetPage(Modify)
+        B.Submit(Modify, "UserTopicNum", "60", "UserExperience", "999", "Submit_Update", "修改资料")
+        Dim ID As Integer = CInt(Regex.Match(B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1"), "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value)
+        Recount(B, "Money", ID, ID)
+        ' The seeded settings give 1 experience a login and 1 a post; a new member has no logins.
+        Assert.Contains("value=""60"" size=""8"" name=""MyValviNixUserModify$ctl00$UserExperience""", B.GetPage(Modify))
+    End Sub
+
+    <Fact>
+    Public Sub ALockedRangeRefusesOnlyItsOwnAddresses()
+        Dim B As Browser = AdminTests.Admin()
+        B.GetPage("ValviNix_LockIP.aspx")
+        B.Post("ValviNix_LockIP.aspx", "BeginIP", "127.0.0.50", "EndIP", "127.0.0.60", "Submit", "限制")
+        Try
+            Assert.Contains("论坛首页", New Browser().GetPage("IxneTro.aspx"))
+        Finally
+            Dim ID As String = Regex.Match(B.GetPage("ValviNix_LockIP.aspx"), "value=""(\d+)""></td><td>\d+</td><td>127.0.0.50<").Groups(1).Value
+            B.Post("ValviNix_LockIP.aspx", "ID", ID, "Submit_UnLock", "解除限制")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DeletingMembersAwayForDaysWithNoneAwayIsDone()
+        For Each Member As String() In {({"alice", "alice123"}), ({"bob", "bob12345"})}
+            Call New Browser().Login(Member(0), Member(1))
+        Next
+        Dim B As Browser = AdminTests.Admin()
+        B.GetPage("ValviNix_AllDel.aspx")
+        Assert.Contains("删除<b>30天内没有登陆</b>的用户数据成功", B.Post("ValviNix_AllDel.aspx", "NoLogin", "30", "Submit_NoLogin", "删除"))
+    End Sub
+
+    <Fact>
+    Public Sub RepairUbbAndAllBoardsRecountsSetTopicsAndBoardsFromTheirPosts()
+        Dim B As Browser = AdminTests.Admin()
+        Dim Author As New Browser, Replier As New Browser
+        Dim Name As String = FrontDoorTests.Register(Author, "secret12"), Other As String = FrontDoorTests.Register(Replier, "secret12")
+        Author.GetPage("ValviNixNewPost.aspx?ForumID=2")
+        Author.Post("ValviNixNewPost.aspx?ForumID=2", "Title", "Repair " & Name, "MyValviNixEditor", "some [b]bold[/b] words", "Expression", "1.gif", "Submit_Post", "发 表")
+        Dim Topic As String = Regex.Match(Author.Page, "TopicID=(\d+)&").Groups(1).Value
+        For Each Text As String In {"one", "two"}
+            Replier.GetPage("ValviNixReply.aspx?ForumID=2&TopicID=" & Topic)
+            Replier.Post("ValviNixReply.aspx?ForumID=2&TopicID=" & Topic, "MyValviNixEditor", Text, "Expression", "1.gif", "Submit_Post", "发 表")
+        Next
+        ' Deleting a member's posts leaves the reply counts as they were.
+        B.GetPage("ValviNix_AllDel.aspx")
+        B.Post("ValviNix_AllDel.aspx", "UserName", Other, "ForumID2", "2", "Submit_UserName", "删除")
+        Dim Replies As String = "TopicID=" & Topic & """>Repair " & Name & "</a> </td>\s*<td>.*\s*<td>(\d+)/"
+        Assert.Equal("2", Regex.Match(B.GetPage("ValviNixTopicList.aspx?ForumID=2"), Replies).Groups(1).Value)
+        B.GetPage("ValviNix_Update.aspx?ReAction=UpdatePost")
+        Assert.Contains("value=""" & (CInt(Topic) + 1) & """", B.Submit("ValviNix_Update.aspx?ReAction=UpdatePost", "BeginID", Topic, "EndID", Topic, "Submit_Repair", "开始修复"))
+        Assert.Equal("0", Regex.Match(B.GetPage("ValviNixTopicList.aspx?ForumID=2"), Replies).Groups(1).Value)
+        Dim Post As String = Regex.Match(B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic), "ReplyID=(\d+)&Action=Quote").Groups(1).Value
+        B.GetPage("ValviNix_Update.aspx?ReAction=UpdateUBB")
+        Assert.Contains("更新完帖子\x3cb\x3e" & Post & "\x3c/b\x3e的UBB", B.Submit("ValviNix_Update.aspx?ReAction=UpdateUBB", "BeginID", Post, "EndID", Post, "Submit_UpdateUBB", "开始更新"))
+        Assert.Contains("some <b>bold</b> words", B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic))
+        B.GetPage("ValviNix_Update.aspx")
+        Assert.Contains("更新所有论坛版面成功", B.Post("ValviNix_Update.aspx", "Submit_UpdateAll", "更新全部数据"))
+        Dim Topics As Integer = CInt(Regex.Match(B.GetPage("ValviNixTopicList.aspx?ForumID=2"), "主题数<b>(\d+)</b>").Groups(1).Value)
+        B.GetPage("ValviNix_AllDel.aspx")
+        B.Post("ValviNix_AllDel.aspx", "UserName", Name, "ForumID2", "2", "Submit_UserName", "删除")
+        B.GetPage("ValviNix_Update.aspx")
+        B.Post("ValviNix_Update.aspx", "Submit_UpdateAll", "更新全部数据")
+        Assert.Contains("主题数<b>" & (Topics - 1) & "</b>", B.GetPage("ValviNixTopicList.aspx?ForumID=2"))
+    End Sub
+
+    <Fact>
     Public Sub MemberClassesAreAddedRenamedAndDeleted()
         Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("K")

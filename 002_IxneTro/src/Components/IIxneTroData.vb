@@ -143,6 +143,8 @@ Public Interface IIxneTroData
     Function ValviNix_UpdateCount(ByVal Action As Byte, ByVal ForumID As Integer) As Integer
     Function ValviNix_UpdateUserGrade(ByVal BeginID As Integer, ByVal EndID As Integer) As Integer
     Function ValviNix_UpdateUserMoney(ByVal BeginID As Integer, ByVal EndID As Integer) As Integer
+    Function ValviNix_UpdatePost(ByVal BeginID As Integer, ByVal EndID As Integer) As Integer
+    Function ValviNix_UpdateUBB(ByVal BeginID As Integer, ByVal EndID As Integer) As Integer
     Function ValviNixMenuList(ByVal ClassOrders As Byte) As ValviNixMenus
     Function ValviNixMenuClassList() As ValviNixMenus
     Function ValviNixAddMenu(ByVal Action As Byte, ByVal ValviNixMenu As ValviNixMenu) As Boolean

@@ -1,12 +1,8 @@
 Namespace Components
 Public Class ValviNixLockIP
 Private _ID As Integer
-''' <summary>
-''' Single holds whole numbers exactly only up to 16,777,216. Values between 2,147,483,648 and
-''' 4,294,967,295 are stored in steps of 256.
-''' </summary>
-Private _IP1 As Single
-Private _IP2 As Single
+Private _IP1 As Double
+Private _IP2 As Double
 ''' <summary>
 ''' The string forms are set separately, and nothing converts between them and IP1 or IP2.
 ''' </summary>
@@ -20,19 +16,19 @@ Set(ByVal Value As Integer)
     Me._ID=Value
 End Set
 End Property
-Public Property IP1() As Single
+Public Property IP1() As Double
 Get
     Return(Me._IP1)
 End Get
-Set(ByVal Value As Single)
+Set(ByVal Value As Double)
     Me._IP1=Value
 End Set
 End Property
-Public Property IP2() As Single
+Public Property IP2() As Double
 Get
     Return(Me._IP2)
 End Get
-Set(ByVal Value As Single)
+Set(ByVal Value As Double)
     Me._IP2=Value
 End Set
 End Property

@@ -205,6 +205,7 @@ Public Class ValviNixAddMenu
             MyValviNixMenus.SelectValue = m_ValviNixMenu.ClassOrders
             MyValviNixMenus.Enabled = False
 
+            IsShow.ClearSelection()
             If m_ValviNixMenu.IsShow = 0 Then
                 IsShow.Items(2).Selected = True
             ElseIf m_ValviNixMenu.IsShow = 1 Then
@@ -678,6 +679,7 @@ Public Class ValviNixUpdate
     End Sub
 
     Public Sub Submit_UpdateAll_Click(ByVal sender As Object, ByVal e As EventArgs)
+        HttpContext.Current.Server.Transfer("ValviNix_ShowUpdate.aspx?ActionType=UpdateForum")
     End Sub
 End Class
 

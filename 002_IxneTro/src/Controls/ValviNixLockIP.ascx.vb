@@ -120,8 +120,8 @@ Namespace Controls
         ''' Expects dotted text with exactly three dots. With fewer dots, InStr returns 0 and Left
         ''' throws ArgumentException. A non-numeric part throws during conversion.
         ''' </summary>
-        Private Function SIP2IP(ByVal SIP As String) As Single
-            Dim IP As Single
+        Private Function SIP2IP(ByVal SIP As String) As Double
+            Dim IP As Double
 
             Dim IP1 As String = Microsoft.VisualBasic.Left(SIP, InStr(SIP, ".") - 1)
             SIP = Microsoft.VisualBasic.Mid(SIP, InStr(SIP, ".") + 1)
@@ -129,7 +129,7 @@ Namespace Controls
             SIP = Microsoft.VisualBasic.Mid(SIP, InStr(SIP, ".") + 1)
             Dim IP3 As String = Microsoft.VisualBasic.Left(SIP, InStr(SIP, ".") - 1)
             Dim IP4 As String = Microsoft.VisualBasic.Mid(SIP, InStr(SIP, ".") + 1)
-            IP = Convert.ToSingle(IP1) * 256 * 256 * 256 + CInt(IP2) * 256 * 256 + CInt(IP3) * 256 + CInt(IP4) - 1
+            IP = Convert.ToDouble(IP1) * 256 * 256 * 256 + CInt(IP2) * 256 * 256 + CInt(IP3) * 256 + CInt(IP4) - 1
 
             Return IP
         End Function

@@ -277,7 +277,7 @@ Partial Public Class IxneTroData
 
                 TempInteger = 0
         End Select
-        TempCommand.Dispose()
+        If TempCommand IsNot Nothing Then TempCommand.Dispose()
         Return TempInteger
     End Function
     '公共函数

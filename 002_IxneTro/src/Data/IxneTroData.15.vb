@@ -265,8 +265,10 @@ Partial Public Class IxneTroData
                 TempRow = tempds.Tables("TempUserMoneyList").Rows(Number)
 
                 ' Money is logins times setting 6 plus posts times setting 2. For example, with
-                ' settings of 2 and 5, 10 logins and 20 posts give 20 + 100 = 120.
+                ' settings of 2 and 5, 10 logins and 20 posts give 20 + 100 = 120. Experience
+                ' likewise takes settings 7 and 3.
                 TempUserMoney = TempRow(1) * CType(MyConfig.Default_UserSetting(6), Integer) + TempRow(2) * CType(MyConfig.Default_UserSetting(2), Integer)
+                TempUserExperience = TempRow(1) * CType(MyConfig.Default_UserSetting(7), Integer) + TempRow(2) * CType(MyConfig.Default_UserSetting(3), Integer)
                 TempCmd = New OleDbCommand("Update [ValviNixUser] Set UserMoney=" & TempUserMoney & ",UserExperience=" & TempUserExperience & " Where UserID=" & TempRow(0), ForumConfig.Conn)
                 TempCmd.ExecuteNonQuery()
 
@@ -279,6 +281,97 @@ Partial Public Class IxneTroData
         TempAdapter.Dispose()
         tempds.Clear()
         tempds.Dispose()
+
+        Current.Response.Write("<script>img2.width=400;txt2.innerHTML=""100"";</script>")
+
+        Return ListCount
+    End Function
+
+    ''' <summary>
+    ''' The moderation "Repair" step for each topic with a TopicID from BeginID to EndID: its reply
+    ''' count (its posts less the opening one) and its last post time. Returns how many topics.
+    ''' </summary>
+    Public Function ValviNix_UpdatePost(ByVal BeginID As Integer, ByVal EndID As Integer) As Integer Implements IIxneTroData.ValviNix_UpdatePost
+        Current.Server.ScriptTimeout = 99999
+
+        Dim Number As Integer
+        Dim TempCmd As New OleDbCommand("Select TopicID,PostTable From [ValviNixTopic] Where TopicID>=? And TopicID<=?", ForumConfig.Conn)
+        TempCmd.Parameters.AddWithValue("@BeginID", BeginID)
+        TempCmd.Parameters.AddWithValue("@EndID", EndID)
+        Dim TempAdapter As New OleDbDataAdapter(TempCmd)
+        Dim TempReader As OleDbDataReader
+        Dim TempRow As DataRow
+        Dim tempds As New DataSet
+        Dim ReplyCount As Integer
+        Dim LastPostDate As DateTime
+
+        TempAdapter.Fill(tempds, "TempTopicList")
+        Dim ListCount As Integer = tempds.Tables("TempTopicList").Rows.Count
+        For Number = 0 To ListCount - 1
+            TempRow = tempds.Tables("TempTopicList").Rows(Number)
+
+            ' Max is Null when the topic has no post, and the time falls back to now, as in Repair.
+            TempCmd = New OleDbCommand("Select Count(*),Max(PublicTime) From " & QuoteTableName(TempRow(1)) & " Where RootID=?", ForumConfig.Conn)
+            TempCmd.Parameters.AddWithValue("@RootID", TempRow(0))
+            TempReader = TempCmd.ExecuteReader()
+            TempReader.Read()
+            ReplyCount = TempReader.GetInt32(0) - 1
+            If TempReader.IsDBNull(1) Then LastPostDate = Now() Else LastPostDate = TempReader.GetDateTime(1)
+            TempReader.Close()
+
+            TempCmd = New OleDbCommand("Update [ValviNixTopic] Set ReplyCount=?,LastPostTime=? Where TopicID=?", ForumConfig.Conn)
+            TempCmd.Parameters.AddWithValue("@ReplyCount", ReplyCount)
+            TempCmd.Parameters.AddWithValue("@LastPostTime", LastPostDate)
+            TempCmd.Parameters.AddWithValue("@TopicID", TempRow(0))
+            TempCmd.ExecuteNonQuery()
+
+            Current.Response.Write(Script(Number, EndID - BeginID, "修复完主题<b>" & TempRow(0) & "</b>，正在修复下一个主题，", "正在修复主题(" & TempRow(0) & ")"))
+            Current.Response.Flush()
+        Next
+
+        Current.Response.Write("<script>img2.width=400;txt2.innerHTML=""100"";</script>")
+        TempAdapter.Dispose()
+        tempds.Dispose()
+
+        Return ListCount
+    End Function
+
+    ''' <summary>
+    ''' Stores again, for each post with a PostID from BeginID to EndID in every post table, the
+    ''' UBB code list that a post save computes from its content. Returns how many posts.
+    ''' </summary>
+    Public Function ValviNix_UpdateUBB(ByVal BeginID As Integer, ByVal EndID As Integer) As Integer Implements IIxneTroData.ValviNix_UpdateUBB
+        Current.Server.ScriptTimeout = 99999
+
+        Dim TempI As Integer
+        Dim TempCmd As OleDbCommand
+        Dim TempAdapter As OleDbDataAdapter
+        Dim TempTable As String
+        Dim TempIncUBB As New IxneTro.ValviNixUBB.IncUBB
+        Dim TempValviNixLists As ValviNixLists = ValviNixLists()
+        Dim ListCount As Integer = 0
+
+        For TempI = 0 To TempValviNixLists.Count - 1
+            TempTable = QuoteTableName(CType(TempValviNixLists.Item(TempI), ValviNixList).ValviNixName)
+            TempCmd = New OleDbCommand("Select PostID,Content From " & TempTable & " Where PostID>=? And PostID<=?", ForumConfig.Conn)
+            TempCmd.Parameters.AddWithValue("@BeginID", BeginID)
+            TempCmd.Parameters.AddWithValue("@EndID", EndID)
+            Dim tempds As New DataSet
+            TempAdapter = New OleDbDataAdapter(TempCmd)
+            TempAdapter.Fill(tempds, "TempPostList")
+            For Each TempRow As DataRow In tempds.Tables("TempPostList").Rows
+                TempCmd = New OleDbCommand("Update " & TempTable & " Set UBBCodes=? Where PostID=?", ForumConfig.Conn)
+                TempCmd.Parameters.AddWithValue("@UBBCodes", TempIncUBB.UBBInc(TempRow(1) & "") + "39,")
+                TempCmd.Parameters.AddWithValue("@PostID", TempRow(0))
+                TempCmd.ExecuteNonQuery()
+
+                Current.Response.Write(Script(ListCount, EndID - BeginID, "更新完帖子<b>" & TempRow(0) & "</b>的UBB，正在更新下一个帖子，", "正在更新帖子(" & TempRow(0) & ")的UBB"))
+                Current.Response.Flush()
+                ListCount += 1
+            Next
+            TempAdapter.Dispose()
+            tempds.Dispose()
+        Next
 
         Current.Response.Write("<script>img2.width=400;txt2.innerHTML=""100"";</script>")
 
