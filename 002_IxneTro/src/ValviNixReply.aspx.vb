@@ -37,8 +37,7 @@ Public Class ValviNixReply
         MyValviNixNewPost.Visible = False
         Dim ValviNixForumConfig As New ValviNixCheck.ForumConfig("回复帖子")
         MyValviNixForumNav.ForumConfig = ValviNixForumConfig
-        ' Only the looked-up board's ID is tested here. ChkLogin still guards its board rules with
-        ' ForumConfig.ForumID greater than 0.
+        ' A board ID of zero or less, or one naming no board, ends here with a parameter error.
         If ValviNixForumConfig.ForumID <= 0 OrElse ValviNixForumConfig.ValviNixForum.ForumID <= 0 Then
             Dim MyErrorMessages As New Components.ValviNixMessages
             Dim MyErrorMessage1 As New Components.ValviNixMessage

@@ -43,11 +43,9 @@ Namespace IxneTro
     End Class
 
     Public Class OleDbParameter
-        Public ParameterName As String
         Public Value As Object
-        Public OleDbType As OleDbType
         Public Sub New(name As String, value As Object)
-            ParameterName = name : Me.Value = value
+            Me.Value = value
         End Sub
     End Class
 
@@ -61,7 +59,7 @@ Namespace IxneTro
             Return Add(New OleDbParameter(name, value))
         End Function
         Public Function Add(name As String, type As OleDbType) As OleDbParameter
-            Return Add(New OleDbParameter(name, Nothing) With {.OleDbType = type})
+            Return Add(New OleDbParameter(name, Nothing))
         End Function
         Public Function AddWithValue(name As String, value As Object) As OleDbParameter
             Return Add(New OleDbParameter(name, value))
@@ -318,12 +316,9 @@ Namespace IxneTro
                 Dim unit As String = Unhide(args(0).Trim(), lits).Trim("'"c, """"c).ToLowerInvariant()
                 Dim a As String = args(1), b As String = args(2), x As String
                 Select Case unit
-                    Case "d", "y", "w" : x = "CAST(julianday(date(" & b & ")) - julianday(date(" & a & ")) AS INTEGER)"
+                    Case "d" : x = "CAST(julianday(date(" & b & ")) - julianday(date(" & a & ")) AS INTEGER)"
                     Case "h" : x = "CAST(round((julianday(strftime(" & hide("'%Y-%m-%d %H:00:00'") & "," & b & ")) - julianday(strftime(" & hide("'%Y-%m-%d %H:00:00'") & "," & a & ")))*24) AS INTEGER)"
                     Case "n" : x = "CAST(round((julianday(strftime(" & hide("'%Y-%m-%d %H:%M:00'") & "," & b & ")) - julianday(strftime(" & hide("'%Y-%m-%d %H:%M:00'") & "," & a & ")))*1440) AS INTEGER)"
-                    Case "s" : x = "(strftime(" & hide("'%s'") & "," & b & ") - strftime(" & hide("'%s'") & "," & a & "))"
-                    Case "m" : x = "((strftime(" & hide("'%Y'") & "," & b & ") - strftime(" & hide("'%Y'") & "," & a & "))*12 + strftime(" & hide("'%m'") & "," & b & ") - strftime(" & hide("'%m'") & "," & a & "))"
-                    Case "yyyy" : x = "(strftime(" & hide("'%Y'") & "," & b & ") - strftime(" & hide("'%Y'") & "," & a & "))"
                     Case Else : Throw New NotSupportedException("DateDiff unit " & unit)
                 End Select
                 s = s.Substring(0, dd.Index) & x & s.Substring(e + 1)

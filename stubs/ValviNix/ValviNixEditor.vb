@@ -16,7 +16,6 @@ Namespace ValviNixEditors
 
         Public Property Text() As String
             Get
-                If _Text Is Nothing AndAlso Not Page Is Nothing AndAlso Page.IsPostBack Then _Text = Page.Request.Form(ID)
                 Return If(_Text, "")
             End Get
             Set(ByVal Value As String)

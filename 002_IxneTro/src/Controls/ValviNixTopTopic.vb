@@ -10,23 +10,10 @@ Namespace Controls
     ''' IsZTop (pin site-wide), shown only with CanZTopTopic; after it come the boards that may be
     ''' chosen, posted as ForumID: this board with CanTopTopic, every board with CanQTopTopic.
     ''' </summary>
-    <ParseChildren(True)> _
     Public Class ValviNixTopTopic
-        Inherits System.Web.UI.Control
-        Implements System.Web.UI.INamingContainer
-        Private _ValviNixItem As ITemplate = Nothing
+        Inherits ValviNixMoveTopic
         Private _ForumConfig As ForumConfig
         Private _CanTopTopic, _CanZTopTopic, _CanQTopTopic As Boolean
-
-        <TemplateContainer(GetType(IxneTro.Controls.ValviNixItem))> _
-        Public Property ValviNixItem() As System.Web.UI.ITemplate
-            Get
-                Return _ValviNixItem
-            End Get
-            Set(ByVal Value As System.Web.UI.ITemplate)
-                _ValviNixItem = Value
-            End Set
-        End Property
 
         Public WriteOnly Property ForumConfig() As ForumConfig
             Set(ByVal Value As ForumConfig)
@@ -52,21 +39,10 @@ Namespace Controls
             End Set
         End Property
 
-        Protected Overrides Sub CreateChildControls()
-            If Not (Me.ValviNixItem Is Nothing) Then
-                Controls.Clear()
-                Dim MyValviNixItem As System.Web.UI.Control = New IxneTro.Controls.ValviNixItem
-                Me.ValviNixItem.InstantiateIn(MyValviNixItem)
-                Controls.Add(MyValviNixItem)
-            End If
-        End Sub
-
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
             Me.EnsureChildControls()
-            Dim IsZTop As Control = Me.FindControl("IsZTop")
-            If Not IsZTop Is Nothing Then IsZTop.Visible = _CanZTopTopic
+            Me.Controls(0).FindControl("IsZTop").Visible = _CanZTopTopic
             MyBase.Render(writer)
-            If _ForumConfig Is Nothing Then Exit Sub
             For Each Forum As ValviNixForum In _ForumConfig.IIxneTroData.GetAllForum()
                 If _CanQTopTopic Or (_CanTopTopic And Forum.ForumID = _ForumConfig.ForumID) Then
                     writer.Write("<input type=checkbox name=ForumID value=" & Forum.ForumID & IIf(Forum.ForumID = _ForumConfig.ForumID, " checked", "") & ">" & HttpUtility.HtmlEncode(Forum.ForumName) & "<br>")

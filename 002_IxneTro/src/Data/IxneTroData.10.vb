@@ -164,16 +164,14 @@ Namespace Data
                         ActionName = "移动主题"
                         ' TopForumID carries the board chosen in the move form; the topic and its
                         ' posts go there.
-                        If IsNumeric(ValviNixPosting.TopForumID) Then
-                            Comm = New OleDbCommand("Update [ValviNixTopic] Set ForumID=? Where TopicID=?", ValviNixCheck.ForumConfig.Conn)
-                            Comm.Parameters.AddWithValue("?", CInt(ValviNixPosting.TopForumID))
-                            Comm.Parameters.AddWithValue("?", ValviNixPosting.TopicID)
-                            Comm.ExecuteNonQuery()
-                            Comm = New OleDbCommand("Update [" & PostExpression & "] Set ForumID=? Where RootID=?", ValviNixCheck.ForumConfig.Conn)
-                            Comm.Parameters.AddWithValue("?", CInt(ValviNixPosting.TopForumID))
-                            Comm.Parameters.AddWithValue("?", ValviNixPosting.TopicID)
-                            Comm.ExecuteNonQuery()
-                        End If
+                        Comm = New OleDbCommand("Update [ValviNixTopic] Set ForumID=? Where TopicID=?", ValviNixCheck.ForumConfig.Conn)
+                        Comm.Parameters.AddWithValue("?", CInt(ValviNixPosting.TopForumID))
+                        Comm.Parameters.AddWithValue("?", ValviNixPosting.TopicID)
+                        Comm.ExecuteNonQuery()
+                        Comm = New OleDbCommand("Update [" & PostExpression & "] Set ForumID=? Where RootID=?", ValviNixCheck.ForumConfig.Conn)
+                        Comm.Parameters.AddWithValue("?", CInt(ValviNixPosting.TopForumID))
+                        Comm.Parameters.AddWithValue("?", ValviNixPosting.TopicID)
+                        Comm.ExecuteNonQuery()
                     Case Is = "TopTopic"
                         '固定主题  
                         ActionName = "固顶操作"

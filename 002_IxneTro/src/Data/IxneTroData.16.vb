@@ -184,10 +184,10 @@ Partial Public Class IxneTroData
 
 #Region "IP锁定操作"
     Public Function ValviNixAddLockIP(ByVal ValviNixLockIP As ValviNixLockIP) As Boolean Implements IIxneTroData.ValviNixAddLockIP
-        ' A Single joins as text with 7 digits (2130706432 as "2.130706E+09"), which misses the
-        ' address it stands for; as a Double it joins with every digit.
-        Dim SQLtext As String = "Insert Into [ValviNixLockIP] (IP1,IP2,SIP1,SIP2) Values (" & CDbl(ValviNixLockIP.IP1) & "," & CDbl(ValviNixLockIP.IP2) & ",?,?)"
+        Dim SQLtext As String = "Insert Into [ValviNixLockIP] (IP1,IP2,SIP1,SIP2) Values (?,?,?,?)"
         Dim SQLCommand As New OleDbCommand(SQLtext, ForumConfig.Conn)
+        SQLCommand.Parameters.AddWithValue("@IP1", ValviNixLockIP.IP1)
+        SQLCommand.Parameters.AddWithValue("@IP2", ValviNixLockIP.IP2)
         SQLCommand.Parameters.AddWithValue("@SIP1", If(ValviNixLockIP.SIP1, ""))
         SQLCommand.Parameters.AddWithValue("@SIP2", If(ValviNixLockIP.SIP2, ""))
         SQLCommand.ExecuteNonQuery()

@@ -28,9 +28,7 @@ Partial Public Class IxneTroData
         UserIDArray(3) = ValviNixUserOnline.ForumID
         HttpContext.Current.Session("UserID") = UserIDArray
 
-        ' The session's time and forum were set just above (and by ForumConfig, and for a guest anew on
-        ' every request), so this test always held once the counts were cached and no later visitor
-        ' was recorded: every request records its visitor and counts afresh.
+        ' Every request records its visitor and counts who is online afresh.
         IsMoving = False
 
         If IsMoving Then
