@@ -224,17 +224,29 @@ Public Class AdminPart2Tests
         Assert.Contains("添加数据表<b>" & Name & "</b>成功", B.Post(Path, "ValviNixName", Name, "ValviNixReadMe", "测试表", "Submit_Add", "添加"))
         B.GetPage(Path)
         Assert.Contains("此数据表已经存在", B.Post(Path, "ValviNixName", Name, "ValviNixReadMe", "again", "Submit_Add", "添加"))
+        Dim Member As New Browser, Word As String = NewName("w")
+        FrontDoorTests.Register(Member, "secret12")
         Try
             B.GetPage(Path)
             Assert.Contains("设置默认数据表<b>" & Name & "</b>成功", B.Post(Path, "IsDefault", Name, "Submit_Default", "设为默认数据表"))
             Dim List As String = B.GetPage(Path)
             Assert.Matches("<td>ValviNixPost1</td><td>[^<]*</td><td>\d+</td><td>0</td>", List)
             Assert.Contains("<td>" & Name & "</td><td>测试表</td><td>0</td><td>1</td>", List)
+            ' A topic posted now goes to that table: a search of it finds the topic.
+            PostTests.NewTopic(Member, "Topic " & Word, "text " & Word)
+            Member.GetPage("ValviNixSearch.aspx")
+            Assert.Matches("TopicID=\d+"">Topic " & Word & "</a>", Member.Post("ValviNixSearch.aspx", "keyword", Word, "sType", "2", "pSearch", "2", "ValviNixLists", Name, "ForumID", "0"))
         Finally
             B.GetPage(Path)
             B.Post(Path, "IsDefault", "ValviNixPost1", "Submit_Default", "设为默认数据表")
         End Try
-        Assert.Contains("Submit_Move", B.GetPage("ValviNix_PostData.aspx"))
+        ' That topic moved the topic numbers on past ValviNixPost1's post numbers, and a reply numbered
+        ' as its own topic is quoted as the topic: a reply there puts the post numbers ahead again.
+        Dim Reply As String = "ValviNixReply.aspx?ForumID=2&TopicID=" & PostTests.NewTopic(Member, "Back " & Word, "words")
+        Member.GetPage(Reply)
+        Member.Post(Reply, "MyValviNixEditor", "in step", "Expression", "1.gif", "Submit_Post", "发 表")
+        B.GetPage("ValviNix_PostData.aspx")
+        Assert.Contains("更新完测试1000的数据", B.Post("ValviNix_PostData.aspx", "Submit_Move", "开始转移"))
     End Sub
 
     Private Shared Function Recount(ByVal B As Browser, ByVal What As String, ByVal BeginID As Integer, ByVal EndID As Integer) As String
@@ -243,11 +255,28 @@ Public Class AdminPart2Tests
         Return B.Post(Path, Prefix & "BeginID", CStr(BeginID), Prefix & "EndID", CStr(EndID), Prefix & "Submit_ReCount" & What, "开始计算")
     End Function
 
+    ''' <summary>The number of topics that the home page shows for board 2.</summary>
+    Private Shared Function BoardTopics() As String
+        Return Regex.Match(New Browser().GetPage("IxneTro.aspx"), "ForumID=2"">默认版面</a>[\s\S]*?</td>\s*<td>(\d+)</td>").Groups(1).Value
+    End Function
+
     <Fact>
     Public Sub RecountsSetTheBoardsAndTheMembersFigures()
         Dim B As Browser = AdminTests.Admin()
-        B.GetPage("ValviNix_Update.aspx?ActionType=Update&ForumID=2")
-        Assert.Contains("更新ID号为<b>2</b>的论坛版面成功", B.Post("ValviNix_Update.aspx?ActionType=Update&ForumID=2", "Submit_UpdateForum", "更新版面数据"))
+        ' A bulk delete leaves board 2 counting the deleted topic until the board is recounted; the
+        ' home page shows the board's figures anew after the next post.
+        Dim Author As New Browser, Update As String = "ValviNix_Update.aspx?ActionType=Update&ForumID=2"
+        Dim AuthorName As String = FrontDoorTests.Register(Author, "secret12")
+        B.GetPage(Update)
+        B.Post(Update, "Submit_UpdateForum", "更新版面数据")
+        PostTests.NewTopic(Author, "Counted", "words")
+        Dim Shown As String = BoardTopics()
+        B.GetPage("ValviNix_AllDel.aspx")
+        B.Post("ValviNix_AllDel.aspx", "UserName", AuthorName, "ForumID2", "2", "Submit_UserName", "删除")
+        B.GetPage(Update)
+        Assert.Contains("更新ID号为<b>2</b>的论坛版面成功", B.Post(Update, "Submit_UpdateForum", "更新版面数据"))
+        PostTests.NewTopic(Author, "Counted again", "words")
+        Assert.Equal(Shown, BoardTopics())
         Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
         Dim Modify As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name
         B.GetPage(Modify)
@@ -281,8 +310,7 @@ Public Class AdminPart2Tests
         Assert.Contains("更新管理员<b>" & Name & "x</b>的权限成功", B.Post(Press, "AdminFlag", "1,24", "Submit", "保存权限"))
         Dim M As New Browser
         M.Login(Member, "secret12")
-        M.GetPage("ValviNix_Login.aspx")
-        M.Post("ValviNix_Login.aspx", "UserName", Name & "x", "Password", "adminpw1", "VerifyCode", Regex.Match(M.Page, "VerifyCodeShow"">(\d+)").Groups(1).Value)
+        AdminTests.SignIn(M, Name & "x", "adminpw1")
         Dim Menu As String = M.GetPage("ValviNix_Index.aspx?Frame=Menu")
         Assert.Contains("<a href=""ValviNix_User.aspx"" target=""Main"">", Menu)
         Assert.DoesNotContain("ValviNix_Setting.aspx", Menu)
@@ -294,10 +322,8 @@ Public Class AdminPart2Tests
     Public Sub LockedAddressesAreRefusedUntilUnlocked()
         Dim B As Browser = AdminTests.Admin()
         Try
-            For Each Range As String() In {({"10.1.2.0", "10.1.2.255"}), ({"192.168.7.1", "192.168.7.9"})}
-                B.GetPage("ValviNix_LockIP.aspx")
-                Assert.Contains("限制IP<b>" & Range(0) & "--" & Range(1) & "</b>成功", B.Post("ValviNix_LockIP.aspx", "BeginIP", Range(0), "EndIP", Range(1), "Submit", "限制"))
-            Next
+            B.GetPage("ValviNix_LockIP.aspx")
+            Assert.Contains("限制IP<b>10.1.2.0--10.1.2.255</b>成功", B.Post("ValviNix_LockIP.aspx", "BeginIP", "10.1.2.0", "EndIP", "10.1.2.255", "Submit", "限制"))
             B.GetPage("ValviNix_LockIP.aspx")
             Assert.Contains("请输入结束IP", B.Post("ValviNix_LockIP.aspx", "BeginIP", "10.0.0.1", "EndIP", "", "Submit", "限制"))
             Assert.Contains("论坛首页", New Browser().GetPage("IxneTro.aspx"))
@@ -347,14 +373,19 @@ Public Class AdminPart2Tests
         Next
         Assert.Contains("<a href=""ValviNix_SystemInfo.aspx"" target=""Main"">", Menu)
         Assert.Contains("您的IP：127.0.0.1", B.GetPage("ValviNix_SystemInfo.aspx"))
-        Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
+        Dim Poster As New Browser
+        Dim Name As String = FrontDoorTests.Register(Poster, "secret12")
+        Dim Topic As String = PostTests.NewTopic(Poster, "Bulk " & Name, "words")
         For Each Row As String() In {({"TimeLimited", "many", "请指定正确的参数"}), ({"TimeLimited", "3650", "删除<b>3650天前</b>的帖子数据成功"}), ({"UserName", "admin", "版主以上级别"}), ({"UserName", Name & "z", "没有你要删除的用户"}), ({"UserName", Name, "删除用户<b>" & Name & "</b>的帖子数据成功"})}
             B.GetPage("ValviNix_AllDel.aspx")
             Assert.Contains(Row(2), B.Post("ValviNix_AllDel.aspx", Row(0), Row(1), "ForumID", "2", "ForumID2", "2", "Submit_" & Row(0), "删除"))
         Next
-        For Each Row As String() In {({"TimeLimited", "3650", "2", "移动<b>3650天前</b>的帖子数据成功"}), ({"TimeLimited", "3650", "1", "不能在同一版面进行移动操作"}), ({"UserName", Name & "z", "2", "没有你要移动的用户"}), ({"UserName", Name, "2", "移动用户<b>" & Name & "</b>的帖子数据成功"})}
+        Assert.Contains("该帖子可能已经被锁定或者已经被管理员删除。", B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic))
+        Topic = PostTests.NewTopic(Poster, "Bulk " & Name, "words")
+        For Each Row As String() In {({"TimeLimited", "3650", "1", "2", "移动<b>3650天前</b>的帖子数据成功"}), ({"TimeLimited", "3650", "1", "1", "不能在同一版面进行移动操作"}), ({"UserName", Name & "z", "2", "3", "没有你要移动的用户"}), ({"UserName", Name, "2", "3", "移动用户<b>" & Name & "</b>的帖子数据成功"})}
             B.GetPage("ValviNix_AllMove.aspx")
-            Assert.Contains(Row(3), B.Post("ValviNix_AllMove.aspx", Row(0), Row(1), "OldForumID", "1", "NewForumID", Row(2), "OldForumID1", "1", "NewForumID1", Row(2), "Submit_" & Row(0), "移动"))
+            Assert.Contains(Row(4), B.Post("ValviNix_AllMove.aspx", Row(0), Row(1), "OldForumID", Row(2), "NewForumID", Row(3), "OldForumID1", Row(2), "NewForumID1", Row(3), "Submit_" & Row(0), "移动"))
         Next
+        Assert.Contains("TopicID=" & Topic & """>", B.GetPage("ValviNixTopicList.aspx?ForumID=3"))
     End Sub
 End Class

@@ -4,6 +4,8 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Web
 
+' The forum's controls keep the request's ForumConfig in Shared fields (Top, Header, NewPost, …), so
+' two requests at once can render with each other's config: the tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>

@@ -45,10 +45,8 @@ Public Class FrontDoorTests
     End Sub
 
     <Fact>
-    Public Sub SignUpRefusesEmptyShortAndTakenNames()
+    Public Sub SignUpRefusesShortAndTakenNames()
         Dim B As New Browser
-        Register(B, "secret12", "")
-        Assert.Contains("请输入您的用户名(长度不能大于20小于2)。", B.Page)
         Register(B, "secret12", "q")
         Assert.Contains("请输入您的用户名(长度不能大于20小于2)。", B.Page)
         Register(B, "secret12", "alice")

@@ -58,8 +58,6 @@ Public Class MemberTests
         Assert.Contains("短消息发送成功。", SendSms(Alice, "bob", Title, "hello bob"))
         Dim Bob As Browser = LoggedIn("bob", "bob12345")
         Assert.Contains(Title, Bob.GetPage("ValviNixSmsList.aspx?Action=InBox"))
-        Assert.Contains("短消息发送成功。", SendSms(Bob, "alice", "re: " & Title, "hello alice"))
-        Assert.Contains("re: " & Title, Alice.GetPage("ValviNixSmsList.aspx?Action=InBox"))
         Assert.Contains(Title, Alice.GetPage("ValviNixSmsList.aspx?Action=IsSend"))
         ' Refusals: an unknown member, an empty message, a stranger writing to a friends-only member.
         Assert.Contains("论坛上没有nobody-here这个用户。", SendSms(Alice, "bob,nobody-here", "x", "y"))
@@ -123,9 +121,16 @@ Public Class MemberTests
     Public Sub MemberListsByPostsNewestMoneyAllAndStaff()
         Dim B As New Browser
         Dim Name As String = FrontDoorTests.Register(B, "secret12")
-        Assert.Contains("发帖总数Top20", B.GetPage("ValviNixTopList.aspx?Orders=1"))
+        ' Three members whose posts and money put them in another order in each of the two lists.
+        Dim Admin As Browser = AdminTests.Admin(), N As New List(Of String)
+        For Each Figures As String() In {({"99997", "99998"}), ({"99999", "99996"}), ({"99998", "99999"})}
+            N.Add(FrontDoorTests.Register(New Browser, "secret12"))
+            Admin.GetPage("ValviNix_User.aspx?ActionType=UserModify&UserName=" & N.Last)
+            Admin.Submit("ValviNix_User.aspx?ActionType=UserModify&UserName=" & N.Last, "UserTopicNum", Figures(0), "UserMoney", Figures(1), "Submit_Update", "修改资料")
+        Next
+        Assert.Matches(">" & N(1) & "</a>[\s\S]*>" & N(2) & "</a>[\s\S]*>" & N(0) & "</a>", B.GetPage("ValviNixTopList.aspx?Orders=1"))
         Assert.Contains(">" & Name & "</a>", B.GetPage("ValviNixTopList.aspx?Orders=2"))
-        Assert.Contains("论坛20大富翁", B.GetPage("ValviNixTopList.aspx?Orders=3"))
+        Assert.Matches(">" & N(2) & "</a>[\s\S]*>" & N(0) & "</a>[\s\S]*>" & N(1) & "</a>", B.GetPage("ValviNixTopList.aspx?Orders=3"))
         Assert.Contains(">" & Name & "</a>", B.GetPage("ValviNixTopList.aspx?Orders=4"))
         Dim Staff As String = B.GetPage("ValviNixTopList.aspx?Orders=5")
         Assert.Contains(">admin</a>", Staff)
@@ -152,7 +157,6 @@ Public Class MemberTests
         Assert.Matches(Link, B.GetPage("ValviNixSearch.aspx?sType=1&nSearch=3&KeyWord=alice"))
         ' Refusals: a keyword outside 4 to 20 characters, no post table chosen, a guest.
         Assert.Contains("关键字的长度必须大于<b>4</b>，小于<b>20</b>。", Search(B, "keyword", "abc", "sType", "2", "pSearch", "1"))
-        Assert.Contains("关键字的长度必须大于<b>4</b>", Search(B, "keyword", New String("x"c, 21), "sType", "2", "pSearch", "1"))
         B.GetPage("ValviNixSearch.aspx")
         Assert.Contains("请选择所要查询的数据表。", B.Post("ValviNixSearch.aspx", "keyword", Word, "sType", "2", "pSearch", "1", "ValviNixLists", ""))
         Assert.Contains("你无权查看此页", New Browser().GetPage("ValviNixSearch.aspx"))

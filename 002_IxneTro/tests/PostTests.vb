@@ -2,9 +2,6 @@ Imports System.Net
 Imports System.Text
 Imports System.Text.RegularExpressions
 
-' The forum's controls keep the request's ForumConfig in Shared fields (Top, Header, NewPost, …), so
-' two requests at once can render with each other's config: the tests run one at a time.
-
 ''' <summary>
 ''' Boards and posts: the topic list, reading a thread, new topics and polls, replies and quotes,
 ''' editing, attachments and the moderators' actions, driven as a browser would.
@@ -18,7 +15,7 @@ Public Class PostTests
     End Function
 
     ''' <summary>Posts a topic (or, with PostPage ValviNixNewVote.aspx, a poll) on board 2; returns its TopicID.</summary>
-    Private Shared Function NewTopic(ByVal B As Browser, ByVal Title As String, ByVal Content As String, Optional ByVal PostPage As String = "ValviNixNewPost.aspx", Optional ByVal VoteContent As String = "") As String
+    Public Shared Function NewTopic(ByVal B As Browser, ByVal Title As String, ByVal Content As String, Optional ByVal PostPage As String = "ValviNixNewPost.aspx", Optional ByVal VoteContent As String = "") As String
         Dim Path As String = PostPage & "?ForumID=2"
         B.GetPage(Path)
         B.Post(Path, "Title", Title, "MyValviNixEditor", Content, "Expression", "1.gif", "VoteContent", VoteContent, "VoteType", "0", "TimeOut", "0", "Submit_Post", "发 表")
@@ -62,7 +59,6 @@ Public Class PostTests
         Dim B As Browser = Member()
         Dim Mark As String = Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim First As String = NewTopic(B, "List one " & Mark, "first")
-        Dim Second As String = NewTopic(B, "List two " & Mark, "second")
         Dim Page As String = B.GetPage("ValviNixTopicList.aspx?ForumID=2")
         Assert.Contains("ValviNixNewPost.aspx?ForumID=2", Page)
         Assert.Contains("ValviNixNewVote.aspx?ForumID=2", Page)
