@@ -217,19 +217,6 @@ Public Class AdminPart2Tests
     End Sub
 
     <Fact>
-    Public Sub MoneyRecountSetsTheExperienceFromLoginsAndPosts()
-        Dim B As Browser = AdminTests.Admin()
-        Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
-        Dim Modify As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name
-        B.GetPage(Modify)
-        B.Submit(Modify, "UserTopicNum", "60", "UserExperience", "999", "Submit_Update", "修改资料")
-        Dim ID As Integer = CInt(Regex.Match(B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1"), "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value)
-        Recount(B, "Money", ID, ID)
-        ' The seeded settings give 1 experience a login and 1 a post; a new member has no logins.
-        Assert.Contains("value=""60"" size=""8"" name=""MyValviNixUserModify$ctl00$UserExperience""", B.GetPage(Modify))
-    End Sub
-
-    <Fact>
     Public Sub ALockedRangeRefusesOnlyItsOwnAddresses()
         Dim B As Browser = AdminTests.Admin()
         B.GetPage("ValviNix_LockIP.aspx")
@@ -355,33 +342,34 @@ Public Class AdminPart2Tests
     <Fact>
     Public Sub RecountsSetTheBoardsAndTheMembersFigures()
         Dim B As Browser = AdminTests.Admin()
-        ' A bulk delete leaves board 2 counting the deleted topic until the board is recounted; the
-        ' home page shows the board's figures anew after the next post.
+        ' A bulk delete leaves board 2 counting the deleted topic until the board is recounted.
         Dim Author As New Browser, Update As String = "ValviNix_Update.aspx?ActionType=Update&ForumID=2"
         Dim AuthorName As String = FrontDoorTests.Register(Author, "secret12")
         B.GetPage(Update)
         B.Post(Update, "Submit_UpdateForum", "更新版面数据")
         PostTests.NewTopic(Author, "Counted", "words")
-        Dim Shown As String = BoardTopics()
+        Dim Shown As Integer = CInt(BoardTopics())
         B.GetPage("ValviNix_AllDel.aspx")
         B.Post("ValviNix_AllDel.aspx", "UserName", AuthorName, "ForumID2", "2", "Submit_UserName", "删除")
+        Assert.Equal(CStr(Shown), BoardTopics())
         B.GetPage(Update)
         Assert.Contains("更新ID号为<b>2</b>的论坛版面成功", B.Post(Update, "Submit_UpdateForum", "更新版面数据"))
-        PostTests.NewTopic(Author, "Counted again", "words")
-        Assert.Equal(Shown, BoardTopics())
+        Assert.Equal(CStr(Shown - 1), BoardTopics())
         Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
         Dim Modify As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name
         B.GetPage(Modify)
-        B.Submit(Modify, "UserTopicNum", "60", "UserMoney", "999", "Submit_Update", "修改资料")
+        B.Submit(Modify, "UserTopicNum", "60", "UserMoney", "999", "UserExperience", "999", "Submit_Update", "修改资料")
         Dim ID As Integer = CInt(Regex.Match(B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1"), "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value)
         Assert.Contains("开始用户ID必须小于结束用户ID", Recount(B, "Grade", ID, ID - 1))
         Recount(B, "Grade", ID - 1, ID)
         Assert.Contains("<Option Value=""2"" Selected>初级会员</Option>", B.GetPage(Modify))
-        Recount(B, "Post", ID, ID)
+        ' The seeded settings give money 1 a login and 2 a post, experience 1 and 1; a new member has no logins.
         Recount(B, "Money", ID, ID)
         B.GetPage(Modify)
-        Assert.Contains("value=""0"" size=""5"" name=""MyValviNixUserModify$ctl00$UserTopicNum""", B.Page)
-        Assert.Matches("value=""\d"" size=""8"" name=""MyValviNixUserModify\$ctl00\$UserMoney""", B.Page)
+        Assert.Contains("value=""120"" size=""8"" name=""MyValviNixUserModify$ctl00$UserMoney""", B.Page)
+        Assert.Contains("value=""60"" size=""8"" name=""MyValviNixUserModify$ctl00$UserExperience""", B.Page)
+        Recount(B, "Post", ID, ID)
+        Assert.Contains("value=""0"" size=""5"" name=""MyValviNixUserModify$ctl00$UserTopicNum""", B.GetPage(Modify))
     End Sub
 
     <Fact>

@@ -145,7 +145,9 @@ Partial Public Class IxneTroData
         tempds.Clear()
         tempds.Dispose()
 
-        ' Same order as the per-forum cache: drop the key, then call the loader.
+        ' Same order as the per-forum cache: drop the key, then call the loader. The home page's
+        ' figures are read anew on their next use.
+        Cache.Remove("GetAllForumLastPost")
         Cache.Remove("GetAllForum")
         GetAllForum(NomalPath)
 
