@@ -195,15 +195,27 @@ Public Class AdminPart2Tests
     End Sub
 
     <Fact>
-    Public Sub AGradeIsDeletedFromItsLink()
+    Public Sub AGradeIsDeletedFromItsLinkAndItsMembersAreNotMadeModerators()
         Dim B As Browser = AdminTests.Admin()
         Dim Name As String = NewName("D")
+        Dim M As New Browser
+        Dim Member As String = FrontDoorTests.Register(M, "secret12")
+        Dim Topic As String = PostTests.NewTopic(M, "Mine " & Name, "words")
         B.GetPage("ValviNix_UserGrade.aspx?ActionType=Add")
-        B.Submit("ValviNix_UserGrade.aspx?ActionType=Add", "UserGradeName", Name, "LeastPost", "88888", "UserGradePic", "level3.gif", "UserGroupID", "4", "Submit_Add", "添加")
-        Dim Del As String = Regex.Match(B.GetPage("ValviNix_UserGrade.aspx"), "value=""(\d+)"" name=""UserGradeID""><input size=20 value=""" & Name & """").Groups(1).Value
+        B.Submit("ValviNix_UserGrade.aspx?ActionType=Add", "UserGradeName", Name, "LeastPost", "0", "UserGradePic", "level3.gif", "UserGroupID", "4", "Submit_Add", "添加")
+        Dim Row As Match = Regex.Match(B.GetPage("ValviNix_UserGrade.aspx"), "value=""(\d+)"" name=""UserGradeID""><input size=20 value=""" & Name & """[^<]*</td><td[^>]*><input size=10 value=""(\d+)""")
+        Dim Del As String = Row.Groups(1).Value
         Assert.Contains("<a href=""ValviNix_UserGrade.aspx?ActionType=Del&UserGradeID=" & Del & """>删除</a>", B.Page)
+        Dim Modify As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Member
+        B.GetPage(Modify)
+        B.Submit(Modify, "ValviNixUserGrade", Row.Groups(2).Value, "Submit_Update", "修改资料")
+        Assert.Contains("Selected>" & Name & "</Option>", B.GetPage(Modify))
         Assert.Contains("删除用户等级成功", B.GetPage("ValviNix_UserGrade.aspx?ActionType=Del&UserGradeID=" & Del))
         Assert.DoesNotContain(Name, B.GetPage("ValviNix_UserGrade.aspx"))
+        Assert.DoesNotContain("Selected>版主</Option>", B.GetPage(Modify))
+        M = New Browser
+        M.Login(Member, "secret12")
+        Assert.DoesNotContain("UserAction", M.GetPage("ValviNixPostings.aspx?Action=DelTopic&ForumID=2&TopicID=" & Topic))
     End Sub
 
     <Fact>
@@ -214,6 +226,9 @@ Public Class AdminPart2Tests
         Dim ID As String = Regex.Match(B.Submit("ValviNix_User.aspx", "UserName", Name, "Submit_Search", "搜索"), "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value
         Assert.Contains("操作成功", B.Submit("ValviNix_User.aspx", "UserID", ID, "UserAction", "2", "ValviNixUserGroup", "7", "Submit_Action", "执行"))
         Assert.Matches("<td>" & Name & "</td>(<td>[^<]*</td>){4}<td>7</td>", B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1"))
+        Dim M As New Browser
+        Assert.Contains("登陆成功", M.Login(Name, "secret12"))
+        Assert.DoesNotContain("var UserID=0;", M.GetPage("IxneTro.aspx"))
     End Sub
 
     <Fact>

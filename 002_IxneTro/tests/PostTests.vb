@@ -64,6 +64,13 @@ Public Class PostTests
         Assert.Contains("ValviNixNewVote.aspx?ForumID=2", Page)
         Assert.Contains("ValviNixShowPost.aspx?ForumID=2&TopicID=" & First & """>List one " & Mark, Page)
         Assert.Matches("主题数<b>[1-9]\d*</b>", Page)
+        Do While Page.Contains("页次：<b>1</b>/<b>1</b>页")
+            NewTopic(B, "List more " & Mark, "more")
+            Page = B.GetPage("ValviNixTopicList.aspx?ForumID=2")
+        Loop
+        Dim Second As String = Regex.Match(B.GetPage("ValviNixTopicList.aspx?ForumID=2&Page=2"), "TopicID=\d+"">").Value
+        B.GetPage("ValviNixTopicList.aspx?ForumID=2")
+        Assert.Contains(Second, B.Post("ValviNixTopicList.aspx?ForumID=2", "Page", "2", "submit", "Go"))
         Assert.Contains("本论坛为认证论坛", New Browser().GetPage("ValviNixTopicList.aspx?ForumID=3"))
         Assert.Contains("本论坛为认证论坛", B.GetPage("ValviNixTopicList.aspx?ForumID=3"))
     End Sub
@@ -71,9 +78,10 @@ Public Class PostTests
     <Fact>
     Public Sub ThreadShowsUbbAsHtmlAndAMemberRepliesInTheQuickBox()
         Dim B As Browser = Member()
-        Dim Topic As String = NewTopic(B, "Thread topic", "Some [b]bold[/b] and [i]slanted[/i] words")
+        Dim Topic As String = NewTopic(B, "Thread <b> & topic", "Some [b]bold[/b] and [i]slanted[/i] words")
         Dim Path As String = "ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic
         Dim Page As String = B.GetPage(Path)
+        Assert.Contains("<b>Thread &lt;b&gt; &amp; topic</b>", Page)
         Assert.Contains("Some <b>bold</b> and <i>slanted</i> words", Page)
         Assert.Contains("ValviNixPostings.aspx?Action=LockTopic&amp;ForumID=2&amp;TopicID=" & Topic, Page)
         Assert.Contains("快速回复", Page)
@@ -127,9 +135,12 @@ Public Class PostTests
     <Fact>
     Public Sub AuthorEditsThePostButAnotherMemberCannot()
         Dim B As Browser = Member()
-        Dim Topic As String = NewTopic(B, "Edit me", "old text")
+        Dim Topic As String = NewTopic(B, "Edit me", "old text </textarea> kept &lt;b&gt;")
         Dim Path As String = Regex.Match(B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic), "ValviNixEditPost\.aspx\?[^""]*").Value.Replace("&amp;", "&")
         Assert.Contains("old text", B.GetPage(Path))
+        B.Submit(Path, "Submit_Post", "发 表")
+        Assert.Contains("<div>old text </textarea> kept &lt;b&gt;</p>", B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic))
+        B.GetPage(Path)
         B.Post(Path, "Title", "Edited title", "MyValviNixEditor", "new text", "Expression", "1.gif", "Submit_Post", "发 表")
         Dim Page As String = B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic)
         Assert.Contains("new text", Page)

@@ -560,9 +560,9 @@ Namespace Controls
             Else
                 Title.Text = EditPost.Title
                 If _ForumConfig.ValviNixForum(17) = "1" Then
-                    MyValviNixEditor.Text = Ubb2Html(EditPost.Content)
+                    MyValviNixEditor.Text = HttpUtility.HtmlEncode(Ubb2Html(EditPost.Content))
                 Else
-                    MyValviNixEditor.Text = EditPost.Content
+                    MyValviNixEditor.Text = HttpUtility.HtmlEncode(EditPost.Content)
                 End If
             End If
             EditPost = Nothing

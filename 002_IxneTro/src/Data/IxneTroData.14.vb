@@ -106,8 +106,8 @@ Partial Public Class IxneTroData
 
         If ValviNix_Tag = 0 Then
             ' The strict less-than skips the rank being deleted and any rank sharing its
-            ' LeastPost.
-            ValviNix_Str = "Select Top 1 UserGrade,UserGradeName,UserGradePic From [ValviNixUserGrade] Where LeastPost<" & ValviNix_LeastPost & " Order By LeastPost Desc"
+            ' LeastPost; the special ranks (LeastPost -1) are left out.
+            ValviNix_Str = "Select Top 1 UserGrade,UserGradeName,UserGradePic From [ValviNixUserGrade] Where LeastPost<" & ValviNix_LeastPost & " And Not LeastPost=-1 Order By LeastPost Desc"
             ValviNix_Cmd = New OleDbCommand(ValviNix_Str, ForumConfig.Conn)
             ValviNix_Reader = ValviNix_Cmd.ExecuteReader()
             If ValviNix_Reader.Read Then

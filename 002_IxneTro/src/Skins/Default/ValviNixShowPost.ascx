@@ -8,7 +8,7 @@
 <asp:Repeater ID="ValviNixShowPost" runat="server"><ItemTemplate>
 <tr><td><a name="<%# DataBinder.Eval(Container.DataItem, "PostID") %>"></a>
 <a href="ValviNixShowUser.aspx?UserName=<%# DataBinder.Eval(Container.DataItem, "UserName") %>"><%# DataBinder.Eval(Container.DataItem, "UserName") %></a>（<%# DataBinder.Eval(Container.DataItem, "UserGroup") %>，金钱 <%# DataBinder.Eval(Container.DataItem, "UserMoney") %>，经验 <%# DataBinder.Eval(Container.DataItem, "UserExperience") %>）
-发表于 <%# DataBinder.Eval(Container.DataItem, "PublicTime") %>：<b><%# DataBinder.Eval(Container.DataItem, "Topic") %></b>
+发表于 <%# DataBinder.Eval(Container.DataItem, "PublicTime") %>：<b><%# HttpUtility.HtmlEncode(DataBinder.Eval(Container.DataItem, "Topic")) %></b>
 <div><%# DataBinder.Eval(Container.DataItem, "Content") %></div>
 <div><%# DataBinder.Eval(Container.DataItem, "UserSign") %></div>
 <a href="ValviNixReply.aspx?ForumID=<%# DataBinder.Eval(Container.DataItem, "ForumID") %>&TopicID=<%# DataBinder.Eval(Container.DataItem, "RootID") %>&ReplyID=<%# DataBinder.Eval(Container.DataItem, "PostID") %>">回复</a>

@@ -6,7 +6,7 @@
 </tr></table>
 <table width="100%" border="1" cellpadding="3">
 <tr><th>主题</th><th>作者</th><th>回复/阅读</th><th>状态</th><th>最后发表</th></tr>
-<asp:Repeater ID="ValviNixTopicList" runat="server"><ItemTemplate>
+<asp:Repeater ID="ValviNixTopicList" runat="server" EnableViewState="False"><ItemTemplate>
 <tr><td><a href="ValviNixShowPost.aspx?ForumID=<%# DataBinder.Eval(Container.DataItem, "ForumID") %>&TopicID=<%# DataBinder.Eval(Container.DataItem, "TopicID") %>"><%# DataBinder.Eval(Container.DataItem, "Title") %></a> <%# DataBinder.Eval(Container.DataItem, "PageList") %></td>
 <td><a href="ValviNixShowUser.aspx?UserName=<%# DataBinder.Eval(Container.DataItem, "TopicAuthor") %>"><%# DataBinder.Eval(Container.DataItem, "TopicAuthor") %></a><br><%# DataBinder.Eval(Container.DataItem, "PublicTime") %></td>
 <td><%# DataBinder.Eval(Container.DataItem, "ReplyCount") %>/<%# DataBinder.Eval(Container.DataItem, "ReadCount") %></td>
