@@ -33,7 +33,7 @@ namespace ElsaFen.Tests
 				return reader.ReadToEnd();
 		}
 
-		/// <summary>Uploads a file through a freshly got example page; returns the page that answers.</summary>
+		/// <summary>Gets the upload page Upload.aspx, posts its form back with the file; returns the page that answers.</summary>
 		static string Upload(string fileName, byte[] content)
 		{
 			string page = Send("Upload.aspx"), boundary = "----ElsaFen" + Guid.NewGuid().ToString("N");

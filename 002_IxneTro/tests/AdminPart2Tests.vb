@@ -232,19 +232,6 @@ Public Class AdminPart2Tests
     End Sub
 
     <Fact>
-    Public Sub ALockedRangeRefusesOnlyItsOwnAddresses()
-        Dim B As Browser = AdminTests.Admin()
-        B.GetPage("ValviNix_LockIP.aspx")
-        B.Post("ValviNix_LockIP.aspx", "BeginIP", "127.0.0.50", "EndIP", "127.0.0.60", "Submit", "限制")
-        Try
-            Assert.Contains("论坛首页", New Browser().GetPage("IxneTro.aspx"))
-        Finally
-            Dim ID As String = Regex.Match(B.GetPage("ValviNix_LockIP.aspx"), "value=""(\d+)""></td><td>\d+</td><td>127.0.0.50<").Groups(1).Value
-            B.Post("ValviNix_LockIP.aspx", "ID", ID, "Submit_UnLock", "解除限制")
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub DeletingMembersAwayForDaysWithNoneAwayIsDone()
         For Each Member As String() In {({"alice", "alice123"}), ({"bob", "bob12345"})}
             Call New Browser().Login(Member(0), Member(1))
@@ -418,14 +405,14 @@ Public Class AdminPart2Tests
         Dim B As Browser = AdminTests.Admin()
         Try
             B.GetPage("ValviNix_LockIP.aspx")
-            Assert.Contains("限制IP<b>10.1.2.0--10.1.2.255</b>成功", B.Post("ValviNix_LockIP.aspx", "BeginIP", "10.1.2.0", "EndIP", "10.1.2.255", "Submit", "限制"))
+            Assert.Contains("限制IP<b>127.0.0.50--127.0.0.60</b>成功", B.Post("ValviNix_LockIP.aspx", "BeginIP", "127.0.0.50", "EndIP", "127.0.0.60", "Submit", "限制"))
             B.GetPage("ValviNix_LockIP.aspx")
             Assert.Contains("请输入结束IP", B.Post("ValviNix_LockIP.aspx", "BeginIP", "10.0.0.1", "EndIP", "", "Submit", "限制"))
             Assert.Contains("论坛首页", New Browser().GetPage("IxneTro.aspx"))
             B.GetPage("ValviNix_LockIP.aspx")
             B.Post("ValviNix_LockIP.aspx", "BeginIP", "127.0.0.1", "EndIP", "127.0.0.1", "Submit", "限制")
             Assert.Contains("您的IP已被管理员锁定", New Browser().GetPage("IxneTro.aspx"))
-            Assert.Contains("<td>10.1.2.0</td><td>10.1.2.255</td>", B.GetPage("ValviNix_LockIP.aspx"))
+            Assert.Contains("<td>127.0.0.50</td><td>127.0.0.60</td>", B.GetPage("ValviNix_LockIP.aspx"))
             Assert.Contains("<td>127.0.0.1</td><td>127.0.0.1</td>", B.Page)
         Finally
             Dim IDs As New List(Of String)

@@ -103,8 +103,9 @@ Public Class AdminTests
         Dim B As Browser = Admin()
         Dim Name As String = "M" & Guid.NewGuid.ToString("N").Substring(0, 8)
         For Each Row As String In {"A", "B"}
-            B.GetPage("ValviNix_Menu.aspx?ActionType=Add")
-            Assert.Contains("添加论坛菜单", B.Post("ValviNix_Menu.aspx?ActionType=Add", "MenuName", Name & Row, "MenuUrl", "ValviNix_" & Name & ".aspx", "MenuKey", "7", "IsShow", "0", "ClassOrders", "3", "Submit", "提交"))
+            ' The class list's own form comes first on the page: the menu form alone is submitted.
+            B.Page = B.GetPage("ValviNix_Menu.aspx?ActionType=Add").Substring(B.Page.IndexOf("id=""Form1"""))
+            Assert.Contains("添加论坛菜单", B.Submit("ValviNix_Menu.aspx?ActionType=Add", "MenuName", Name & Row, "MenuUrl", "ValviNix_" & Name & ".aspx", "MenuKey", "7", "ClassOrders", "3", "Submit", "提交"))
         Next
         B.GetPage("ValviNix_Menu.aspx?ActionType=Add")
         Assert.Contains("菜单关键代码必须为数字", B.Post("ValviNix_Menu.aspx?ActionType=Add", "MenuName", Name, "MenuKey", "x", "IsShow", "1", "ClassOrders", "3", "Submit", "提交"))

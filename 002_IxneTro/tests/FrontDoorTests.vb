@@ -103,17 +103,13 @@ Public Class FrontDoorTests
     <Fact>
     Public Sub ChoosingASkinSetsItsCookieAndOpensHome()
         Dim B As New Browser
-        Assert.Contains("默认版面", B.GetPage("ValviNixSkinSelect.aspx?SkinID=1"))
-        Assert.Equal("1", B.Cookies.GetCookies(New Uri(Browser.BaseUrl))("ValviNixSkin").Value)
-    End Sub
-
-    <Fact>
-    Public Sub ChoosingTheSecondSkinLinksItsStyleSheetAndColoursAndTheFirstBringsThemBack()
-        Dim B As New Browser
         Dim SkinID As String = Text.RegularExpressions.Regex.Match(B.GetPage("IxneTro.aspx"), "<option value=""(\d+)"">绿色模板</option>").Groups(1).Value
         Dim Page As String = B.GetPage("ValviNixSkinSelect.aspx?SkinID=" & SkinID)
         Assert.Contains("href=""Skins/Default/green.css""", Page)
         Assert.Contains("var IxneTroColors='#E0F0D8';", Page)
-        Assert.Contains("href=""Skins/Default/style.css""", B.GetPage("ValviNixSkinSelect.aspx?SkinID=1"))
+        Page = B.GetPage("ValviNixSkinSelect.aspx?SkinID=1")
+        Assert.Contains("默认版面", Page)
+        Assert.Contains("href=""Skins/Default/style.css""", Page)
+        Assert.Equal("1", B.Cookies.GetCookies(New Uri(Browser.BaseUrl))("ValviNixSkin").Value)
     End Sub
 End Class

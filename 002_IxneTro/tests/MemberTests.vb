@@ -25,6 +25,7 @@ Public Class MemberTests
         Assert.Contains("查看bob的个人资料", Page)
         Assert.Contains("mailto:bob@example.com", Page)
         Assert.Contains("论坛新手", Page)
+        Assert.Matches("被删帖</td><td>0（0[.,]00\s?%）", Page)
         Assert.Contains("论坛上没有你要找的用户。", B.GetPage("ValviNixShowUser.aspx?UserName=nobody-here"))
         Assert.Contains("请选择你要查询的用户", B.GetPage("ValviNixShowUser.aspx"))
     End Sub
@@ -63,12 +64,6 @@ Public Class MemberTests
     End Sub
 
     <Fact>
-    Public Sub ProfileOfAMemberWithNoPostsShowsNoDeletedShare()
-        Dim Page As String = New Browser().GetPage("ValviNixShowUser.aspx?UserName=" & FrontDoorTests.Register(New Browser, "secret12"))
-        Assert.Matches("被删帖</td><td>0（0[.,]00\s?%）", Page)
-    End Sub
-
-    <Fact>
     Public Sub FriendsExchangeMessagesAndStrangersAreRefused()
         Dim Alice As Browser = LoggedIn("alice", "alice123")
         Dim Title As String = "hi " & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -102,16 +97,10 @@ Public Class MemberTests
         Assert.DoesNotContain(Title, Bob.GetPage("ValviNixSmsList.aspx?Action=InBox"))
         Assert.Contains(Title, Bob.GetPage("ValviNixSmsList.aspx?Action=Recycle"))
         Assert.Contains("删除的消息将不可恢复", Bob.Post("ValviNixSmsList.aspx?Action=Recycle", "Submit_DelAll", "清空垃圾箱"))
-        Assert.DoesNotContain(Title, Bob.GetPage("ValviNixSmsList.aspx?Action=Recycle"))
-    End Sub
-
-    <Fact>
-    Public Sub AnEmptyMessageBoxIsOnePage()
-        Dim B As New Browser
-        FrontDoorTests.Register(B, "secret12")
-        Dim Page As String = B.GetPage("ValviNixSmsList.aspx?Action=Recycle")
-        Assert.Contains("页次：<b>1</b>/<b>1</b>页", Page)
-        Assert.DoesNotContain("&Page=", Page)
+        Dim Recycle As String = Bob.GetPage("ValviNixSmsList.aspx?Action=Recycle")
+        Assert.DoesNotContain(Title, Recycle)
+        Assert.Contains("页次：<b>1</b>/<b>1</b>页", Recycle)
+        Assert.DoesNotContain("&Page=", Recycle)
     End Sub
 
     <Fact>

@@ -208,13 +208,19 @@ Public Class PostTests
         Dim Title As String = "Repair me " & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim Topic As String = NewTopic(B, Title, "words")
         Dim Path As String = "ValviNixReply.aspx?ForumID=2&TopicID=" & Topic
+        Dim Other As New Browser
+        Dim Name As String = FrontDoorTests.Register(Other, "secret12")
         For Each Text As String In {"one reply", "two replies"}
-            B.GetPage(Path)
-            B.Post(Path, "MyValviNixEditor", Text, "Expression", "1.gif", "Submit_Post", "发 表")
+            Other.GetPage(Path)
+            Other.Post(Path, "MyValviNixEditor", Text, "Expression", "1.gif", "Submit_Post", "发 表")
         Next
-        Dim Admin As New Browser
-        Admin.Login("admin", "admin123")
+        ' Deleting the replier's posts in bulk leaves the topic's reply count at 2.
+        Dim Admin As Browser = AdminTests.Admin()
+        Admin.GetPage("ValviNix_AllDel.aspx")
+        Admin.Post("ValviNix_AllDel.aspx", "UserName", Name, "ForumID2", "2", "Submit_UserName", "删除")
+        Dim Row As String = "TopicID=" & Topic & """>" & Title & "(?:(?!</tr>)[\s\S])*<td>"
+        Assert.Matches(Row & "2/", Admin.GetPage("ValviNixTopicList.aspx?ForumID=2"))
         Assert.Contains("操作成功", Moderate(Admin, "Repair", Topic))
-        Assert.Matches("TopicID=" & Topic & """>" & Title & "(?:(?!</tr>)[\s\S])*<td>2/", Admin.GetPage("ValviNixTopicList.aspx?ForumID=2"))
+        Assert.Matches(Row & "0/", Admin.GetPage("ValviNixTopicList.aspx?ForumID=2"))
     End Sub
 End Class

@@ -176,7 +176,7 @@ Public Interface IIxneTroData
     ''' </summary>
     Function ValviNixSaveUpLoad(ByVal ValviNixUpFile As ValviNixUpFile) As Integer
     ''' <summary>
-    ''' The upload row FileID with its FileName, or Nothing when there is no such row.
+    ''' The FileName of upload row FileID, or Nothing when there is no such row.
     ''' </summary>
     Function ValviNixGetUpFile(ByVal FileID As Integer) As ValviNixUpFile
 

@@ -49,16 +49,18 @@ Public Class ValviNixSplitPage2
         Dim I, PageCount As Integer
 
         ' This uses the same fallback to 20 per page and the same round-up as the topic bar: 41
-        ' posts at 20 per page give 3 pages, and no posts give 1.
+        ' posts at 20 per page give 3 pages.
         If _EveryPage = 0 Then _EveryPage = 20
 
-        If _TotalRec Mod _EveryPage = 0 AndAlso _TotalRec > 0 Then
+        If _TotalRec Mod _EveryPage = 0 Then
             pageCount = _TotalRec \ _EveryPage
         Else
             pageCount = _TotalRec \ _EveryPage + 1
         End If
 
 
+        ' With no records the page count is 0, so the loop below emits nothing and only the count
+        ' is shown.
         If _CurrentPage > pageCount Then _CurrentPage = pageCount
         If _CurrentPage < 1 Then _CurrentPage = 1
 

@@ -161,17 +161,16 @@ Partial Public Class IxneTroData
         Return ReturnValue
     End Function
     ''' <summary>
-    ''' The upload row FileID with its FileName, or Nothing when there is no such row.
+    ''' The FileName of upload row FileID, or Nothing when there is no such row.
     ''' </summary>
     Public Function ValviNixGetUpFile(ByVal FileID As Integer) As ValviNixUpFile Implements IIxneTroData.ValviNixGetUpFile
         Dim ValviNixUpFile As ValviNixUpFile = Nothing
-        Dim ValviNixDataCommand As New OleDb.OleDbCommand("Select FileID,FileName From [ValviNixUpFile] Where FileID=?", ValviNixCheck.ForumConfig.Conn)
+        Dim ValviNixDataCommand As New OleDb.OleDbCommand("Select FileName From [ValviNixUpFile] Where FileID=?", ValviNixCheck.ForumConfig.Conn)
         ValviNixDataCommand.Parameters.Add(New OleDb.OleDbParameter("@FileID", FileID))
         Dim ValviNixDataRead As OleDb.OleDbDataReader = ValviNixDataCommand.ExecuteReader()
         If ValviNixDataRead.Read() Then
             ValviNixUpFile = New ValviNixUpFile
-            ValviNixUpFile.FileID = ValviNixDataRead.GetInt32(0)
-            ValviNixUpFile.FileName = ValviNixDataRead.GetString(1)
+            ValviNixUpFile.FileName = ValviNixDataRead.GetString(0)
         End If
         ValviNixDataRead.Close()
         ValviNixDataCommand.Dispose()
