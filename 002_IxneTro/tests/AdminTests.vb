@@ -104,7 +104,8 @@ Public Class AdminTests
         Dim Name As String = "M" & Guid.NewGuid.ToString("N").Substring(0, 8)
         For Each Row As String In {"A", "B"}
             ' The class list's own form comes first on the page: the menu form alone is submitted.
-            B.Page = B.GetPage("ValviNix_Menu.aspx?ActionType=Add").Substring(B.Page.IndexOf("id=""Form1"""))
+            B.GetPage("ValviNix_Menu.aspx?ActionType=Add")
+            B.Page = B.Page.Substring(B.Page.IndexOf("id=""Form1"""))
             Assert.Contains("添加论坛菜单", B.Submit("ValviNix_Menu.aspx?ActionType=Add", "MenuName", Name & Row, "MenuUrl", "ValviNix_" & Name & ".aspx", "MenuKey", "7", "ClassOrders", "3", "Submit", "提交"))
         Next
         B.GetPage("ValviNix_Menu.aspx?ActionType=Add")
