@@ -6,6 +6,6 @@
 <ValviNix:ValviNixForumNav ID="MyValviNixForumNav" runat="server" />
 <ValviNix:ValviNixMessage ID="MyValviNixMessage" runat="server" />
 <ValviNix:ValviNixFriends ID="MyValviNixFriends" runat="server" Template="ValviNixFriends.ascx" ControlName="ValviNixFriends" />
-<ValviNix:ValviNixSplitPage ID="MyValviNixSplitPage" runat="server" DefaultText="好友数" />
+<ValviNix:ValviNixSplitPage ID="MyValviNixSplitPage" runat="server" DefaultText="好友数" SplitType="1" />
 </form>
 <ValviNix:ValviNixFooter ID="MyValviNixFooter" runat="server" />

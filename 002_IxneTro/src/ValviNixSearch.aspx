@@ -7,6 +7,6 @@
 <ValviNix:ValviNixMessage ID="MyValviNixMessage" runat="server" />
 <ValviNix:ValviNixSearch ID="MyValviNixSearch" runat="server" Template="ValviNixSearch.ascx" />
 <ValviNix:ValviNixQueryResult ID="MyValviNixQueryResult" runat="server" Template="ValviNixQueryResult.ascx" ControlName="ValviNixQueryResult" />
-<ValviNix:ValviNixSplitPage ID="MyValviNixSplitPage" runat="server" DefaultText="主题数" />
+<ValviNix:ValviNixSplitPage ID="MyValviNixSplitPage" runat="server" DefaultText="主题数" SplitType="1" />
 </form>
 <ValviNix:ValviNixFooter ID="MyValviNixFooter" runat="server" />

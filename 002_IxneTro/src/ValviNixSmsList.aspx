@@ -6,6 +6,6 @@
 <ValviNix:ValviNixForumNav ID="MyValviNixForumNav" runat="server" />
 <ValviNix:ValviNixMessage ID="MyValviNixMessage" runat="server" />
 <ValviNix:ValviNixSmsList ID="MyValviNixSmsList" runat="server" Template="ValviNixSmsList.ascx" ControlName="ValviNixSmsList" />
-<ValviNix:ValviNixSplitPage ID="MyValviNixSplitPage" runat="server" DefaultText="短消息数" />
+<ValviNix:ValviNixSplitPage ID="MyValviNixSplitPage" runat="server" DefaultText="短消息数" SplitType="1" />
 </form>
 <ValviNix:ValviNixFooter ID="MyValviNixFooter" runat="server" />

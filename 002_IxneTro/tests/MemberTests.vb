@@ -186,6 +186,20 @@ Public Class MemberTests
     End Sub
 
     <Fact>
+    Public Sub SearchResultsPageByLinksWithoutAGoBox()
+        Dim B As Browser = LoggedIn("alice", "alice123")
+        Dim Word As String = "p" & Guid.NewGuid().ToString("N").Substring(0, 9), Page As String
+        Do
+            PostTests.NewTopic(B, "Paged " & Word, "text")
+            Page = Search(B, "keyword", Word, "sType", "2", "pSearch", "1")
+        Loop While Page.Contains("/<b>1</b>页")
+        Assert.DoesNotContain("name=Page", Page)
+        Dim Second As String = Regex.Match(B.GetPage(Regex.Match(Page, "href='(ValviNixSearch\.aspx\?[^']*&Page=2)'").Groups(1).Value), "TopicID=\d+"">Paged").Value
+        Assert.NotEqual("", Second)
+        Assert.DoesNotContain(Second, Page)
+    End Sub
+
+    <Fact>
     Public Sub PagesWithLittleCodeOpen()
         Dim B As New Browser
         For Each Path As String In {"ValviNixHelp.aspx", "ValviNixEvent.aspx", "ValviNixBaseModify.aspx"}
