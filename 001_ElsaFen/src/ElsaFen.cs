@@ -48,7 +48,7 @@ namespace ElsaFen
 			this.Controls.Add (new LiteralControl("<DIV id=Setupload style='display:none'>设置上传的个数"+
 				"<input type='text' value='1' name='upcount' style='width:40'>"
 				+"<input type='button' name='Button' onClick='setid();' value='设定'>"+
-				"(每次可以设置同时上传<font color='#FF0000'>5</font>个文件)</div>"));
+				"(每次可以设置同时上传<font color='#FF0000'>5</font>个文件)</div><div id='upid'></div>"));
 			this.Controls.Add(htmlInputFile);
 			this.Controls.Add(button);
 			this.Controls.Add(label );
@@ -125,6 +125,7 @@ namespace ElsaFen
 						else{
 							for(i=1;i<=window.form.upcount.value;i++)
 								str+='文件'+i+':<input type=""file"" name=""file'+i+'"" style=""width:200""><br>';
+						document.getElementById(""upid"").innerHTML=str;
 
 						var num=i*16
 						var obj=parent.document.getElementById(""UpLoadFrame"");
@@ -204,8 +205,9 @@ namespace ElsaFen
 		#region 方法
 		private bool CheckFileExt(string FileExt)
 		{             //检查文件扩展名是否合法
-			// Substring matches, so ".aspx" is also caught by ".asp". These extensions are refused
-			// even if listed in Extension.
+			// Substring matches, so ".aspx" is also caught by ".asp". These extensions are refused,
+			// in either case, even if listed in Extension.
+			FileExt = FileExt.ToLower();
 			if (FileExt.IndexOf(".asp") >= 0 || FileExt.IndexOf(".aspx") >= 0 || FileExt.IndexOf(".asa") >= 0)
 				return false;
 
@@ -219,9 +221,9 @@ namespace ElsaFen
 			int i = 0;
 			for (i=0; i<allowedExts.Length; i++)
 			{
-				// An exact, case-sensitive match with no trimming: "JPG" will not match "jpg", and
+				// A case-insensitive match with no trimming: "JPG" matches "jpg", but
 				// "gif, jpg" yields " jpg".
-				if (FileExt==allowedExts[i])
+				if (String.Compare(FileExt, allowedExts[i], true) == 0)
 					return true;
 			}
 			return false;

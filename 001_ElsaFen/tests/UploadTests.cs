@@ -71,6 +71,7 @@ namespace ElsaFen.Tests
 			Assert.Contains("请选择你要上传的文件，[", Upload("", new byte[0]));
 			Assert.Contains("上传的文件大小超过了限制", Upload("big.txt", new byte[100 * 1024 + 1]));
 			Assert.DoesNotContain("重新上传", Upload("limit.gif", new byte[100 * 1024]));
+			Assert.DoesNotContain("重新上传", Upload("PHOTO.JPG", new byte[] { 1 }));
 			foreach (string name in new[] { "a.exe", "a.asp", "noext" })
 				Assert.Contains("该版面限制了不能上传此类型的文件", Upload(name, new byte[] { 1 }));
 		}
