@@ -193,6 +193,9 @@ Public Class MemberTests
             PostTests.NewTopic(B, "Paged " & Word, "text")
             Page = Search(B, "keyword", Word, "sType", "2", "pSearch", "1")
         Loop While Page.Contains("/<b>1</b>页")
+        ' The board lists the topics of one second oldest first: after a second, the topics that later tests make come
+        ' before these twenty-odd on the board's first page.
+        Threading.Thread.Sleep(1000)
         Assert.DoesNotContain("name=Page", Page)
         Dim Second As String = Regex.Match(B.GetPage(Regex.Match(Page, "href='(ValviNixSearch\.aspx\?[^']*&Page=2)'").Groups(1).Value), "TopicID=\d+"">Paged").Value
         Assert.NotEqual("", Second)

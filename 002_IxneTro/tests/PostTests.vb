@@ -68,6 +68,9 @@ Public Class PostTests
             NewTopic(B, "List more " & Mark, "more")
             Page = B.GetPage("ValviNixTopicList.aspx?ForumID=2")
         Loop
+        ' The board lists the topics of one second oldest first: after a second, the topics that later tests make come
+        ' before these on its first page.
+        Threading.Thread.Sleep(1000)
         Dim Second As String = Regex.Match(B.GetPage("ValviNixTopicList.aspx?ForumID=2&Page=2"), "TopicID=\d+"">").Value
         B.GetPage("ValviNixTopicList.aspx?ForumID=2")
         Assert.Contains(Second, B.Post("ValviNixTopicList.aspx?ForumID=2", "Page", "2", "submit", "Go"))
