@@ -16,13 +16,13 @@ Imports System.Web.Caching
 
 Namespace Data
 
-#Region "Òþ˽Êý¾Ý"
-    'Òþ˽Êý¾Ý
+#Region "隐私数据"
+    '隐私数据
     Partial Public Class IxneTroData
         Implements IIxneTroData
 
-#Region "¶ÌÏûÏ¢"
-        ' ¶ÌÏûÏ¢ÁÐ±í
+#Region "短消息"
+        ' 短消息列表
         Public Function ValviNixSmsList(ByVal UserName As String, ByVal Action As String, ByVal MaxList As Integer, ByVal CurrentPage As Integer, ByVal PageSize As Integer) As Components.ValviNixSmsList Implements Components.IIxneTroData.ValviNixSmsList
             Dim coll As New Components.ValviNixSmsList
             Dim SmsInfo As Components.ValviNixSms
@@ -144,8 +144,8 @@ Namespace Data
         End Function
 #End Region
 
-#Region "ºÃÓÑ"
-        '6.ºÃÓÑÁÐ±í
+#Region "好友"
+        '6.好友列表
         Public Function ValviNixFriendList(ByVal FGroupID As Integer, ByVal UserName As String) As Components.ValviNixFriends Implements Components.IIxneTroData.ValviNixFriendList
             Dim coll As New Components.ValviNixFriends
             Dim FriendInfo As Components.ValviNixFriend
@@ -179,7 +179,7 @@ Namespace Data
             Return coll
         End Function
 
-        '7.·â×°Ò»¸öÅÐ¶ÏÊÇ²»ÊÇºÃÓÑµÄº¯Êý»¹ÓÐ¶ÌÏûÏ¢ÕâÀïÒ²»¹ÓÐ
+        '7.封装一个判断是不是好友的函数还有短消息这里也还有
         Public Function ValviNixIsFriend(ByVal UserName As String, ByVal FriendName As String) As Boolean Implements Components.IIxneTroData.ValviNixIsFriend
             _SQLQuery = _SQLQuery + 1
 
@@ -216,7 +216,7 @@ Namespace Data
 
 #End Region
 
-#Region "°æ¿é ÌáÊ¾"
+#Region "版块 提示"
         Public Function ValviNixLists() As Components.ValviNixLists Implements Components.IIxneTroData.ValviNixLists
             Dim objCache As Cache
             objCache = HttpContext.Current.Cache
@@ -246,7 +246,7 @@ Namespace Data
 
 #End Region
 
-#Region "Ä¬ÈÏÈ«²¿Ï¢ÏØ"
+#Region "默认全部息县"
         Public Function GetDefaultInfo() As Components.IxneTro Implements Components.IIxneTroData.GetDefaultInfo
             Dim objCache As Cache
             objCache = HttpContext.Current.Cache
