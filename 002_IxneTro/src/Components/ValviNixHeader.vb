@@ -56,7 +56,7 @@ Namespace Components
             Get
                 ' SkinList and IxneTroColors go inside single-quoted JavaScript strings. UserID
                 ' and ForumID are written as bare numbers.
-                _Menu += "<script language=""JavaScript1.2"">var IxneTroSkinList='" & _SkinList & "';"
+                _Menu = "<script language=""JavaScript1.2"">var IxneTroSkinList='" & _SkinList & "';"
                 _Menu += vbLf
                 _Menu += "var IxneTroColors='" & _IxneTroColors & "';"
                 _Menu += vbLf
