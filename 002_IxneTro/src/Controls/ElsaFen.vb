@@ -11,7 +11,7 @@ Public Class ElsaFen
     Inherits Control
     Implements INamingContainer
 
-    Shared _ForumConfig As ForumConfig
+    Dim _ForumConfig As ForumConfig
     Dim _ControlType As Byte
     Dim UpLoadFile As HtmlInputFile
     Dim Submit As Button
@@ -41,6 +41,14 @@ Public Class ElsaFen
             If Right(_FilePath, 1) <> "/" Then _FilePath += "/"
         End Set
     End Property
+
+    ''' <summary>
+    ''' A postback looks up posted fields before the page's Load hands on the config; the
+    ''' children wait for it, and the page reads their fields after Load.
+    ''' </summary>
+    Protected Overrides Sub EnsureChildControls()
+        If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+    End Sub
 
     Protected Overrides Sub CreateChildControls()
         '取权限
