@@ -162,7 +162,7 @@ Namespace Controls
         Inherits Control
         Implements INamingContainer
 
-        Private Shared _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
+        Private _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
         Private _Template As String = "Images/ValviNix/Template/ValviNixAddForumMaster.ascx"
         Private _IsAdd As Boolean = False
         Private UserName, ReadMe As TextBox
@@ -196,6 +196,14 @@ Namespace Controls
                 _IsAdd = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         ''' <summary>
         ''' 创建子控件
@@ -382,7 +390,7 @@ Namespace Controls
         Inherits Control
         Implements INamingContainer
 
-        Private Shared _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
+        Private _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
         Private _Template As String = "Images/ValviNix/Template/ValviNixAddGrade.ascx"
         Private UserGradeName, LeastPost, UserGradePic As TextBox
         Private Submit_Add As Button
@@ -405,6 +413,14 @@ Namespace Controls
                 _Template = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         ''' <summary>
         ''' 创建子控件
@@ -504,7 +520,7 @@ Namespace Controls
         Inherits Control
         Implements INamingContainer
 
-        Private Shared _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
+        Private _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
         Private _Template As String = "Images/ValviNix/Template/ValviNixAdmin.ascx"
         Private _IsAdd As Boolean = True
         Private AdminName, AdminPassword, FrontUser As TextBox
@@ -537,6 +553,14 @@ Namespace Controls
                 _IsAdd = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         ''' <summary>
         ''' 创建子控件
