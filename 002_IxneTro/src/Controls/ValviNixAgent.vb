@@ -12,7 +12,7 @@ Namespace Controls
 Public Class ValviNixLockIPList
     Inherits Control
     Implements INamingContainer
-    Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+    Private _ForumConfig As ValviNixCheck.ForumConfig
     Private _Template As String = "Images/ValviNix/Template/ValviNixLockIPList.ascx"
     Private Submit_UnLock As Button
     Private _DataSource As ArrayList
@@ -81,7 +81,7 @@ End Class
 Public Class ValviNixAddMenu
     Inherits Control
     Implements INamingContainer
-    Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+    Private _ForumConfig As ValviNixCheck.ForumConfig
     Private _Template As String = "Images/ValviNix/Template/ValviNixAddMenu.ascx"
     Private MenuName As TextBox
     Private MenuUrl As TextBox
@@ -110,6 +110,14 @@ Public Class ValviNixAddMenu
             _IsModify = Value
         End Set
     End Property
+
+    ''' <summary>
+    ''' A postback looks up posted fields before the page's Load hands on the config; the
+    ''' children wait for it, and the page reads their fields after Load.
+    ''' </summary>
+    Protected Overrides Sub EnsureChildControls()
+        If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+    End Sub
 
     Protected Overrides Sub CreateChildControls()
         Dim ctrl As Control
@@ -151,7 +159,7 @@ Public Class ValviNixAddMenu
                 ErrMessages = "请输入菜单关键代码。"
             End If
             IsError = True
-        ElseIf Not _ForumConfig.ValviNixIsInteger(MenuKey.Text.Trim) Then
+        ElseIf Not _ForumConfig.ValviNixIsInteger(MenuKey.Text.Trim) OrElse CDbl(MenuKey.Text.Trim) > 255 Then
             If IsError Then
                 ErrMessages &= ",菜单关键代码必须为数字。"
             Else
@@ -223,7 +231,7 @@ End Class
 Public Class ValviNixMenuList
     Inherits Control
     Implements INamingContainer
-    Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+    Private _ForumConfig As ValviNixCheck.ForumConfig
     Private _Template As String = "Images/ValviNix/Template/ValviNixMenuList.ascx"
     Private _DataSource As Components.ValviNixMenus
     Private _ControlName As String
@@ -349,7 +357,7 @@ End Class
 Public Class ValviNixAddQuick
     Inherits Control
     Implements INamingContainer
-    Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+    Private _ForumConfig As ValviNixCheck.ForumConfig
     Private _Template As String = "Images/ValviNix/Template/ValviNixAddQuick.ascx"
     Private QuickName As TextBox
     Private QuickUrl As TextBox
@@ -379,6 +387,14 @@ Public Class ValviNixAddQuick
             _IsModify = Value
         End Set
     End Property
+
+    ''' <summary>
+    ''' A postback looks up posted fields before the page's Load hands on the config; the
+    ''' children wait for it, and the page reads their fields after Load.
+    ''' </summary>
+    Protected Overrides Sub EnsureChildControls()
+        If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+    End Sub
 
     Protected Overrides Sub CreateChildControls()
         Dim ctrl As Control
@@ -437,7 +453,7 @@ Public Class ValviNixAddQuick
                 ErrMessages = "请输入快捷方式图片宽度。"
             End If
             IsError = True
-        ElseIf Not _ForumConfig.ValviNixIsInteger(PicWidth.Text.Trim()) Then
+        ElseIf Not _ForumConfig.ValviNixIsInteger(PicWidth.Text.Trim()) OrElse CDbl(PicWidth.Text.Trim()) > 255 Then
             If IsError Then
                 ErrMessages &= ",快捷方式图片宽度必须为小于255的数字。"
             Else
@@ -453,7 +469,7 @@ Public Class ValviNixAddQuick
                 ErrMessages = "请输入快捷方式图片高度。"
             End If
             IsError = True
-        ElseIf Not _ForumConfig.ValviNixIsInteger(PicHeight.Text.Trim()) Then
+        ElseIf Not _ForumConfig.ValviNixIsInteger(PicHeight.Text.Trim()) OrElse CDbl(PicHeight.Text.Trim()) > 255 Then
             If IsError Then
                 ErrMessages &= ",快捷方式图片高度必须为小于255的数字。"
             Else
@@ -590,7 +606,7 @@ End Class
 Public Class ValviNixQuickList
     Inherits Control
     Implements INamingContainer
-    Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+    Private _ForumConfig As ValviNixCheck.ForumConfig
     Private _Template As String = "Images/ValviNix/Template/ValviNixQuickList.ascx"
     Private _DataSource As Components.ValviNixQuickLanuchs
     Private _ControlName As String
@@ -642,7 +658,7 @@ End Class
 Public Class ValviNixUpdate
     Inherits Control
     Implements INamingContainer
-    Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+    Private _ForumConfig As ValviNixCheck.ForumConfig
     Private _Template As String = "Images/ValviNix/Template/ValviNixUpdate.ascx"
     Private Submit_UpdateForum As Button
     Private Submit_UpdateAll As Button
@@ -687,7 +703,7 @@ End Class
 Public Class ValviNixUpdatePost
     Inherits Control
     Implements INamingContainer
-    Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+    Private _ForumConfig As ValviNixCheck.ForumConfig
     Private _Template As String = "Images/ValviNix/Template/ValviNixUpdatePost.ascx"
     Private Submit_Repair As Button
     Private BeginID As TextBox
