@@ -16,10 +16,9 @@ Namespace Controls
           Implements INamingContainer
 
           ''' <summary>
-          ''' Shared field: every instance and every request reads whichever config was assigned
-          ''' last in the application domain.
+          ''' Instance field: each control reads the config assigned to it for its own request.
           ''' </summary>
-          Private Shared _ForumConfig As ForumConfig '论坛配置
+          Private _ForumConfig As ForumConfig '论坛配置
           Private _Template As String = "Images/ValviNix/Template/ValviNixDataList.ascx" '模板路径
           Private _ControlName As String = "ValviNixDataList" '控件名称
           Private _DataSource As IxneTro.Components.ValviNixLists '数据表
@@ -111,11 +110,11 @@ Namespace Controls
                     End If
                End If
 
-               ' The duplicate check uses the name as typed, before the trimming and quote removal
+               ' The duplicate check uses the name after the same trimming and quote removal
                ' applied on save. It stops at the first match.
                For i As Integer = 0 To ValviNixLists.Count - 1
                     ValviNixList = CType(ValviNixLists(i), IxneTro.Components.ValviNixList)
-                    If ValviNixName.Text = ValviNixList.ValviNixName Then
+                    If ValviNixName.Text.Replace("'", "").Trim = ValviNixList.ValviNixName Then
                          IsError = True
                          If ValviNixErr <> "" Then
                               ValviNixErr &= "," & "此数据表已经存在，请选择其它数据表名。"
