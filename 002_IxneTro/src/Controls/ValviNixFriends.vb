@@ -16,9 +16,9 @@ Namespace Controls
         Private _ControlName As String
         Private _DataSource As Components.ValviNixFriends
         ''' <summary>
-        ''' This is Shared, so every instance reads the value set last by any instance.
+        ''' This is held per instance, so each control reads the value set on it.
         ''' </summary>
-        Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+        Private _ForumConfig As ValviNixCheck.ForumConfig
 
         Public WriteOnly Property Template() As String
             Set(ByVal Value As String)
@@ -40,6 +40,14 @@ Namespace Controls
                 _DataSource = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
             ' The skin prefix is added only when loading, so _Template keeps the value it was
