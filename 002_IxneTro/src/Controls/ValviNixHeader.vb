@@ -14,7 +14,7 @@ Namespace Controls
 
         Private Title As HtmlGenericControl, CssPath As System.Web.UI.WebControls.Literal
         Private _Template As String, _State As String
-        Private Shared _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
+        Private _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
         Public WriteOnly Property Template() As String
             Set(ByVal Value As String)
                 _Template = Value
@@ -32,6 +32,14 @@ Namespace Controls
                 _ForumConfig = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
 
