@@ -60,7 +60,7 @@ Namespace Controls
                 If _ParentID > 0 Then
                     If _ParentID = ValviNixJumpForum.ForumID Then _Selected = " Selected"
                 ElseIf _ParentID = -1 Then
-                    If ValviNixJumpForum.ForumID = HttpContext.Current.Request.QueryString("ForumID") Then _Selected = " Selected"
+                    If ValviNixJumpForum.ForumID.ToString() = HttpContext.Current.Request.QueryString("ForumID") Then _Selected = " Selected"
                 End If
                 If ValviNixJumpForum.ForumDepth = 0 Then
                     ValviNixForumHTML.Append("<option value=""" & ValviNixJumpForum.ForumID & """" & _Selected & ">╋" & HttpUtility.HtmlEncode(ValviNixJumpForum.ForumName) & "</option>")
