@@ -10,7 +10,7 @@ Namespace Controls
 
         Private _LineSize As Byte = 6
         Private _ControlName As String, _Template As String, _DataSource As Components.ValviNixLinks
-        Private Shared _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
+        Private _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
         Private LitValviNixLink As System.Web.UI.WebControls.Literal
 
         Public WriteOnly Property ForumConfig() As IxneTro.ValviNixCheck.ForumConfig
@@ -45,6 +45,14 @@ Namespace Controls
                 _ControlName = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
 
@@ -95,7 +103,7 @@ Namespace Controls
                     ValviNixLinkSb.Append("<TD align=""Center"" Width=""" & Per & "%"">")
                     If N < ValviNixPicLinkList.Count Then
                         ValviNixLink = CType(ValviNixPicLinkList(N), Components.ValviNixLink)
-                        ValviNixLinkSb.Append("<a href=""" & ValviNixLink.LinkUrl & """ Target=""_blank"" Title=""" & ValviNixLink.LinkName & "---" & ValviNixLink.LinkReadMe & """>" & ValviNixLink.LinkName & "</a>")
+                        ValviNixLinkSb.Append("<a href=""" & HttpUtility.HtmlEncode(ValviNixLink.LinkUrl) & """ Target=""_blank"" Title=""" & HttpUtility.HtmlEncode(ValviNixLink.LinkName & "---" & ValviNixLink.LinkReadMe) & """>" & HttpUtility.HtmlEncode(ValviNixLink.LinkName) & "</a>")
                     End If
                     ValviNixLinkSb.Append("</TD>")
                     N = N + 1
@@ -119,7 +127,7 @@ Namespace Controls
                     ValviNixLinkSb.Append("<TD align=""Center"" Width=""" & Per & "%"">")
                     If N < ValviNixTextLinkList.Count Then
                         ValviNixLink = CType(ValviNixTextLinkList(N), Components.ValviNixLink)
-                        ValviNixLinkSb.Append("<a href=""" & ValviNixLink.LinkUrl & """ Target=""_blank""><img src=""" & ValviNixLink.LogoUrl & """ Border=""0"" Height=""33"" Width=""88"" Title=""" & ValviNixLink.LinkName & "---" & ValviNixLink.LinkReadMe & """></a>")
+                        ValviNixLinkSb.Append("<a href=""" & HttpUtility.HtmlEncode(ValviNixLink.LinkUrl) & """ Target=""_blank""><img src=""" & HttpUtility.HtmlEncode(ValviNixLink.LogoUrl) & """ Border=""0"" Height=""33"" Width=""88"" Title=""" & HttpUtility.HtmlEncode(ValviNixLink.LinkName & "---" & ValviNixLink.LinkReadMe) & """></a>")
                     End If
                     ValviNixLinkSb.Append("</TD>")
                     N = N + 1
