@@ -12,10 +12,10 @@ Namespace Controls
         Implements System.Web.UI.INamingContainer
 
         ''' <summary>
-        ''' This field is Shared, so one value serves every instance in the application, and the
-        ''' last assignment wins for all requests.
+        ''' This field belongs to each instance, so every request keeps the value its own page
+        ''' assigned.
         ''' </summary>
-        Private Shared _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
+        Private _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
         ''' <summary>
         ''' The path is relative to the page. Template replaces it and must be set before child
         ''' controls are created.
