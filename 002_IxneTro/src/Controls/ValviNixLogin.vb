@@ -21,7 +21,7 @@ Namespace Controls
         Private _IsQuickLogin As Boolean = False
         Private _Template As String
 
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
 
         Public WriteOnly Property Template() As String
             Set(ByVal Value As String)
@@ -41,6 +41,14 @@ Namespace Controls
                 _IsQuickLogin = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
             If _Template = "" Then
