@@ -112,6 +112,11 @@ Public Class PostTests
         Dim Topic As String = NewTopic(B, "Which colour", "Pick one", "ValviNixNewVote.aspx", "Red" & vbCrLf & "Green" & vbCrLf & "Blue")
         Dim Page As String = B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic)
         Assert.Matches("Red</td><td>0 票[\s\S]*Green</td><td>0 票[\s\S]*Blue</td><td>0 票", Page)
+        ' The board allows ten options; the lines past the tenth are left out.
+        Topic = NewTopic(B, "Which number", "Pick one", "ValviNixNewVote.aspx", String.Join(vbCrLf, Enumerable.Range(1, 12).Select(Function(N) "N" & N)))
+        Page = B.GetPage("ValviNixShowPost.aspx?ForumID=2&TopicID=" & Topic)
+        Assert.Contains("N10</td>", Page)
+        Assert.DoesNotContain("N11</td>", Page)
         NewTopic(B, "No options", "none", "ValviNixNewVote.aspx", "")
         Assert.Contains("投票内容不能为空，请输入投票内容。", B.Page)
     End Sub

@@ -39,7 +39,7 @@ Namespace Controls
             End Set
         End Property
 
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
         WriteOnly Property [ForumConfig]() As ForumConfig
             Set(ByVal Value As ForumConfig)
                 _ForumConfig = Value
@@ -49,6 +49,14 @@ Namespace Controls
         Dim Submit_Post As Object 'ImageButton
 
         Private MyValviNixEditor As ValviNixEditors.ValviNixEditor
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
             _Template = _ForumConfig.ValviNixSkin.Template & _Template
@@ -172,7 +180,7 @@ Namespace Controls
             ' Test For Post Limit(接受发帖用的时间频率限制)
             If CInt(_ForumConfig.ValviNixForum(23)) > 0 Then
                 If Not IsNothing(HttpContext.Current.Session("UserID")) Then
-                    If DateDiff("s", CDate(HttpContext.Current.Session("UserID")(2)).ToShortTimeString(), Now.ToShortTimeString) < CInt(_ForumConfig.ValviNixForum(23)) Then
+                    If DateDiff("s", CDate(HttpContext.Current.Session("UserID")(2)), Now) < CInt(_ForumConfig.ValviNixForum(23)) Then
                         JustRaiseError = True
                         MyError = New Components.ValviNixMessage()
                         MyError.Message = "本版面限制<b>" & _ForumConfig.ValviNixForum(23) & "秒</b>内不能重复发帖。"
@@ -301,7 +309,7 @@ Namespace Controls
                             VoteInfo.VoteContent = "" + VoteInfo.VoteContent + "" + UserSplit(i) + "|"
                             VoteCount = VoteCount + 1
                         End If
-                        If i > CInt(_ForumConfig.ValviNixForum(24)) Then
+                        If VoteCount >= CInt(_ForumConfig.ValviNixForum(24)) Then
                             Exit For
                         End If
                     Next
