@@ -11,10 +11,10 @@ Namespace Controls
 Public Class ValviNixPerss : Inherits System.Web.UI.Control : Implements System.Web.UI.INamingContainer
 
     ''' <summary>
-    ''' Shared, so a value set through ForumConfig on any instance is seen by every instance of this
-    ''' control in the application domain.
+    ''' Per instance, so a value set through ForumConfig is seen only by this instance of the
+    ''' control.
     ''' </summary>
-    Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+    Private _ForumConfig As ValviNixCheck.ForumConfig
     Private _Template As String = "Images/ValviNix/Template/ValviNixPerss.ascx"
     Private _DataSource() As String
     ''' <summary>
@@ -48,6 +48,14 @@ Public Class ValviNixPerss : Inherits System.Web.UI.Control : Implements System.
             _ControlType = Value
         End Set
     End Property
+
+    ''' <summary>
+    ''' A postback looks up posted fields before the page's Load hands on the config; the
+    ''' children wait for it, and the page reads their fields after Load.
+    ''' </summary>
+    Protected Overrides Sub EnsureChildControls()
+        If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+    End Sub
 
     Protected Overrides Sub CreateChildControls()
         ' The template path resolves relative to the page. The page must be a TemplateControl for
@@ -375,12 +383,12 @@ Public Class ValviNixPerss : Inherits System.Web.UI.Control : Implements System.
             System.Web.HttpContext.Current.Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=" & ErrMsg)
         Else
             ' Values are joined in index order 0 to 50, which is the same order ShowValue reads
-            ' them back. That gives 51 values and 50 commas. A comma typed into a text setting
-            ' shifts every later position.
+            ' them back. That gives 51 values and 50 commas. Commas are removed from text settings
+            ' so that no later position shifts.
             Dim Perss As String = UserGroupSetting0.SelectedValue & "," & UserGroupSetting1.SelectedValue & "," & UserGroupSetting2.SelectedValue & "," & UserGroupSetting3.SelectedValue & "," _
                                 & UserGroupSetting4.SelectedValue & "," & UserGroupSetting5.SelectedValue & "," & UserGroupSetting6.SelectedValue & "," & UserGroupSetting7.SelectedValue & "," _
-                                & UserGroupSetting8.Text & "," & UserGroupSetting9.SelectedValue & "," _
-                                & UserGroupSetting10.Text & "," & UserGroupSetting11.Text & "," & UserGroupSetting12.Text & "," _
+                                & UserGroupSetting8.Text.Replace(",", "") & "," & UserGroupSetting9.SelectedValue & "," _
+                                & UserGroupSetting10.Text.Replace(",", "") & "," & UserGroupSetting11.Text.Replace(",", "") & "," & UserGroupSetting12.Text.Replace(",", "") & "," _
                                 & UserGroupSetting13.SelectedValue & "," & UserGroupSetting14.SelectedValue & "," & UserGroupSetting15.SelectedValue & "," & UserGroupSetting16.SelectedValue & "," _
                                 & UserGroupSetting17.SelectedValue & "," & UserGroupSetting18.SelectedValue & "," & UserGroupSetting19.SelectedValue & "," & UserGroupSetting20.SelectedValue & "," _
                                 & UserGroupSetting21.SelectedValue & "," & UserGroupSetting22.SelectedValue & "," & UserGroupSetting23.SelectedValue & "," & UserGroupSetting24.SelectedValue & "," _
@@ -389,8 +397,8 @@ Public Class ValviNixPerss : Inherits System.Web.UI.Control : Implements System.
                                 & UserGroupSetting33.SelectedValue & "," & UserGroupSetting34.SelectedValue & "," & UserGroupSetting35.SelectedValue & "," & UserGroupSetting36.SelectedValue & "," _
                                 & UserGroupSetting37.SelectedValue & "," & UserGroupSetting38.SelectedValue & "," & UserGroupSetting39.SelectedValue & "," & UserGroupSetting40.SelectedValue & "," _
                                 & UserGroupSetting41.SelectedValue & "," & UserGroupSetting42.SelectedValue & "," & UserGroupSetting43.SelectedValue & "," _
-                                & UserGroupSetting44.Text & "," & UserGroupSetting45.Text & "," & UserGroupSetting46.Text & "," & UserGroupSetting47.SelectedValue & "," _
-                                & UserGroupSetting48.Text & "," & UserGroupSetting49.SelectedValue & "," & UserGroupSetting50.SelectedValue
+                                & UserGroupSetting44.Text.Replace(",", "") & "," & UserGroupSetting45.Text.Replace(",", "") & "," & UserGroupSetting46.Text.Replace(",", "") & "," & UserGroupSetting47.SelectedValue & "," _
+                                & UserGroupSetting48.Text.Replace(",", "") & "," & UserGroupSetting49.SelectedValue & "," & UserGroupSetting50.SelectedValue
             ' A return of 0 is success. Any other value shows the error page.
             Dim i As Integer = _ForumConfig.IIxneTroData.ValviNix_SavePerss(_ControlType, Perss, TypeData)
             If i = 0 Then
