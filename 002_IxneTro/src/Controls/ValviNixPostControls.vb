@@ -17,9 +17,9 @@ Namespace Controls
         Private LinkButton As System.Web.UI.WebControls.HyperLink
         Private _Template As String
         ''' <summary>
-        ''' This is Shared, so every instance reads the value set last by any instance.
+        ''' Each instance reads the value set on that instance.
         ''' </summary>
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
         Private _Topic As Components.ValviNixTopicList
         Public Property Template() As String
             Get
@@ -39,6 +39,14 @@ Namespace Controls
                 _Topic = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
 
