@@ -327,7 +327,7 @@ Public Class AdminPart2Tests
         Member.GetPage(Reply)
         Member.Post(Reply, "MyValviNixEditor", "in step", "Expression", "1.gif", "Submit_Post", "发 表")
         B.GetPage("ValviNix_PostData.aspx")
-        Assert.Contains("更新完测试1000的数据", B.Post("ValviNix_PostData.aspx", "Submit_Move", "开始转移"))
+        Assert.Contains("更新完测试100的数据", B.Post("ValviNix_PostData.aspx", "Submit_Move", "开始转移"))
     End Sub
 
     Private Shared Function Recount(ByVal B As Browser, ByVal What As String, ByVal BeginID As Integer, ByVal EndID As Integer) As String

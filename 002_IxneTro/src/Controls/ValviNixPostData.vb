@@ -14,7 +14,7 @@ Namespace Controls
           Inherits Control
           Implements INamingContainer
 
-          Private Shared _ForumConfig As ForumConfig '论坛配置
+          Private _ForumConfig As ForumConfig '论坛配置
           Private _Template As String = "Images/ValviNix/Template/ValviNixPostData.ascx" '模板路径
           Dim Submit_Move As Button '提交转移数据按钮
 
@@ -55,8 +55,8 @@ Namespace Controls
                ' C1 is the divisor for the progress ratio in Script.
                Dim C1 As Integer = 100
                Current.Response.Write(ValviNixFlush())
-               ' Writes 1001 script blocks (i = 0 to 1000), each flushed immediately.
-               For i As Integer = 0 To 1000
+               ' Writes C1 + 1 script blocks (i = 0 to C1), each flushed immediately.
+               For i As Integer = 0 To C1
                     Current.Response.Write(Script(i, C1))
                     Current.Response.Flush()
                Next
