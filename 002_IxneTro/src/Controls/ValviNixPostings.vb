@@ -42,7 +42,7 @@ Namespace Controls
 
         Private Topic As IxneTro.Components.ValviNixTopicList
 
-        Private Shared _ForumConfig As ValviNixCheck.ForumConfig   '论坛配置文件
+        Private _ForumConfig As ValviNixCheck.ForumConfig   '论坛配置文件
 
         Public WriteOnly Property Template() As String
             Set(ByVal Value As String)
@@ -182,14 +182,22 @@ Namespace Controls
             If (_ForumConfig.ValviNixUser.Master Or _ForumConfig.ValviNixUser.SuperForumMaster Or _ForumConfig.ValviNixUser.IsForumMaster) And GroupSetting(27) = "1" Then  '如果是管理员并且具有奖励权限
                 CanAwardTopic = True
             End If
-            If GroupSetting(28) = "1" And _ForumConfig.ValviNixUser.UserGroupID > 3 Then '如果是注册会员并且设置了具有奖励权限
+            If GroupSetting(27) = "1" And _ForumConfig.ValviNixUser.UserGroupID > 3 Then '如果是注册会员并且设置了具有奖励权限
                 CanAwardTopic = True
             End If
             If _ForumConfig.ValviNixUser.FoundUserPer And GroupSetting(27) = "1" Then  '如果用户属于特殊身份的用户具有奖励权限
                 CanAwardTopic = True '具有奖励权限
-            ElseIf _ForumConfig.ValviNixUser.FoundUserPer And GroupSetting(28) = "0" Then
+            ElseIf _ForumConfig.ValviNixUser.FoundUserPer And GroupSetting(27) = "0" Then
                 CanAwardTopic = False
             End If
+        End Sub
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
         End Sub
 
         Protected Overrides Sub CreateChildControls()
