@@ -15,9 +15,9 @@ Namespace Controls
         Private _Template As String
         Private _ControlName As String
         ''' <summary>
-        ''' This is Shared, so every instance reads the value set last by any instance.
+        ''' Holds the forum configuration set on this instance.
         ''' </summary>
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
         Private _DataSource As ValviNixTopicGroups
 
         Public Property Template() As String
@@ -49,6 +49,14 @@ Namespace Controls
                 _DataSource = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
             ' The skin prefix is added only when loading, so Template keeps the value it was
