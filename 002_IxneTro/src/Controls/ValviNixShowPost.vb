@@ -16,9 +16,9 @@ Namespace Controls
         Private _Template As String
         Private _DataSource As ValviNixShowPostGroups
         ''' <summary>
-        ''' This is Shared, so every instance reads the value set last by any instance.
+        ''' Each instance keeps the value set on it.
         ''' </summary>
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
         Private _Topic As Components.ValviNixTopicList
         Private MyValviNixCommon As ValviNixCommon
         Private MyValviNixShowVote As ValviNixShowVote
@@ -45,6 +45,14 @@ Namespace Controls
                 _Topic = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
 
