@@ -17,9 +17,9 @@ Namespace Controls
         Private _ControlName As String
         Private _DataSource As ValviNixVote
         ''' <summary>
-        ''' This is Shared, so every instance reads the value set last by any instance.
+        ''' Each instance holds its own forum configuration.
         ''' </summary>
-        Private Shared _ForumConfig As ValviNixCheck.ForumConfig
+        Private _ForumConfig As ValviNixCheck.ForumConfig
         Public WriteOnly Property Template() As String
             Set(ByVal Value As String)
                 _Template = Value
@@ -40,6 +40,14 @@ Namespace Controls
                 _ForumConfig = Value
             End Set
         End Property
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
+
         Protected Overrides Sub CreateChildControls()
             ' The prefixed path is stored back into _Template.
             _Template = _ForumConfig.ValviNixSkin.Template & _Template
