@@ -94,10 +94,11 @@ Namespace Controls
                     Dim ValviNixSkin() As String = Split(IxneTroSkin(i), "@#")
                     ' An option is marked when its id equals SkinID or the SkinID query value. The
                     ' query value is converted only when the first test fails, and a non-numeric
-                    ' one throws.
+                    ' one marks nothing.
+                    Dim QuerySkinID As String = HttpContext.Current.Request.QueryString("SkinID")
                     If _SkinID = CInt(ValviNixSkin(1)) Then
                          _Selected = " Selected"
-                    ElseIf CInt(ValviNixSkin(1)) = CDbl(HttpContext.Current.Request.QueryString("SkinID")) Then
+                    ElseIf (QuerySkinID Is Nothing OrElse IsNumeric(QuerySkinID)) AndAlso CInt(ValviNixSkin(1)) = CDbl(QuerySkinID) Then
                          _Selected = " Selected"
                     End If
                     tempVar.Append("<option value=""" & ValviNixSkin(1) & """" & _Selected & ">" & ValviNixSkin(0) & "</option>")
