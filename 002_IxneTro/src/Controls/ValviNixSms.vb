@@ -21,7 +21,7 @@ Namespace Controls
 
         Private _DataSource As Components.ValviNixSmsList
 
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
 
         Public WriteOnly Property Template() As String
             Set(ByVal Value As String)
@@ -40,6 +40,14 @@ Namespace Controls
                 _ForumConfig = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
             Dim Template As Control = CType(Page, Page).LoadControl(_ForumConfig.ValviNixSkin.Template & _Template)
@@ -226,7 +234,7 @@ Namespace Controls
         Private _Action As String
 
         Private _DataSource As Components.ValviNixSmsList
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
 
         Private Submit_Del As Button
         Private Submit_DelAll As Button
@@ -260,6 +268,14 @@ Namespace Controls
                 _DataSource = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
             Dim Template As Control = CType(Page, Page).LoadControl(_ForumConfig.ValviNixSkin.Template & _Template)
