@@ -108,16 +108,16 @@ Public Class ValviNixSplitPage
             Else
                 Sb.Append("<a href='" & _FileUrl & "&Page=" & i.ToString & "'>" & i.ToString & "</a>   ")
             End If
-            If i = pageCount Then Exit For
+            If i >= pageCount Then Exit For
         Next
         Sb.Append("</B>")
 
         ' After a full window the loop leaves i one past its end, for example 31 for pages 21 to
-        ' 30, which is the first page of the next window. An early exit leaves i equal to the page
-        ' count, so no link is added.
-        If i < pageCount Then Sb.Append("<a href='" & _FileUrl & "&Page=" & i.ToString & "' title=下十页><font face=webdings>8</font></a>   ")
+        ' 30, which is the first page of the next window. An early exit leaves i inside the
+        ' window, so no link is added.
+        If i > ArrowPage * 10 + 10 AndAlso i <= pageCount Then Sb.Append("<a href='" & _FileUrl & "&Page=" & i.ToString & "' title=下十页><font face=webdings>8</font></a>   ")
 
-        If _CurrentPage = pageCount Then
+        If _CurrentPage >= pageCount Then
             Sb.Append("<font face=webdings Class=FontClass1>:</font>   ")
         Else
             Sb.Append("<a href='" & _FileUrl & "&Page=" & pageCount.ToString & "' title=尾页><font face=webdings>:</font></a>   ")
