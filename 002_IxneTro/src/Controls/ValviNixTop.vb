@@ -11,9 +11,9 @@ Public Class ValviNixTop
     Private _Template As String
     Private _ControlName As String = "ValviNixTop"
     ''' <summary>
-    ''' This field is Shared, so every instance reads the value last assigned through any instance.
+    ''' This field belongs to each instance, so every instance reads only the value assigned to it.
     ''' </summary>
-    Private Shared _ForumConfig As ForumConfig
+    Private _ForumConfig As ForumConfig
 
     Public WriteOnly Property Template() As String
         Set(ByVal Value As String)
@@ -32,6 +32,14 @@ Public Class ValviNixTop
             _ForumConfig = Value
         End Set
     End Property
+
+    ''' <summary>
+    ''' A postback looks up posted fields before the page's Load hands on the config; the
+    ''' children wait for it, and the page reads their fields after Load.
+    ''' </summary>
+    Protected Overrides Sub EnsureChildControls()
+        If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+    End Sub
 
     Protected Overrides Sub CreateChildControls()
         Dim MyControl As Control
