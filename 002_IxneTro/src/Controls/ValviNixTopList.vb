@@ -19,7 +19,7 @@ Namespace Controls
 
         Dim _Template As String
         Dim _ControlName As String
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
         Private _DataSource As Components.ValviNixUsers
         Dim _Orders As Byte
 
@@ -54,6 +54,14 @@ Namespace Controls
         End Property
 
 #End Region
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overloads Overrides Sub CreateChildControls()
             Dim childTab As Control
