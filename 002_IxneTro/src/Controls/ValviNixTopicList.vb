@@ -12,9 +12,9 @@ Public Class ValviNixTopicList
     Private TopicMode As System.Web.UI.WebControls.Literal
     Private _ControlName As String
     ''' <summary>
-    ''' Shared, so every instance reads the value last assigned through any instance.
+    ''' Held per instance, so each control reads the value assigned through it.
     ''' </summary>
-    Private Shared _ForumConfig As ForumConfig
+    Private _ForumConfig As ForumConfig
     Private MyValviNixSplitPage As ValviNixSplitPage
     Private _DataSource As ValviNixTopicGroups
     Private _CurrentPage As Integer
@@ -48,6 +48,14 @@ Public Class ValviNixTopicList
             _DataSource = Value
         End Set
     End Property
+
+    ''' <summary>
+    ''' A postback looks up posted fields before the page's Load hands on the config; the
+    ''' children wait for it, and the page reads their fields after Load.
+    ''' </summary>
+    Protected Overrides Sub EnsureChildControls()
+        If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+    End Sub
 
     Protected Overrides Sub CreateChildControls()
         Dim MyControl As Control
