@@ -21,7 +21,7 @@ Namespace Controls
         Dim MyValviNixUserGroups As ValviNixUserGroups
         Dim MyValviNixSplitPage As ValviNixSplitPage2
 
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
 
         Public WriteOnly Property Template() As String
             Set(ByVal Value As String)
@@ -47,6 +47,14 @@ Namespace Controls
             End Set
         End Property
 #End Region
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
+
         Protected Overloads Overrides Sub CreateChildControls()
             Dim childTab As Control
 
@@ -109,7 +117,7 @@ Namespace Controls
                 End If
 
                 If _ForumConfig.IIxneTroData.ValviNixUserAction(CByte(.Form("UserAction")), .Form("UserID").Replace("'", ""), CInt(.Form("ValviNixUserGroup")), CInt(_ForumConfig.CIxneTro.Default_UserSetting(4)), CInt(_ForumConfig.CIxneTro.Default_UserSetting(5))) Then
-                    _ForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "对用户<b>" + .Form("UserID") + "</b>进行了删除操作", 1, _ForumConfig.ValviNixUser.UserName, .CurrentExecutionFilePath)
+                    _ForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "对用户<b>" + .Form("UserID") + "</b>进行了操作（操作类型：" + .Form("UserAction") + "）", 1, _ForumConfig.ValviNixUser.UserName, .CurrentExecutionFilePath)
                     HttpContext.Current.Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=操作成功！")
                 Else
                     HttpContext.Current.Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=发生未知错误。,操作失败。")
