@@ -19,9 +19,9 @@ Namespace Controls
 
 #Region "类中变量定义"
         ''' <summary>
-        ''' Shared means the last ForumConfig assigned applies to every instance of this class.
+        ''' Each instance keeps the ForumConfig assigned to it.
         ''' </summary>
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
 
         Private _Template As String = "Images/ValviNix/Template/ValviNix_AllMove.ascx" 'htmlTemplate文件
 
