@@ -31,7 +31,7 @@ Namespace Data
             ' leading prefix, so the wording of that prefix is shared with the Replace further
             ' down.
             Dim ByStr As String = "没有对用户进行分值操作"
-            If ValviNixPosting.UserMoney > 0 Or ValviNixPosting.UserExperience Then
+            If ValviNixPosting.UserMoney <> 0 Or ValviNixPosting.UserExperience <> 0 Then
                 ByStr = "用户操作：金钱" & ValviNixPosting.UserMoney & "，经验" & ValviNixPosting.UserExperience
             End If
             Dim SqlString As String = "Select Title,TopicAuthor,PostTable,IsTop From [ValviNixTopic] Where ForumID=" & ValviNixPosting.ForumID & " And TopicID=" & ValviNixPosting.TopicID
@@ -51,9 +51,10 @@ Namespace Data
             ' The reader is closed before the shared connection runs the next command, since every
             ' statement below uses that same connection.
             Read.Close()
-            ' IsFind is overwritten here, so for a post-level action the post lookup alone decides
-            ' whether anything happens. The table name comes from the PostTable column read above.
-            If ValviNixPosting.PostID > 0 Then
+            ' IsFind is overwritten here, so for a post-level action on a found topic the post
+            ' lookup decides whether anything happens. The table name comes from the PostTable
+            ' column read above.
+            If ValviNixPosting.PostID > 0 And IsFind Then
                 SqlString = "Select Topic,PostAuthor,PublicTime,Expression,Content From [" & PostExpression & "] Where ForumID=" & ValviNixPosting.ForumID & " And PostID=" & ValviNixPosting.PostID
                 Comm = New OleDbCommand(SqlString, ValviNixCheck.ForumConfig.Conn)
                 Read = Comm.ExecuteReader()
@@ -467,7 +468,7 @@ Namespace Data
                                         ' newly appended, not when the list already held it.
                                         ForumCount += 1
                                     Else
-                                        If ("," + (SignerTempString + ",")).IndexOf(ValviNixPosting.TopicID.ToString()) > -1 Then
+                                        If ("," + (SignerTempString + ",")).IndexOf("," + ValviNixPosting.TopicID.ToString() + ",") > -1 Then
                                             SignerTempString = SignerTempString
                                         Else
                                             SignerTempString = (SignerTempString + ("," + ValviNixPosting.TopicID.ToString()))
@@ -506,7 +507,7 @@ Namespace Data
                                                 SignerTempString = ValviNixPosting.TopicID.ToString()
                                                 TopCount += 1
                                             Else
-                                                If ("," & (CStr(MyDataRow(1)) & ",")).IndexOf(ValviNixPosting.TopicID.ToString()) > -1 Then
+                                                If ("," & (CStr(MyDataRow(1)) & ",")).IndexOf("," & ValviNixPosting.TopicID.ToString() & ",") > -1 Then
                                                     SignerTempString = MyDataRow(1)
                                                     TopCount += 1
                                                 Else
@@ -527,7 +528,7 @@ Namespace Data
                                                 SignerTempString = ValviNixPosting.TopicID.ToString()
                                                 TopCount += 1
                                             Else
-                                                If ("," & (CStr(MyDataRow(1)) & ",")).IndexOf(ValviNixPosting.TopicID.ToString()) > -1 Then
+                                                If ("," & (CStr(MyDataRow(1)) & ",")).IndexOf("," & ValviNixPosting.TopicID.ToString() & ",") > -1 Then
                                                     SignerTempString = MyDataRow(1)
                                                     TopCount += 1
                                                 Else
@@ -615,10 +616,10 @@ Namespace Data
                         ActionName = "解除精华"
                         Comm = New OleDbCommand("Update [" & PostExpression & "] Set IsBest=0 Where ForumID=" & ValviNixPosting.ForumID & " And PostID=" & ValviNixPosting.PostID, ValviNixCheck.ForumConfig.Conn)
                         Comm.ExecuteNonQuery()
-                        Comm = New OleDbCommand("Select Top 1 IsBest From [" & PostExpression & "] Where ForumID=" & ValviNixPosting.ForumID & " And RootID=" & ValviNixPosting.TopicID, ValviNixCheck.ForumConfig.Conn)
-                        ' ExecuteScalar gives Nothing when the topic has no rows, and
+                        Comm = New OleDbCommand("Select Top 1 IsBest From [" & PostExpression & "] Where ForumID=" & ValviNixPosting.ForumID & " And RootID=" & ValviNixPosting.TopicID & " And IsBest=1", ValviNixCheck.ForumConfig.Conn)
+                        ' ExecuteScalar gives Nothing when the topic has no featured rows, and
                         ' CBool(Nothing) is False, so in that case the topic flag is cleared too.
-                        ' Otherwise the topic stays featured while the first row returned still
+                        ' Otherwise the topic stays featured while any of its rows still
                         ' has IsBest set.
                         If Not CBool(Comm.ExecuteScalar()) Then
                             SqlString = "Update [ValviNixTopic] Set IsBest=0 Where ForumID=" & ValviNixPosting.ForumID & " And TopicID=" & ValviNixPosting.TopicID
