@@ -116,12 +116,12 @@ Namespace Data
                     SQLStr2 = "Select Count(*) From [ValviNixUser] U Inner Join [ValviNixUserGroup] G On U.UserGroupID=G.UserGroupID"
                 Case 2
                     SQLStr1 = "Select Top 100 U.Userid,U.UserName,U.UserEmail,U.UserLastLogin,U.UserLastIP,U.UserTopicNum,U.UserGroupID From [ValviNixUser] U Inner Join [ValviNixUserGroup] G On U.UserGroupID=G.UserGroupID Order By U.UserTopicNum Desc"
-                    ' UserCount comes from this unrestricted count, so it can exceed 100 while the
-                    ' Top 100 listing never pages past row 100.
-                    SQLStr2 = "Select Count(*) From [ValviNixUser] U Inner Join [ValviNixUserGroup] G On U.UserGroupID=G.UserGroupID"
+                    ' UserCount comes from a count over the same Top 100 query, so it never exceeds
+                    ' 100 and matches what paging can reach.
+                    SQLStr2 = "Select Count(*) From (Select Top 100 U.Userid From [ValviNixUser] U Inner Join [ValviNixUserGroup] G On U.UserGroupID=G.UserGroupID Order By U.UserTopicNum Desc) T"
                 Case 3
                     SQLStr1 = "Select Top 100 U.Userid,U.UserName,U.UserEmail,U.UserLastLogin,U.UserLastIP,U.UserTopicNum,U.UserGroupID From [ValviNixUser] U Inner Join [ValviNixUserGroup] G On U.UserGroupID=G.UserGroupID Order By U.UserTopicNum Asc"
-                    SQLStr2 = "Select Count(*) From [ValviNixUser] U Inner Join [ValviNixUserGroup] G On U.UserGroupID=G.UserGroupID"
+                    SQLStr2 = "Select Count(*) From (Select Top 100 U.Userid From [ValviNixUser] U Inner Join [ValviNixUserGroup] G On U.UserGroupID=G.UserGroupID Order By U.UserTopicNum Asc) T"
                 Case 4
                     ' datediff in hours counts hour boundaries crossed, so values below 25 cover
                     ' roughly the last day.
@@ -381,7 +381,7 @@ Namespace Data
             Dim cmd As OleDbCommand
             Dim SpecilID As Integer
 
-            cmd = New OleDbCommand("Select SpecilID From [ValviNixSpecil] Where ForumID=" & ForumID & " And UserID=" & UserID & " And SpecilType=3", ForumConfig.Conn)
+            cmd = New OleDbCommand("Select SpecilID From [ValviNixSpecil] Where ForumID=" & ForumID & " And UserID=" & UserID & " And SpecilType=" & SpecilType, ForumConfig.Conn)
             ' With no matching row ExecuteScalar returns Nothing, which converts to 0 and yields
             ' False.
             SpecilID = cmd.ExecuteScalar()
