@@ -252,7 +252,7 @@ Partial Public Class IxneTroData
                 aValue = Split(Value, "|")
                 If CByte(aValue(1)) = 0 Then
                     ' 用户
-                    ValviNix_Str = "Update [ValviNixUserGroup] Set UserGroupSetting='" & Replace(UserGroupSetting, "'", "''") & "' Where UserGroupID=" & CInt(aValue(0))
+                    ValviNix_Str = "Update [ValviNixSpecil] Set Specil_Setting='" & Replace(UserGroupSetting, "'", "''") & "' Where UserID=" & CInt(aValue(0)) & " And ForumID=" & CInt(aValue(2)) & " And SpecilType=2"
                     ValviNix_Cmd = New OleDbCommand(ValviNix_Str, ForumConfig.Conn)
                     ValviNix_Cmd.ExecuteNonQuery()
 
