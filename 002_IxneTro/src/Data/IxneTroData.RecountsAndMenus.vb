@@ -67,19 +67,20 @@ Partial Public Class IxneTroData
 
             ' The forum's own counts are written first. For rows with ForumChild > 0, the update
             ' below overwrites them with the rolled-up values.
-            SqlStr = "Update [ValviNixForum] Set TotalPost=" & TempTotalPost & ",TotalTopic=" & TempTopicCount & ",TodayPost=" & TempTodayPost & " Where ForumID=" & TempRow(0)
+            SqlStr = "Update [ValviNixForum] Set TotalPost=" & TempTotalPost & ",TotalTopic=" & TempTopicCount & ",TodayPost=" & TempTodayPost & ",LastPostInfo=? Where ForumID=" & TempRow(0)
             TempCmd = New OleDbCommand(SqlStr, ForumConfig.Conn)
+            TempCmd.Parameters.AddWithValue("@LastPostInfo", LastPostInfo)
             TempCmd.ExecuteNonQuery()
 
             If TempRow(4) > 0 Then
                 Dim Temp_ClassID As String
                 ' A ParentStr of "0" sums every other forum in the same ClassOrders. Otherwise it
-                ' matches rows whose ParentStr contains "ForumChild|ForumID".
+                ' matches rows whose ParentStr contains "ParentStr|ForumID".
                 If TempRow(2) = "0" Then
                     Temp_ClassID = TempRow(0)
                     Sqlsel = "Select Sum(TotalPost),Sum(TotalTopic),Sum(TodayPost),Count(*) From [ValviNixForum] Where (Not ForumID=" & TempRow(0) & ") And ClassOrders=" & TempRow(3)
                 Else
-                    Temp_ClassID = TempRow(4) & "|" & TempRow(0)
+                    Temp_ClassID = TempRow(2) & "|" & TempRow(0)
                     Sqlsel = "Select Sum(TotalPost),Sum(TotalTopic),Sum(TodayPost),Count(*) From [ValviNixForum] Where ParentStr Like '%" & Temp_ClassID & "%'"
                 End If
 
@@ -125,8 +126,9 @@ Partial Public Class IxneTroData
                     LastPostInfo = LastPostInfo.Replace("'", "")
                 End If
 
-                SqlStr = "Update [ValviNixForum] Set TotalPost=" & TempTotalPost & ",TotalTopic=" & TempTopicCount & ",TodayPost=" & TempTodayPost & " Where ForumID=" & TempRow(0)
+                SqlStr = "Update [ValviNixForum] Set TotalPost=" & TempTotalPost & ",TotalTopic=" & TempTopicCount & ",TodayPost=" & TempTodayPost & ",LastPostInfo=? Where ForumID=" & TempRow(0)
                 TempCmd = New OleDbCommand(SqlStr, ForumConfig.Conn)
+                TempCmd.Parameters.AddWithValue("@LastPostInfo", LastPostInfo)
                 TempCmd.ExecuteNonQuery()
             End If
             ' The cached entry is removed before GetSignerForum runs, so no copy under this key
@@ -140,7 +142,7 @@ Partial Public Class IxneTroData
 
         ' Forces the bar to full width and 100 after the last forum.
         Current.Response.Write("<script>img2.width=400;txt2.innerHTML=""100"";</script>")
-        TempCmd.Dispose()
+        If TempCmd IsNot Nothing Then TempCmd.Dispose()
         TemporaryAdapter.Dispose()
         tempds.Clear()
         tempds.Dispose()
