@@ -496,7 +496,7 @@ Partial Public Class IxneTroData
                             End If
                         End If
                         '需要修改用户头衔
-                        If UserGroupID = 3 And Not Result = 3 Then
+                        If (OldMaster And UserGroupID = 3 And Not Result = 3) Or (Not OldMaster And UserGroupID > 3) Then
                             SQLCommand = New OleDbCommand(SQLText, ForumConfig.Conn)
                             Read = SQLCommand.ExecuteReader()
                             ' If no grade row matches, these variables keep their defaults, and
