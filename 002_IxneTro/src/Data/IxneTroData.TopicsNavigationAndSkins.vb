@@ -85,6 +85,7 @@ Partial Public Class IxneTroData
 					m_ForumNav = New ValviNixForumNav
 				End While
 				Result.Close()
+				objCommand.Dispose()
 			End If
 			myForum = Nothing
 
@@ -250,6 +251,7 @@ Partial Public Class IxneTroData
 				If m_ValviNixUser.UserIsVIP And DateDiff(DateInterval.Day, m_ValviNixUser.UserVIPOver, Now()) > 0 Then
 					objCommand = New OleDbCommand("Update [ValviNixUser] Set UserIsVIP=0,UserVIPOver=Now() Where UserID=" & m_ValviNixUser.UserID,ValviNixCheck.ForumConfig.Conn)
 					objCommand.ExecuteNonQuery()
+					m_ValviNixUser.UserIsVIP = False
 				End If
 
 				'判断用户是不是专家顾问
