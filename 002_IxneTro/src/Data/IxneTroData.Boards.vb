@@ -142,7 +142,7 @@ Implements Components.IIxneTroData
             Else
                 ' Refuses a target whose ParentStr contains this forum's path. Such a target is a
                 ' descendant, and moving under it would make a cycle.
-                SQLQuery = "Select ForumID From [ValviNixForum] Where ParentStr like '%" & oldParentStr & "|" & ValviNixForum.ForumID.ToString & "%' And ForumID=" & ValviNixForum.ParentID
+                SQLQuery = "Select ForumID From [ValviNixForum] Where (ParentStr='" & oldParentStr & "|" & ValviNixForum.ForumID.ToString & "' Or ParentStr like '" & oldParentStr & "|" & ValviNixForum.ForumID.ToString & "|%') And ForumID=" & ValviNixForum.ParentID
                 ooCmd = New OleDbCommand(SQLQuery, ValviNixCheck.ForumConfig.Conn)
                 If CInt(ooCmd.ExecuteScalar()) > 0 Then
                     EditSign = False
@@ -239,7 +239,7 @@ Implements Components.IIxneTroData
 
                     If oldForumChild > 0 Then
                         For DepthLeft = 1 To oldForumChild
-                            SQLQuery = " Select Top 1 ForumID,ParentStr,ForumOrders From [ValviNixForum] Where ParentStr Like '%" & oldParentStr & "|%' And ForumOrders> " & oldForumOrders & " Order By ForumOrders Asc"
+                            SQLQuery = " Select Top 1 ForumID,ParentStr,ForumOrders From [ValviNixForum] Where (ParentStr='" & oldParentStr & "|" & ValviNixForum.ForumID.ToString & "' Or ParentStr Like '" & oldParentStr & "|" & ValviNixForum.ForumID.ToString & "|%') And ForumOrders> " & oldForumOrders & " Order By ForumOrders Asc"
                             ooCmd = New OleDbCommand(SQLQuery, ValviNixCheck.ForumConfig.Conn)
                             ooRead = ooCmd.ExecuteReader
                             ooRead.Read()
@@ -361,7 +361,7 @@ Implements Components.IIxneTroData
 
                             ' Example: top-level forum 7 with ParentStr "0", child 9 "0|7", new
                             ' parent 12 "0|4". The child becomes "0|4|12|7".
-                            SQLQuery = "Update [ValviNixForum] Set ForumDepth=ForumDepth+" & (CInt(OldForumDepth2) - oldForumDepth) + 1 & ",ForumOrders=" & OldForumOrders2 + 1 + DepthLeft & ",ClassOrders=" & OldClassOrders2 & ",ParentStr='" & OldParentStr2 & "|" & OldForumID.ToString & Replace(NowParentStr, oldParentStr & "|", "|") & "',ClassParentID=" & OldClassParentID & " Where ForumID=" & NowForumID
+                            SQLQuery = "Update [ValviNixForum] Set ForumDepth=ForumDepth+" & (CInt(OldForumDepth2) - oldForumDepth) + 1 & ",ForumOrders=" & OldForumOrders2 + 1 + DepthLeft & ",ClassOrders=" & OldClassOrders2 & ",ParentStr='" & OldParentStr2 & "|" & OldForumID.ToString & Replace(NowParentStr, oldParentStr & "|", "|", 1, 1) & "',ClassParentID=" & OldClassParentID & " Where ForumID=" & NowForumID
                             ooCmd = New OleDbCommand(SQLQuery, ValviNixCheck.ForumConfig.Conn)
                             ooCmd.ExecuteNonQuery()
                         Next
