@@ -26,7 +26,7 @@ Partial Public Class IxneTroData
 			_PingCache.Remove("ValviNixSignerForum" & ValviNixForum.ForumID.ToString())
 			GetSignerForum(ValviNixForum.ForumID)
 		Next
-		ValviNixCommand.Dispose()
+		If Not ValviNixCommand Is Nothing Then ValviNixCommand.Dispose()
         _PingCache.Remove("GetAllForum")
         _PingCache.Remove("GetAllForumLastPost")
         _PingCache.Remove("ValviNixJumpForums")
