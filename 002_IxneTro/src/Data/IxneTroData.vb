@@ -95,11 +95,10 @@ Namespace Data
                     ForumC.ForumShowPic = NomalPath & "ForumLocked.Gif"
                     ForumC.ForumShowPicTitle = "本版面已锁定"
                 Else
-                    ' Only the times of day are compared, because both sides go through
-                    ' ToShortTimeString and the dates are dropped. DateDiff counts hour boundaries
-                    ' from now to the last post. At 14:05, a post at 15:00 gives 1 and shows
-                    ' NoNew, while a post at 10:00 gives -4 and shows HaveNew.
-                    If DateDiff("h", Now.ToShortTimeString, CDate(ForumLastPostC.LastPostInfo(6)).ToShortTimeString) > 0 Then
+                    ' Full dates are compared. DateDiff counts day boundaries from the last post
+                    ' to now. A post made before today gives a positive count and shows NoNew,
+                    ' while a post made today gives 0 and shows HaveNew.
+                    If DateDiff("d", CDate(ForumLastPostC.LastPostInfo(6)), Now) > 0 Then
                         ForumC.ForumShowPic = NomalPath & "NoNew.Gif"
                         ForumC.ForumShowPicTitle = "无新帖"
                     Else
