@@ -238,7 +238,7 @@ Public Class ForumConfig
             _UserHidden = System.Web.HttpContext.Current.Server.HtmlEncode(IxneTroCookies("ValviNixUserHidden"))
             _UserID = System.Web.HttpContext.Current.Server.HtmlEncode(IxneTroCookies("ValviNixUserID"))
         End If
-        Dim UserAgent As String = LCase(System.Web.HttpContext.Current.Request.UserAgent.Trim)
+        Dim UserAgent As String = LCase(Trim(System.Web.HttpContext.Current.Request.UserAgent))
         If InStr(UserAgent, "teleport") > 0 Or InStr(UserAgent, "webzip") > 0 Or InStr(UserAgent, "flashget") > 0 Or InStr(UserAgent, "offline") > 0 Then
             System.Web.HttpContext.Current.Response.Write("请不要使用FlashGet等软件下载本论坛。")
             System.Web.HttpContext.Current.Response.End()
@@ -266,11 +266,11 @@ Public Class ForumConfig
             If CType(_CIxneTro.Default_Setting(2), Integer) = 1 And UBound(ForumOpenTime) = 3 Then
                 If IsNumeric(ForumOpenTime(0)) And IsNumeric(ForumOpenTime(1)) And IsNumeric(ForumOpenTime(2)) And IsNumeric(ForumOpenTime(3)) And Not IsValviNixPage Then
                     If CType(ForumOpenTime(0), Integer) < CType(ForumOpenTime(1), Integer) Or CType(ForumOpenTime(2), Integer) < CType(ForumOpenTime(3), Integer) Then
-                        If (Hour(Now) < CType(ForumOpenTime(0), Integer) Or Hour(Now) > CType(ForumOpenTime(1), Integer) Or Hour(Now) < CType(ForumOpenTime(2), Integer)) Or CType(ForumOpenTime(3), Integer) Then
+                        If (Hour(Now) < CType(ForumOpenTime(0), Integer) Or Hour(Now) > CType(ForumOpenTime(1), Integer) Or Hour(Now) < CType(ForumOpenTime(2), Integer)) Or Hour(Now) > CType(ForumOpenTime(3), Integer) Then
                             ResponseError("ForumOpenTime", ForumOpenTime(0) + "---" + ForumOpenTime(1) + "," + ForumOpenTime(2) + "---" + ForumOpenTime(3))
                         End If
                     Else
-                        If (Hour(Now) < CType(ForumOpenTime(0), Integer) And Hour(Now) > CType(ForumOpenTime(1), Integer) Or Hour(Now) < CType(ForumOpenTime(2), Integer)) Or CType(ForumOpenTime(3), Integer) Then
+                        If (Hour(Now) < CType(ForumOpenTime(0), Integer) And Hour(Now) > CType(ForumOpenTime(1), Integer) Or Hour(Now) < CType(ForumOpenTime(2), Integer) And Hour(Now) > CType(ForumOpenTime(3), Integer)) Then
                             ResponseError("ForumOpenTime", ForumOpenTime(0) + "---" + ForumOpenTime(1) + "," + ForumOpenTime(2) + "---" + ForumOpenTime(3))
                         End If
                     End If
@@ -335,6 +335,7 @@ Public Class ForumConfig
     Public Function ValviNixChkPost() As Boolean
         ValviNixChkPost = False
         Dim ServerReferer, ServerHost As String '定义两个字符串
+        If System.Web.HttpContext.Current.Request.UrlReferrer Is Nothing Then Return False
         ServerHost = System.Web.HttpContext.Current.Request.UrlReferrer.Host '获取来源页面所在域名
         ServerReferer = System.Web.HttpContext.Current.Request.Url.Host.ToString '获取页面所在域名
         If String.Compare(ServerHost, ServerReferer, True) <> 0 Then
