@@ -199,7 +199,7 @@ Public Class ValviNixSearch
                     MyValviNixSplitPage.Visible = True
                     MyValviNixSplitPage.TotalRec = Topics.TopicCount
                     MyValviNixSplitPage.CurrentPage = tPage
-                    MyValviNixSplitPage.FileUrl = "ValviNixSearch.aspx?sType=" & SearchOptions.sType & "&nSearch=" & SearchOptions.nSearch & "&pSearch=" & SearchOptions.pSearch & "&KeyWord=" & Replace(SearchOptions.KeyWord, "''", "'") & "&SearchDate=" & SearchDate & "&ForumID=" & ForumID & "&s=" & SearchOptions.s & ""
+                    MyValviNixSplitPage.FileUrl = "ValviNixSearch.aspx?sType=" & SearchOptions.sType & "&nSearch=" & SearchOptions.nSearch & "&pSearch=" & SearchOptions.pSearch & "&KeyWord=" & Server.UrlEncode(Replace(SearchOptions.KeyWord, "''", "'")) & "&SearchDate=" & SearchDate & "&ForumID=" & ForumID & "&s=" & SearchOptions.s & ""
                     Topics = Nothing
                 End If
             End If
