@@ -110,7 +110,7 @@ Public Class ValviNixShowPost
 				End If
 				' SkinType 1 requires a numeric ReplyID, which is passed on to the post list.
 				' Other values leave ReplyID at 0 and show the post controls instead.
-				If CDbl(Request.QueryString("SkinType")) = 1 Then
+				If IsNumeric(Request.QueryString("SkinType")) AndAlso CDbl(Request.QueryString("SkinType")) = 1 Then
 					If Request.QueryString("ReplyID") = "" Then
 						Err = True
 						ValviNixMessage = New ValviNixMessage
