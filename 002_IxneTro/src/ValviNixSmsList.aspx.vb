@@ -37,7 +37,7 @@ Public Class ValviNixSmsList
         Dim EndTime As Double
         StartTime = Timer
         MyValviNixMessage.Visible = False
-        Dim ValviNixForumConfig As ValviNixCheck.ForumConfig = New ValviNixCheck.ForumConfig("查看" & Request.QueryString("UserName") & "的个人资料")
+        Dim ValviNixForumConfig As ValviNixCheck.ForumConfig = New ValviNixCheck.ForumConfig("用户短信服务")
         MyValviNixForumNav.WebSiteName = ValviNixForumConfig.CIxneTro.Default_Info(0)
         MyValviNixForumNav.ForumConfig = ValviNixForumConfig
         MyValviNixForumNav.NavPic = ValviNixForumConfig.ValviNixSkin.NomalPath & "ValviNixNav.Gif"
