@@ -45,7 +45,7 @@ Public Class ValviNixTopList
         Dim Title As String
         ' Only the title depends on this choice, and any other value falls back to the top-posters
         ' title. nOrders below is parsed separately and may still carry that other integer.
-        Select Case Request.QueryString("Orders")
+        Select Case Val(Request.QueryString("Orders"))
             Case 1
                 Title = "发贴总数Top20"
             Case 2
