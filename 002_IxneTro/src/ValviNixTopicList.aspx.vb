@@ -115,11 +115,12 @@ Public Class ValviNixTopicList
                                 PageID = CInt(Request.Form("Page"))
                             End If
                         End If
-                        ' TopicMode defaults to 0. An integer outside 0–255 makes CByte raise an
-                        ' overflow error.
+                        ' TopicMode defaults to 0. An integer outside 0–255 also gives 0.
                         If Request.QueryString("TopicMode") <> "" Then
                             If ValviNixForumConfig.ValviNixIsInteger(Request.QueryString("TopicMode")) = True Then
-                                TopicMode = CByte(Request.QueryString("TopicMode"))
+                                If Byte.TryParse(Request.QueryString("TopicMode"), TopicMode) = False Then
+                                    TopicMode = 0
+                                End If
                             Else
                                 TopicMode = 0
                             End If
