@@ -122,10 +122,10 @@ Public Class ValviNix_Forum
 
             If ValviNixForumConfig.IIxneTroData.ValviNix_AddForum(ValviNixForum) Then
                 ValviNixForumConfig.IIxneTroData.GetAllForum(ValviNixForumConfig.ValviNixSkin.NomalPath)
-                ValviNixForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "添加论坛版面<b>[" & ValviNixForum.ForumName & "]</b>", 1, ValviNixForumConfig.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
-                Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=添加论坛版面<b>[" & ValviNixForum.ForumName & "]</b>成功！")
+                ValviNixForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "添加论坛版面<b>[" & Server.HtmlEncode(ValviNixForum.ForumName) & "]</b>", 1, ValviNixForumConfig.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
+                Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=添加论坛版面<b>[" & Server.UrlEncode(Server.HtmlEncode(ValviNixForum.ForumName)) & "]</b>成功！")
             Else
-                Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=发生未知错误。,添加论坛版面<b>[" & ValviNixForum.ForumName & "]</b>失败。")
+                Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=发生未知错误。,添加论坛版面<b>[" & Server.UrlEncode(Server.HtmlEncode(ValviNixForum.ForumName)) & "]</b>失败。")
             End If
         End If
 
@@ -272,10 +272,10 @@ Public Class ValviNix_Forum
             ValviNixForum.ForumPic = Request.Form("EditForumPic").Trim.Replace("'", "")
             If ValviNixForumConfig.IIxneTroData.ValviNix_EditForum(ValviNixForum) Then
                 ValviNixForumConfig.IIxneTroData.GetAllForum(ValviNixForumConfig.ValviNixSkin.NomalPath)
-                ValviNixForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "修改论坛版面<b>[" & ValviNixForum.ForumName & "]</b>", 1, ValviNixForumConfig.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
-                Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=修改论坛版面<b>[" & ValviNixForum.ForumName & "]</b>成功！")
+                ValviNixForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "修改论坛版面<b>[" & Server.HtmlEncode(ValviNixForum.ForumName) & "]</b>", 1, ValviNixForumConfig.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
+                Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=修改论坛版面<b>[" & Server.UrlEncode(Server.HtmlEncode(ValviNixForum.ForumName)) & "]</b>成功！")
             Else
-                Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=发生未知错误。,修改论坛版面<b>[" & ValviNixForum.ForumName & "]</b>失败。")
+                Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=发生未知错误。,修改论坛版面<b>[" & Server.UrlEncode(Server.HtmlEncode(ValviNixForum.ForumName)) & "]</b>失败。")
             End If
         End If
 
@@ -319,7 +319,12 @@ Public Class ValviNix_Forum
         Dim i As Integer
         For i = 0 To ClassOrdersID.Length - 1
             ValviNixForum = New Components.ValviNixForum
-            ValviNixForum.ClassOrders = CByte(ClassOrdersID(i).Trim)
+            Try
+                ValviNixForum.ClassOrders = CByte(ClassOrdersID(i).Trim)
+            Catch
+                Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=排序值必须是0到255之间的整数。")
+                Exit Sub
+            End Try
             ValviNixForum.ClassParentID = CInt(ClassParentID(i).Trim)
             ValviNixForums.Add(ValviNixForum)
         Next
@@ -398,17 +403,22 @@ Public Class ValviNix_Forum
         Dim i As Integer
         For i = 0 To UBound(ForumOrderID)
             ValviNixForum = New Components.ValviNixForum
-            ValviNixForum.ForumOrders = CByte(ForumOrdersID(i).Trim)
+            Try
+                ValviNixForum.ForumOrders = CByte(ForumOrdersID(i).Trim)
+            Catch
+                Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=排序值必须是0到255之间的整数。")
+                Exit Sub
+            End Try
             ValviNixForum.ForumID = CInt(ForumOrderID(i).Trim)
             ValviNixForums.Add(ValviNixForum)
         Next
 
         If ValviNixForumConfig.IIxneTroData.ValviNix_SaveForumOrders(ValviNixForums) Then
             ValviNixForumConfig.IIxneTroData.GetAllForum(ValviNixForumConfig.ValviNixSkin.NomalPath)
-            ValviNixForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "对<b>[" & ValviNixForumConfig.ValviNixForum.ForumName & "]</b>的子版面分类排序", 1, ValviNixForumConfig.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
-            Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=对<b>[" & ValviNixForumConfig.ValviNixForum.ForumName & "]</b>的子版面分类排序成功！")
+            ValviNixForumConfig.IIxneTroData.ValviNixInsertIntoLog(0, 0, "对<b>[" & Server.HtmlEncode(ValviNixForumConfig.ValviNixForum.ForumName) & "]</b>的子版面分类排序", 1, ValviNixForumConfig.ValviNixUser.UserName, Request.CurrentExecutionFilePath)
+            Server.Transfer("ValviNix_Message.aspx?MessageType=1&SucMessages=对<b>[" & Server.UrlEncode(Server.HtmlEncode(ValviNixForumConfig.ValviNixForum.ForumName)) & "]</b>的子版面分类排序成功！")
         Else
-            Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=发生未知错误。,对<b>[" & ValviNixForumConfig.ValviNixForum.ForumName & "]</b>的子版面分类排序失败。")
+            Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrMessages=发生未知错误。,对<b>[" & Server.UrlEncode(Server.HtmlEncode(ValviNixForumConfig.ValviNixForum.ForumName)) & "]</b>的子版面分类排序失败。")
         End If
     End Sub
 

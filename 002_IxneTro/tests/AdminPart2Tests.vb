@@ -49,6 +49,8 @@ Public Class AdminPart2Tests
         Assert.True(Home.IndexOf(Name & "C1") < Home.IndexOf(Name & "B1") And Home.IndexOf(Name & "B1") < Home.IndexOf(Name & "B2") And Home.IndexOf(Name & "B2") < Home.IndexOf(Name & "C2"))
         Assert.Contains("子版面分类排序成功", SwapOrders(B, "ValviNix_Forum.aspx?ActionType=ForumOrders&ForumID=" & C1, "ForumOrdersID", Name & "B1", Name & "B2"))
         Assert.Contains("一级分类排序", SwapOrders(B, "ValviNix_Forum.aspx?ActionType=ClassOrders", "ClassOrdersID", Name & "C1", Name & "C2"))
+        B.GetPage("ValviNix_Forum.aspx?ActionType=ClassOrders")
+        Assert.Contains("排序值必须是0到255之间的整数", B.Post("ValviNix_Forum.aspx?ActionType=ClassOrders", "ClassOrdersID", "300"))
         Home = New Browser().GetPage("IxneTro.aspx")
         Assert.True(Home.IndexOf(Name & "C2") < Home.IndexOf(Name & "C1") And Home.IndexOf(Name & "B2") < Home.IndexOf(Name & "B1"))
         Dim B1 As String = ForumID(B, Name & "B1")
