@@ -314,10 +314,10 @@ Public Class ValviNix_ForumSetting
             TmpCell.Text = "<input Type=""text"" name=""TopicModeID"" value=""" & Server.HtmlEncode(TmpArray3(TmpI)) & """>"
             TmpRow.Cells.Add(TmpCell)
 
-            ' Every row goes in at index 3, below the table's first three rows, so each new row
-            ' pushes earlier ones down and the last stored topic shows first. The table must
-            ' already hold at least three rows.
-            TableForumTopic.Rows.AddAt(3, TmpRow)
+            ' Each row goes in below the table's first three rows and after the rows already
+            ' added, so the topics show in stored order. The table must already hold at least three
+            ' rows.
+            TableForumTopic.Rows.AddAt(3 + TmpI, TmpRow)
         Next
 
         If CInt(ValviNixForumConfig.ValviNixForum(31)) = 1 Then

@@ -80,6 +80,8 @@ Public Class AdminPart2Tests
         B.GetPage("ValviNix_ForumSetting.aspx?ForumID=" & ID)
         Assert.Contains("name=""ForumTopic"" value=""公告""", B.Page)
         Assert.Contains("name=""ForumTopic"" value=""讨论""", B.Page)
+        ' The blank row for a new topic comes first in the form, so 讨论 was stored before 公告; the rows show in stored order.
+        Assert.Matches("value=""讨论""[\s\S]*value=""公告""", B.Page)
         Assert.Matches(Name & "</a>\s*（本版面已锁定）", New Browser().GetPage("IxneTro.aspx"))
         Dim M1 As String = FrontDoorTests.Register(New Browser, "secret12"), M2 As String = FrontDoorTests.Register(New Browser, "secret12")
         Dim Add As String = "ValviNix_ForumSetting.aspx?ActionType=AddMaster&ForumID=" & ID
