@@ -105,7 +105,7 @@ Public Class ValviNix_Login
 
             Session("VerifyCode") = ""
 
-            If strAdminName = "" Or strAdminPassword = "" Then
+            If strAdminName = "" Or Request.Form("Password") = "" Then
                 ValviNixHasErr = True
 
                 MyValviNixMessageCom = New IxneTro.Components.ValviNixMessage

@@ -25,6 +25,7 @@ Public Class AdminTests
         B.Login("admin", "admin123")
         Assert.Contains("确认码和系统产生的不一致", SignIn(B, Code:="0"))
         Assert.Contains("用户名和密码不正确", SignIn(B, Password:="admin124"))
+        Assert.Contains("请输入您的用户名或密码", SignIn(B, Password:=""))
         Assert.Contains("本页面为管理员专用", B.GetPage("ValviNix_Index.aspx"))
         Assert.Contains("<frame name=""Main"" src=""ValviNix_Main.aspx?Action=Main"">", SignIn(B))
         Assert.Contains("数据库管理", B.GetPage("ValviNix_Data.aspx"))
