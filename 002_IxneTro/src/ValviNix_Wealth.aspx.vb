@@ -95,7 +95,7 @@ Public Class ValviNix_Wealth
 
         ' With no board in the query string, the default checkbox starts checked, so saving writes
         ' the site-wide setting.
-        If System.Web.HttpContext.Current.Request.QueryString("ForumID") <= 0 Or System.Web.HttpContext.Current.Request.QueryString("ForumID") = "" Then
+        If System.Web.HttpContext.Current.Request.QueryString("ForumID") = "" OrElse Val(System.Web.HttpContext.Current.Request.QueryString("ForumID")) <= 0 Then
 
             IsDefault.Checked = True
 
