@@ -42,8 +42,8 @@ Public Class ValviNixUserModify
         Me.MyValviNixUserModify.Visible = False
 
 
-        ' The page title uses UserName from the query string exactly as given.
-        config = New ValviNixCheck.ForumConfig("查看" & Request.QueryString("UserName") & "的个人资料")
+        ' The page title uses UserName from the query string, HTML-encoded as on the profile page.
+        config = New ValviNixCheck.ForumConfig("查看" & Server.HtmlEncode(Request.QueryString("UserName")) & "的个人资料")
         Me.MyValviNixForumNav.WebSiteName = config.CIxneTro.Default_Info(0)
         Me.MyValviNixForumNav.ForumConfig = config
         Me.MyValviNixForumNav.NavPic = config.ValviNixSkin.NomalPath & "ValviNixNav.Gif"
