@@ -15,7 +15,7 @@ Namespace Controls
           Inherits Control
           Implements INamingContainer
 
-          Private Shared _ForumConfig As ForumConfig '论坛配置
+          Private _ForumConfig As ForumConfig '论坛配置
           Private _Template As String = "Images/ValviNix/Template/ValviNix_AdminPress.ascx" '模板路径
           Private AdminPress As Literal '输出
           Private Submit As Button '提交数据按钮
@@ -32,6 +32,14 @@ Namespace Controls
                     _Template = Value
                End Set
           End Property
+
+          ''' <summary>
+          ''' A postback looks up posted fields before the page's Load hands on the config; the
+          ''' children wait for it, and the page reads their fields after Load.
+          ''' </summary>
+          Protected Overrides Sub EnsureChildControls()
+              If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+          End Sub
 
           Protected Overrides Sub CreateChildControls()
 
