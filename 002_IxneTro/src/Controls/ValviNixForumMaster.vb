@@ -14,7 +14,7 @@ Namespace Controls
           Inherits Control
           Implements INamingContainer
 
-          Private Shared _ForumConfig As ForumConfig '论坛配置
+          Private _ForumConfig As ForumConfig '论坛配置
           Private _Template As String = "Images/ValviNix/Template/ValviNixForumMaster.ascx" '模板路径
           Private _ControlName As String = "ValviNixForumMaster" '控件名称
           Public WriteOnly Property ForumConfig() As ForumConfig
@@ -34,6 +34,14 @@ Namespace Controls
                     _ControlName = Value
                End Set
           End Property
+          ''' <summary>
+          ''' A postback looks up posted fields before the page's Load hands on the config; the
+          ''' children wait for it, and the page reads their fields after Load.
+          ''' </summary>
+          Protected Overrides Sub EnsureChildControls()
+              If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+          End Sub
+
           Protected Overrides Sub CreateChildControls()
 
                Dim ctl As Control = Page.LoadControl(_Template)
