@@ -10,7 +10,7 @@ Namespace Controls
 
         Private _ForumID As Integer
         Private _WebSiteName As String, _Stats As String, _TableClass As String, _NavPic As String
-        Private Shared _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
+        Private _ForumConfig As IxneTro.ValviNixCheck.ForumConfig
         Private _PageType As Byte, _GetUrl As String, _GetTitle As String
 
         Public WriteOnly Property ForumConfig() As IxneTro.ValviNixCheck.ForumConfig
