@@ -25,7 +25,7 @@ Namespace Controls
     Dim UserPassword, UserChkPassword As WebControls.TextBox
     Dim IsGoToAdv As CheckBox
     Dim _Template As String
-    Shared _ForumConfig As ForumConfig
+    Dim _ForumConfig As ForumConfig
 
     Public Sub New()
        
@@ -43,6 +43,14 @@ Namespace Controls
         End Set
     End Property
 
+
+    ''' <summary>
+    ''' A postback looks up posted fields before the page's Load hands on the config; the
+    ''' children wait for it, and the page reads their fields after Load.
+    ''' </summary>
+    Protected Overrides Sub EnsureChildControls()
+        If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+    End Sub
 
     Protected Overrides Sub CreateChildControls()
         If _Template = "" Then _Template = _ForumConfig.ValviNixSkin.Template & "ValviNixUserReg.ascx"
