@@ -15,9 +15,9 @@ Namespace Controls
         Private _Template As String
         Private _ControlName As String
         ''' <summary>
-        ''' This is Shared, so every instance reads the value set last by any instance.
+        ''' Each instance reads the value set on it.
         ''' </summary>
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
 
         Public WriteOnly Property Template() As String
             Set(ByVal Value As String)
@@ -36,6 +36,14 @@ Namespace Controls
                 _ForumConfig = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
             Dim MyForum As Control = CType(Page, System.Web.UI.TemplateControl).LoadControl(_ForumConfig.ValviNixSkin.Template & _Template)
