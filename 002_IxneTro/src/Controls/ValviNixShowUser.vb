@@ -15,7 +15,7 @@ Namespace Controls
 #Region "Controls-Properties"
         Dim _Template As String
         Dim _UserName As String
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
 
         Public WriteOnly Property Template() As String
             Set(ByVal Value As String)
@@ -37,6 +37,14 @@ Namespace Controls
 
 
 #End Region
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
+
         Protected Overloads Overrides Sub CreateChildControls()
             Dim childTab As Control
 
