@@ -19,10 +19,9 @@ Namespace Controls
 
 #Region "类中变量定义"
         ''' <summary>
-        ''' Shared means one value for every instance of this class in the application, so the last
-        ''' assignment applies to all of them.
+        ''' Each instance keeps the value assigned to it.
         ''' </summary>
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
 
         Private _Template As String = "Images/ValviNix/Template/ValviNixUpdateUserPost.ascx" 'htmlTemplate文件
 
