@@ -71,7 +71,7 @@ Namespace Controls
         Private Submit_Update As Button
 
         Private _Template As String
-        Private Shared _ForumConfig As ForumConfig
+        Private _ForumConfig As ForumConfig
         Private _IsAdmin As Boolean
         Private _ModifyUserName As String
 #End Region
@@ -101,6 +101,14 @@ Namespace Controls
             End Set
         End Property
 #End Region
+
+        ''' <summary>
+        ''' A postback looks up posted fields before the page's Load hands on the config; the
+        ''' children wait for it, and the page reads their fields after Load.
+        ''' </summary>
+        Protected Overrides Sub EnsureChildControls()
+            If Not _ForumConfig Is Nothing Then MyBase.EnsureChildControls()
+        End Sub
 
         Protected Overrides Sub CreateChildControls()
             If Not _IsAdmin Then _Template = _ForumConfig.ValviNixSkin.Template & _Template
