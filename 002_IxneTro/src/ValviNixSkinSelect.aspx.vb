@@ -26,8 +26,8 @@ Public Class ValviNixSkinSelect
 #End Region
 
 	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-		' A missing SkinID converts to 0 and is stored as 0.
-		Dim ValviNixSkinID As Integer = CInt(Request.QueryString("SkinID"))
+		' A missing or non-numeric SkinID converts to 0 and is stored as 0.
+		Dim ValviNixSkinID As Integer = CInt(Val(Request.QueryString("SkinID")))
 		Dim Cookie As New HttpCookie("ValviNixSkin")
 		Cookie.Value = CStr(ValviNixSkinID)
 		Cookie.Expires = Date.Now.AddDays(7)
