@@ -118,9 +118,7 @@ Public Class ValviNixTopicList
                         ' TopicMode defaults to 0. An integer outside 0–255 also gives 0.
                         If Request.QueryString("TopicMode") <> "" Then
                             If ValviNixForumConfig.ValviNixIsInteger(Request.QueryString("TopicMode")) = True Then
-                                If Byte.TryParse(Request.QueryString("TopicMode"), TopicMode) = False Then
-                                    TopicMode = 0
-                                End If
+                                Byte.TryParse(Request.QueryString("TopicMode"), TopicMode)
                             Else
                                 TopicMode = 0
                             End If
