@@ -34,6 +34,9 @@ Public Class ValviNix_Menu
         MyValviNixAddMenu.Visible = False
 
         Dim MyValviNixForumConfig As New IxneTro.ValviNixCheck.ForumConfig("未知")
+        If MyValviNixForumConfig.ValviNixUser.Master = False Or MyValviNixForumConfig.IIxneTroData.ValviNixChkMaster(Request.CurrentExecutionFilePath.ToString.Replace("'", "").Trim) = False Then
+            Server.Transfer("ValviNix_Message.aspx?MessageType=0&ErrType=1")
+        End If
 
         Dim Tmp_ClassOrders As Integer
         If Request.QueryString("ClassOrders") = "" Then

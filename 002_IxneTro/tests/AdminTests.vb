@@ -32,7 +32,7 @@ Public Class AdminTests
         Dim Member As New Browser
         Member.Login("alice", "alice123")
         Assert.Contains("不是系统管理员", SignIn(Member))
-        For Each Page As String In {"ValviNix_Index.aspx", "ValviNix_Setting.aspx", "ValviNix_Quick.aspx", "ValviNix_Event.aspx", "ValviNix_Data.aspx"}
+        For Each Page As String In {"ValviNix_Index.aspx", "ValviNix_Setting.aspx", "ValviNix_Quick.aspx", "ValviNix_Event.aspx", "ValviNix_Data.aspx", "ValviNix_Menu.aspx?ActionType=Del&MenuID=1"}
             Assert.Contains("本页面为管理员专用", Member.GetPage(Page))
         Next
     End Sub
