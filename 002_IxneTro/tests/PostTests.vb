@@ -170,6 +170,10 @@ Public Class PostTests
         Assert.Equal("GIF89a", New WebClient().DownloadString(Browser.BaseUrl & Saved))
         Assert.Contains("上传的文件格式不正确", Upload(B, "page.aspx", Encoding.ASCII.GetBytes("x")))
         Assert.Contains("上传的文件大小超过了限制", Upload(B, "big.zip", New Byte(600 * 1024) {}))
+        ' The third upload is this visit's last, whatever count the browser's cookies claim.
+        Assert.Contains("文件上传成功", Upload(B, "third.txt", Encoding.UTF8.GetBytes("x")))
+        B.Cookies.SetCookies(New Uri(Browser.BaseUrl), "OneUpNum=0; path=/")
+        Assert.Contains("本次已经达到最大上传数！", B.GetPage("ValviNixPostUpLoad.aspx?ForumID=2"))
         Assert.Contains("你没有上传文件的权限！", New Browser().GetPage("ValviNixPostUpLoad.aspx?ForumID=2"))
     End Sub
 

@@ -107,30 +107,16 @@ Public Class ElsaFen
         Controls.Add(ControlTable)
     End Sub
 
+    ' The counts stay on the server, out of the browser's reach: today's under the member's name
+    ' for a day from the last upload, this visit's in the session. A missing one reads as 0.
     Private Sub GetCookies()
-        Dim Request As HttpRequest = HttpContext.Current.Request
-        If IsNothing(Request.Cookies("DateUpNum")) Then
-            DateUpNum = 0
-        ElseIf Not (_ForumConfig.ValviNixIsInteger(Request.Cookies("DateUpNum").Value)) Then
-            DateUpNum = 0
-        Else
-            DateUpNum = CInt(Request.Cookies("DateUpNum").Value)
-        End If
-
-        If IsNothing(Request.Cookies("OneUpNum")) Then
-            OneUpNum = 0
-        ElseIf Not (_ForumConfig.ValviNixIsInteger(Request.Cookies("OneUpNum").Value)) Then
-            OneUpNum = 0
-        Else
-            OneUpNum = CInt(Request.Cookies("OneUpNum").Value)
-        End If
+        DateUpNum = CInt(HttpContext.Current.Cache("DateUpNum|" & _ForumConfig.ValviNixUser.UserName))
+        OneUpNum = CInt(HttpContext.Current.Session("OneUpNum"))
     End Sub
 
     Private Sub WriteCookies()
-        Dim Response As HttpResponse = HttpContext.Current.Response
-        Response.Cookies("DateUpNum").Value = CStr(DateUpNum)
-        Response.Cookies("DateUpNum").Expires = Now().AddDays(1)
-        Response.Cookies("OneUpNum").Value = CStr(OneUpNum)
+        HttpContext.Current.Cache.Insert("DateUpNum|" & _ForumConfig.ValviNixUser.UserName, DateUpNum, Nothing, Now().AddDays(1), Caching.Cache.NoSlidingExpiration)
+        HttpContext.Current.Session("OneUpNum") = OneUpNum
     End Sub
     '保存上传文件过程
     Public Sub Submit_Click(ByVal Sender As Object, ByVal e As EventArgs)
