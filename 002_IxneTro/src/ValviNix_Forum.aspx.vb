@@ -133,6 +133,8 @@ Public Class ValviNix_Forum
 
     Private Sub ForumList(ByVal ValviNixForumConfig As IxneTro.ValviNixCheck.ForumConfig)
         Dim ValviNixForums As Components.ValviNixForumGroups = ValviNixForumConfig.IIxneTroData.GetAllForum("")
+        ' The delete links carry this session's key, which a page elsewhere cannot know.
+        If Session("DelForumKey") Is Nothing Then Session("DelForumKey") = Guid.NewGuid.ToString("N")
         Dim i As Integer
         Dim m As Integer
         Dim j As Integer
@@ -201,7 +203,7 @@ Public Class ValviNix_Forum
                        "<a href=ValviNix_Update.aspx?Action=DelForum&ForumID=" & ValviNixForum.ForumID & " onclick=""{if(confirm('清空将包括该论坛所有帖子置于回收站，确定清空吗?')){return true;}return false;}"">清空数据</a> | "
 
             If ValviNixForum.ForumChild = 0 Then
-                TC.Text += "<a href=ValviNix_Forum.aspx?ActionType=Del&ForumID=" & ValviNixForum.ForumID & " onclick=""{if(confirm('删除将包括该论坛的所有帖子，确定删除吗?')){return true;}return false;}"">删除版面</a>"
+                TC.Text += "<a href=ValviNix_Forum.aspx?ActionType=Del&ForumID=" & ValviNixForum.ForumID & "&Key=" & Session("DelForumKey") & " onclick=""{if(confirm('删除将包括该论坛的所有帖子，确定删除吗?')){return true;}return false;}"">删除版面</a>"
             Else
                 TC.Text += "<a href=""#"" onclick=""{if(confirm('该论坛含有下属论坛，必须先删除其下属论坛方能删除本论坛！')){return true;}return false;}"">删除版面</a>"
             End If
@@ -430,6 +432,9 @@ Public Class ValviNix_Forum
             ErrMessage = "请指定正确的参数。"
         Else
             If ValviNixForumConfig.ValviNixIsInteger(Request.QueryString("ForumID")) = False Then
+                ErrType = True
+                ErrMessage = "请指定正确的参数。"
+            ElseIf Session("DelForumKey") Is Nothing OrElse Request.QueryString("Key") <> Session("DelForumKey") Then
                 ErrType = True
                 ErrMessage = "请指定正确的参数。"
             Else

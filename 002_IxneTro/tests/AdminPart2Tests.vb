@@ -15,6 +15,11 @@ Public Class AdminPart2Tests
         Return Regex.Match(B.GetPage("ValviNix_Forum.aspx"), Regex.Escape(Name) & "(（\d+）)?(</B>)?</td><td[^>]*><a href=ValviNix_Forum.aspx\?ActionType=Add&ForumID=(\d+)>").Groups(3).Value
     End Function
 
+    ''' <summary>Deletes the board with the key that the delete links of the admin board tree carry.</summary>
+    Private Shared Function DelForum(ByVal B As Browser, ByVal ID As String) As String
+        Return B.GetPage("ValviNix_Forum.aspx?ActionType=Del&ForumID=" & ID & "&Key=" & Regex.Match(B.GetPage("ValviNix_Forum.aspx"), "ActionType=Del&ForumID=\d+&Key=(\w+)").Groups(1).Value)
+    End Function
+
     Private Shared Function AddForum(ByVal B As Browser, ByVal Name As String, ByVal ParentID As String) As String
         B.GetPage("ValviNix_Forum.aspx?ActionType=Add")
         Return B.Post("ValviNix_Forum.aspx?ActionType=Add", "NewForumName", Name, "NewForumReadme", "介绍" & Name, "NewParentID", ParentID, "NewSkinID", "1", "NewForumPic", "", "Submit_AddForum", "添加")
@@ -59,9 +64,11 @@ Public Class AdminPart2Tests
         Home = New Browser().GetPage("IxneTro.aspx")
         Assert.True(Home.IndexOf(Name & "C2") < Home.IndexOf(Name & "B3") And Home.IndexOf(Name & "B3") < Home.IndexOf(Name & "C1"))
         ' The class the board left counts one board less, so once that board is gone it may go.
-        Assert.Contains("失败", B.GetPage("ValviNix_Forum.aspx?ActionType=Del&ForumID=" & C1))
-        Assert.Contains("成功", B.GetPage("ValviNix_Forum.aspx?ActionType=Del&ForumID=" & ForumID(B, Name & "B2")))
-        Assert.Contains("成功", B.GetPage("ValviNix_Forum.aspx?ActionType=Del&ForumID=" & C1))
+        Assert.Contains("失败", DelForum(B, C1))
+        ' A delete link that did not come from this session's board tree is refused.
+        Assert.Contains("请指定正确的参数。", B.GetPage("ValviNix_Forum.aspx?ActionType=Del&ForumID=" & ForumID(B, Name & "B2")))
+        Assert.Contains("成功", DelForum(B, ForumID(B, Name & "B2")))
+        Assert.Contains("成功", DelForum(B, C1))
         Home = New Browser().GetPage("IxneTro.aspx")
         Assert.DoesNotContain(Name & "C1", Home)
         Assert.Contains(Name & "B3", Home)
