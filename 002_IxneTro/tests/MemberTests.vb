@@ -39,9 +39,10 @@ Public Class MemberTests
         B.GetPage("ValviNixUserModify.aspx")
         Assert.Contains("你必须提供旧密码才可以进行资料修改。", B.Submit("ValviNixUserModify.aspx", "UserEmail", "x@example.com", "Submit_Update", "修改资料"))
         B.GetPage("ValviNixUserModify.aspx")
-        Assert.Contains("修改用户资料成功。", B.Submit("ValviNixUserModify.aspx", "UserOldPassword", "secret12", "UserEmail", Name & "@changed.example", "UserSign", "my new sign", "UserInfo0", "Real Name", "Submit_Update", "修改资料"))
+        Assert.Contains("修改用户资料成功。", B.Submit("ValviNixUserModify.aspx", "UserOldPassword", "secret12", "UserEmail", Name & "@changed.example", "UserSign", "my new sign", "UserInfo0", "Real Name", "HomePage", "www.example.com", "FaceWidth", "", "Submit_Update", "修改资料"))
         Dim Profile As String = New Browser().GetPage("ValviNixShowUser.aspx?UserName=" & Name)
         Assert.Contains("mailto:" & Name & "@changed.example", Profile)
+        Assert.Contains("<a href=""http://www.example.com"" Target=""_blank"">www.example.com</a>", Profile)
         Assert.Contains("Real Name", Profile)
         ' The form shows the saved values again, the answer kept as it was (not hashed anew).
         Dim Form As String = B.GetPage("ValviNixUserModify.aspx")

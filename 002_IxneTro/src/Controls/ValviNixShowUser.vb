@@ -71,7 +71,7 @@ Namespace Controls
             MyValviNixText = CType(Ctl.FindControl("UserMSN"), Literal)
             MyValviNixText.Text = IIIf(HttpUtility.HtmlEncode(MyValviNixUser.UserMSN), "<font color=gray>未填</font>")
             MyValviNixText = CType(Ctl.FindControl("HomePage"), Literal)
-            MyValviNixText.Text = IIIf(MyValviNixUser.HomePage, "<a href=""" + HttpUtility.HtmlEncode(MyValviNixUser.HomePage) + """ Target=""_blank"">" + HttpUtility.HtmlEncode(MyValviNixUser.HomePage) + "</a>", "<font color=gray>未填</font>")
+            MyValviNixText.Text = IIIf(MyValviNixUser.HomePage, "<a href=""" + HttpUtility.HtmlEncode(If(LCase(MyValviNixUser.HomePage) Like "http://*" Or LCase(MyValviNixUser.HomePage) Like "https://*", MyValviNixUser.HomePage, "http://" & MyValviNixUser.HomePage)) + """ Target=""_blank"">" + HttpUtility.HtmlEncode(MyValviNixUser.HomePage) + "</a>", "<font color=gray>未填</font>")
             Dim IsSelfOrMaster As Boolean = False
             If MyValviNixUser.UserName = _ForumConfig.ValviNixUser.UserName Then IsSelfOrMaster = True Else If _ForumConfig.ValviNixUser.Master Then IsSelfOrMaster = True
             MyValviNixText = CType(Ctl.FindControl("UserInfo0"), Literal)
