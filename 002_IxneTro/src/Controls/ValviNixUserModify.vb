@@ -434,15 +434,18 @@ Namespace Controls
                 End If
                 MyValviNixUser.UserSex = UserSex.SelectedValue
                 MyValviNixUser.UserFace = UserFace.Text
-                If CByte(FaceWidth.Text) > CByte(_ForumConfig.CIxneTro.Default_Setting(23)) Then
+                ' A size that is empty, not a number or over 255 takes the largest allowed, as a size
+                ' over that largest does.
+                Dim FaceSize As Byte
+                If Not Byte.TryParse(FaceWidth.Text, FaceSize) OrElse FaceSize > CByte(_ForumConfig.CIxneTro.Default_Setting(23)) Then
                     MyValviNixUser.FaceWidth = CByte(_ForumConfig.CIxneTro.Default_Setting(23))
                 Else
-                    MyValviNixUser.FaceWidth = CByte(FaceWidth.Text)
+                    MyValviNixUser.FaceWidth = FaceSize
                 End If
-                If CByte(FaceHeight.Text) > CByte(_ForumConfig.CIxneTro.Default_Setting(24)) Then
+                If Not Byte.TryParse(FaceHeight.Text, FaceSize) OrElse FaceSize > CByte(_ForumConfig.CIxneTro.Default_Setting(24)) Then
                     MyValviNixUser.FaceHeight = CByte(_ForumConfig.CIxneTro.Default_Setting(24))
                 Else
-                    MyValviNixUser.FaceHeight = CByte(FaceHeight.Text)
+                    MyValviNixUser.FaceHeight = FaceSize
                 End If
                 MyValviNixUser.UserBirthday = UserBirthday.Text
                 MyValviNixUser.UserClassName = HttpContext.Current.Request.Form("UserClassName")
