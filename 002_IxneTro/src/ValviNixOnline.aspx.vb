@@ -74,7 +74,7 @@ Public Class ValviNixOnline
 		For Di = 0 To 8
 			sb.Append("piclist[" & Di & "]='Skins/Default/vip.gif';" & vbLf)
 		Next
-		sb.Append("nowbodarid=0;myid='1927133049';Count=600;pageCount=10;PageSize=60;page=1;Selectlist=',stats,startime,lastimebk,browser';" & vbLf)
+		sb.Append("nowbodarid=" & ValviNixForumConfig.ForumID & ";myid='" & ValviNixForumConfig.ValviNixUser.UserID & "';Count=" & ValviNixOnlines.Count & ";pageCount=10;PageSize=60;page=1;Selectlist=',stats,startime,lastimebk,browser';" & vbLf)
 		' Each assignment appends at the next index, so this order fixes each label's index.
 		' The script declares none of piclist, Strings, reshow or showonlist, so they must
 		' already exist in the page.

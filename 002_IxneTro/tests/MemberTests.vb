@@ -139,6 +139,7 @@ Public Class MemberTests
         Assert.Contains("function showonlist(", Feed)
         Assert.Matches("var OnlineStr='.*" & Name & "\^&%&最新用户注册\^&%&", Feed)
         Assert.Matches("var OnlineStr='.*客人\^&%&", Feed)
+        Assert.Contains("nowbodarid=0;myid='0';Count=" & Regex.Matches(Regex.Match(Feed, "var OnlineStr='[^']*").Value, "@#\^\|@").Count & ";", Feed)
     End Sub
 
     <Fact>
