@@ -79,6 +79,12 @@ Public Class AdminTests
         Dim Text As String = "Copyright Test " & Guid.NewGuid.ToString("N")
         Assert.Contains("论坛基本信息设置成功", B.Submit("ValviNix_Setting.aspx", "Default_Copyright", Text))
         Assert.Contains(Text, New Browser().GetPage("IxneTro.aspx"))
+        ' A comma typed into a box stays in that box's own slot.
+        Dim Emails As String = Regex.Match(B.GetPage("ValviNix_Setting.aspx"), "value=""([^""]*)"" name=""Default_Setting17""").Groups(1).Value
+        B.Submit("ValviNix_Setting.aspx", "Default_Info9", "备,用", "Default_Setting17", "spam.invalid,junk.invalid")
+        Assert.Contains("value=""备用"" name=""Default_Info9""", B.GetPage("ValviNix_Setting.aspx"))
+        Assert.Contains("value=""spam.invalidjunk.invalid"" name=""Default_Setting17""", B.Page)
+        B.Submit("ValviNix_Setting.aspx", "Default_Setting17", HttpUtility.HtmlDecode(Emails))
     End Sub
 
     <Fact>
