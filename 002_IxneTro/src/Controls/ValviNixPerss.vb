@@ -352,9 +352,11 @@ Public Class ValviNixPerss : Inherits System.Web.UI.Control : Implements System.
                             ErrMsg = "用户组名称不能为空，请输入用户组名称。"
                         End If
                     End If
-                    ' TypeData carries the grade ID in mode 2 and the group ID in mode 3. It
-                    ' carries the group name in mode 1 and the packed string in mode 4.
+                    ' TypeData carries the grade ID in mode 2 and the group ID in mode 3, above ID 7
+                    ' followed by "|" and the new name. It carries the group name in mode 1 and the
+                    ' packed string in mode 4.
                     TypeData = System.Web.HttpContext.Current.Request.QueryString("UserGroupID")
+                    If CType(TypeData, Integer) > 7 Then TypeData &= "|" & UserGroupName.Text.Replace("'", "").Trim()
                     LogText = "更新用户组<b>" & System.Web.HttpContext.Current.Server.HtmlEncode(System.Web.HttpContext.Current.Request.QueryString("UserGroupName")) & "</b>"
                 End If
             Case 4      '论坛权限设置

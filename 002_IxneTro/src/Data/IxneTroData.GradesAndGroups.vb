@@ -239,9 +239,16 @@ Partial Public Class IxneTroData
                 ValviNix_Cache.Remove("ValviNixUserGrades")
                 Call ValviNixUserGrades()
             Case 3
-                ValviNix_Str = "Update [ValviNixUserGroup] Set UserGroupSetting='" & Replace(UserGroupSetting, "'", "''") & "' Where UserGroupID=" & CInt(Value)
+                ' Value is the group ID, or "ID|name" when the name changes too.
+                aValue = Split(Value, "|", 2)
+                ValviNix_Str = "Update [ValviNixUserGroup] Set UserGroupSetting='" & Replace(UserGroupSetting, "'", "''") & "' Where UserGroupID=" & CInt(aValue(0))
                 ValviNix_Cmd = New OleDbCommand(ValviNix_Str, ForumConfig.Conn)
                 ValviNix_Cmd.ExecuteNonQuery()
+                If aValue.Length > 1 Then
+                    ValviNix_Cmd = New OleDbCommand("Update [ValviNixUserGroup] Set UserGroupName=? Where UserGroupID=" & CInt(aValue(0)), ForumConfig.Conn)
+                    ValviNix_Cmd.Parameters.Add(New OleDbParameter("@UserGroupName", aValue(1)))
+                    ValviNix_Cmd.ExecuteNonQuery()
+                End If
                 ValviNix_Tag = 0
                 ValviNix_Cache.Remove("ValviNixUserGroups")
                 Call ValviNixUserGroups()
