@@ -265,11 +265,11 @@ Partial Public Class IxneTroData
                 LeastPost = ValviNixReader.GetInt32(0)
                 ValviNixReader.Close()
                 If LeastPost > -1 Then
-                    strSql = "Select Top 1 UserGroupID,UserGradePic,LeastPost From [ValviNixUserGrade] Where UserGroupID=" & UserGroupID & " And LeastPost<=" & UserTopicNum & " And Not LeastPost=-1 Order By LeastPost Desc"
+                    strSql = "Select Top 1 UserGrade,UserGradePic,LeastPost From [ValviNixUserGrade] Where UserGroupID=" & UserGroupID & " And LeastPost<=" & UserTopicNum & " And Not LeastPost=-1 Order By LeastPost Desc"
                     ValviNixCom = New OleDbCommand(strSql, ValviNixCheck.ForumConfig.Conn)
                     ValviNixReader = ValviNixCom.ExecuteReader
                     If ValviNixReader.Read Then
-                        UserGroupID = ValviNixReader.GetInt32(0)
+                        UserGradeID = ValviNixReader.GetByte(0)
                         UserGradePic = ValviNixReader.GetString(1)
                         LeastPost = ValviNixReader.GetInt32(2)
                         ValviNixReader.Close()
@@ -296,11 +296,11 @@ Partial Public Class IxneTroData
                 End If
             Else
                 ValviNixReader.Close()
-                strSql = "Select UserGroupID,UserGradePic From [ValviNixUserGrade] Where UserGroupID=" & UserGroupID & " And LeastPost<=" & UserTopicNum & " And Not LeastPost=-1 Order By LeastPost Desc"
+                strSql = "Select UserGrade,UserGradePic From [ValviNixUserGrade] Where UserGroupID=" & UserGroupID & " And LeastPost<=" & UserTopicNum & " And Not LeastPost=-1 Order By LeastPost Desc"
                 ValviNixCom = New OleDbCommand(strSql, ValviNixCheck.ForumConfig.Conn)
                 ValviNixReader = ValviNixCom.ExecuteReader
                 If ValviNixReader.Read Then
-                    UserGroupID = ValviNixReader.GetInt32(0)
+                    UserGradeID = ValviNixReader.GetByte(0)
                     UserGradePic = ValviNixReader.GetString(1)
                     ValviNixReader.Close()
                 Else
