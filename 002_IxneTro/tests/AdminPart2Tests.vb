@@ -238,12 +238,22 @@ Public Class AdminPart2Tests
     <Fact>
     Public Sub AnActionReachesTheMembersChosenFromTheAdvancedSearch()
         Dim B As Browser = AdminTests.Admin()
-        Dim Name As String = FrontDoorTests.Register(New Browser, "secret12")
+        Dim M As New Browser
+        Dim Name As String = FrontDoorTests.Register(M, "secret12")
+        PostTests.NewTopic(M, "Mine " & Name, "words")
         B.GetPage("ValviNix_User.aspx")
-        Dim ID As String = Regex.Match(B.Submit("ValviNix_User.aspx", "UserName", Name, "Submit_Search", "搜索"), "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value
+        Dim Found As String = B.Submit("ValviNix_User.aspx", "UserName", Name, "Submit_Search", "搜索")
+        Dim ID As String = Regex.Match(Found, "<td>(\d+)</td><td>" & Name & "</td>").Groups(1).Value
+        ' Deleting all his posts twice takes his one post off once.
+        For Each Time As Integer In {1, 2}
+            B.Page = Found
+            Assert.Contains("操作成功", B.Submit("ValviNix_User.aspx", "UserID", ID, "UserAction", "3", "Submit_Action", "执行"))
+        Next
+        Assert.Contains("value=""0"" size=""5"" name=""MyValviNixUserModify$ctl00$UserTopicNum""", B.GetPage("ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name))
+        B.Page = Found
         Assert.Contains("操作成功", B.Submit("ValviNix_User.aspx", "UserID", ID, "UserAction", "2", "ValviNixUserGroup", "7", "Submit_Action", "执行"))
         Assert.Matches("<td>" & Name & "</td>(<td>[^<]*</td>){4}<td>7</td>", B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1"))
-        Dim M As New Browser
+        M = New Browser
         Assert.Contains("登陆成功", M.Login(Name, "secret12"))
         Assert.DoesNotContain("var UserID=0;", M.GetPage("IxneTro.aspx"))
     End Sub

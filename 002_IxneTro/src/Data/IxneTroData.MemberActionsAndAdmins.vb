@@ -121,11 +121,11 @@ Namespace Data
 				If Username <> "" Then
 					For n = 0 To ForumList.Count - 1
 						Forum = ForumList(n)
-						SQLQuery = "Select Count(PostID) From [" + Forum.ValviNixName + "] Where PostAuthor=?"
+						SQLQuery = "Select Count(PostID) From [" + Forum.ValviNixName + "] Where PostAuthor=? And IsDel=0"
 						Query = New OleDbCommand(SQLQuery, ForumConfig.Conn)
 						Query.Parameters.Add(New OleDbParameter("@PostAuthor", Username))
-						' The count covers every row by this author in the board table, whatever
-						' its IsDel value, and is taken before the rows are flagged.
+						' The count covers the rows by this author in the board table that are not
+						' flagged yet, and is taken before they are flagged.
 						UserPostCount += CInt(Query.ExecuteScalar)
 
 						SQLQuery = "Update [" + Forum.ValviNixName + "] Set IsDel=1 Where PostAuthor=?"
