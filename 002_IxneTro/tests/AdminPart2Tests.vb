@@ -80,9 +80,12 @@ Public Class AdminPart2Tests
         Dim Name As String = NewName("S")
         AddForum(B, Name, "1")
         Dim ID As String = ForumID(B, Name)
+        ' Opening hours that leave out this hour and the next.
+        Dim H As Integer = (Now.Hour + 2) Mod 23
+        Dim Hours As String = H & "," & (H + 1) & "," & H & "," & (H + 1)
         For Each Topic As String In {"公告", "讨论"}
             B.GetPage("ValviNix_ForumSetting.aspx?ForumID=" & ID)
-            Assert.Contains("进行高级设置成功", B.Submit("ValviNix_ForumSetting.aspx?ForumID=" & ID, "Forum_Setting6", "1", "ForumTopic", Topic, "TopicPic", Topic & ".gif", "TopicModeID", "1"))
+            Assert.Contains("进行高级设置成功", B.Submit("ValviNix_ForumSetting.aspx?ForumID=" & ID, "Forum_Setting6", "1", "Forum_Setting7", "1", "Forum_Setting8", Hours, "ForumTopic", Topic, "TopicPic", Topic & ".gif", "TopicModeID", "1"))
         Next
         B.GetPage("ValviNix_ForumSetting.aspx?ForumID=" & ID)
         Assert.Contains("name=""ForumTopic"" value=""公告""", B.Page)
@@ -90,6 +93,7 @@ Public Class AdminPart2Tests
         ' The blank row for a new topic comes first in the form, so 讨论 was stored before 公告; the rows show in stored order.
         Assert.Matches("value=""讨论""[\s\S]*value=""公告""", B.Page)
         Assert.Matches(Name & "</a>\s*（本版面已锁定）", New Browser().GetPage("IxneTro.aspx"))
+        Assert.Contains("现在不是论坛的开放时间。", New Browser().GetPage("ValviNixTopicList.aspx?ForumID=" & ID))
         Dim M1 As String = FrontDoorTests.Register(New Browser, "secret12"), M2 As String = FrontDoorTests.Register(New Browser, "secret12")
         Dim Add As String = "ValviNix_ForumSetting.aspx?ActionType=AddMaster&ForumID=" & ID
         For Each Row As String() In {({M1, "0"}), ({M2, "1"})}

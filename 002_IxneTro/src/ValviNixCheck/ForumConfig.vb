@@ -290,14 +290,14 @@ Public Class ForumConfig
                     End If
                 End If
                 ForumOpenTime = Split(_ValviNixForum(8), ",")
-                If CType(_ValviNixForum(8), Integer) = 1 And UBound(ForumOpenTime) = 3 Then
+                If CType(_ValviNixForum(7), Integer) = 1 And UBound(ForumOpenTime) = 3 Then
                     If IsNumeric(ForumOpenTime(0)) And IsNumeric(ForumOpenTime(1)) And IsNumeric(ForumOpenTime(2)) And IsNumeric(ForumOpenTime(3)) And Not IsValviNixPage Then
                         If CType(ForumOpenTime(0), Integer) < CType(ForumOpenTime(1), Integer) Or CType(ForumOpenTime(2), Integer) < CType(ForumOpenTime(3), Integer) Then
-                            If (Hour(Now) < CType(ForumOpenTime(0), Integer) Or Hour(Now) > CType(ForumOpenTime(1), Integer) Or Hour(Now) < CType(ForumOpenTime(2), Integer)) Or CType(ForumOpenTime(3), Integer) Then
+                            If (Hour(Now) < CType(ForumOpenTime(0), Integer) Or Hour(Now) > CType(ForumOpenTime(1), Integer) Or Hour(Now) < CType(ForumOpenTime(2), Integer)) Or Hour(Now) > CType(ForumOpenTime(3), Integer) Then
                                 ResponseError("ForumOpenTime", ForumOpenTime(0) + "---" + ForumOpenTime(1) + "," + ForumOpenTime(2) + "---" + ForumOpenTime(3))
                             End If
                         Else
-                            If (Hour(Now) < CType(ForumOpenTime(0), Integer) And Hour(Now) > CType(ForumOpenTime(1), Integer) Or Hour(Now) < CType(ForumOpenTime(2), Integer)) Or CType(ForumOpenTime(3), Integer) Then
+                            If (Hour(Now) < CType(ForumOpenTime(0), Integer) And Hour(Now) > CType(ForumOpenTime(1), Integer) Or Hour(Now) < CType(ForumOpenTime(2), Integer) And Hour(Now) > CType(ForumOpenTime(3), Integer)) Then
                                 ResponseError("ForumOpenTime", ForumOpenTime(0) + "---" + ForumOpenTime(1) + "," + ForumOpenTime(2) + "---" + ForumOpenTime(3))
                             End If
                         End If
