@@ -47,8 +47,9 @@ Namespace Data
             AddTextParameter(MyCommand, ValviNixVote.VoteCount)
             AddTextParameter(MyCommand, ValviNixVote.TimeOut)
             MyCommand.ExecuteNonQuery()
-            SQLCommand = "Select Max(VoteID) From [ValviNixVote]"
+            SQLCommand = "Select Max(VoteID) From [ValviNixVote] Where VoteContent=?"
             MyCommand = New OleDbCommand(SQLCommand, ValviNixCheck.ForumConfig.Conn)
+            AddTextParameter(MyCommand, ValviNixVote.VoteContent)
             ValviNixVote.VoteID = MyCommand.ExecuteScalar
 
             If ValviNixPost.IsPassed = True Then
