@@ -117,7 +117,7 @@ Partial Public Class IxneTroData
             ValviNixTopicList.TopicID = Ds.Tables("TempQueryList").Rows(i).Item("TopicID")
             ValviNixTopicList.PostID = Ds.Tables("TempQueryList").Rows(i).Item("PostID")
             ValviNixTopicList.ForumID = Ds.Tables("TempQueryList").Rows(i).Item("ForumID")
-            ValviNixTopicList.Title = Ds.Tables("TempQueryList").Rows(i).Item("Title")
+            ValviNixTopicList.Title = Ds.Tables("TempQueryList").Rows(i).Item("Title") & ""
             ValviNixTopicList.Expression = Ds.Tables("TempQueryList").Rows(i).Item("Expression")
             ValviNixTopicList.TopicAuthor = Ds.Tables("TempQueryList").Rows(i).Item("TopicAuthor")
             ValviNixTopicList.LastPostInfo_Date = Ds.Tables("TempQueryList").Rows(i).Item("LastPostTime")
