@@ -406,9 +406,8 @@ Partial Public Class IxneTroData
 
     Private Function TodayPost(ByVal Conn As OleDbConnection, ByVal ForumID As Integer) As Integer
         Dim ThisDefaultTable As String = GetDefaultInfo.DefaultTable
-        ' Counts every post for this forum in the current default post table. The query has no
-        ' date condition.
-        Dim TempCmd As New OleDbCommand("Select Count(PostID) From [" & ThisDefaultTable & "] Where ForumID=" & ForumID, Conn)
+        ' Counts today's posts for this forum in the current default post table.
+        Dim TempCmd As New OleDbCommand("Select Count(PostID) From [" & ThisDefaultTable & "] Where ForumID=" & ForumID & " And Datediff('d',PublicTime,Now())=0", Conn)
         Dim TempNum As Integer = TempCmd.ExecuteScalar()
 
         Return TempNum
