@@ -149,6 +149,11 @@ Public Class ValviNixSearch
                             ForumID = CType(Request.QueryString("ForumID"), Integer)
                         End If
                     End If
+                    If Request.QueryString("SearchDate") <> "" Then
+                        If ForumConfig.ValviNixIsInteger(Request.QueryString("SearchDate")) Then
+                            SearchDate = CType(Request.QueryString("SearchDate"), Integer)
+                        End If
+                    End If
                     If Request.QueryString("KeyWord") <> "" Then
                         keyword = Request.QueryString("KeyWord").Replace("'", "''")
                     End If
@@ -191,6 +196,9 @@ Public Class ValviNixSearch
                     SearchOptions.KeyWord = keyword
                     If ForumID > 0 Then
                         SearchOptions.SearchForum = " ForumID=" + ForumID.ToString + " And"
+                    End If
+                    If SearchDate > 0 Then
+                        SearchOptions.SearchDate = " Datediff('d',PublicTime,Now())<" + SearchDate.ToString + " And"
                     End If
                     Dim Topics As Components.ValviNixTopicGroups = ForumConfig.IIxneTroData.ValviNixSearchList(SearchOptions)
                     MyValviNixQueryResult.Visible = True
