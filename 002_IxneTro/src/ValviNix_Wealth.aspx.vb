@@ -172,13 +172,14 @@ Public Class ValviNix_Wealth
 
     Private Sub SaveUserSetting(ByVal ValviNixForumConfig As ValviNixCheck.ForumConfig)
 
-        ' The twelve values are joined in index order 0 to 11. This matches the order
-        ' ShowUserSetting reads them back, so reordering either side mixes up the fields.
+        ' The twelve values are joined in index order 0 to 11, each without commas of its own.
+        ' This matches the order ShowUserSetting reads them back, so reordering either side mixes
+        ' up the fields.
         Dim ForumUserSetting, ForumIDs As String
 
         '-----------------------------------
         '生成设置
-        ForumUserSetting = Request.Form("Default_UserSetting0") & "," & Request.Form("Default_UserSetting1") & "," & Request.Form("Default_UserSetting2") & "," & Request.Form("Default_UserSetting3") & "," & Request.Form("Default_UserSetting4") & "," & Request.Form("Default_UserSetting5") & "," & Request.Form("Default_UserSetting6") & "," & Request.Form("Default_UserSetting7") & "," & Request.Form("Default_UserSetting8") & "," & Request.Form("Default_UserSetting9") & "," & Request.Form("Default_UserSetting10") & "," & Request.Form("Default_UserSetting11")
+        ForumUserSetting = Replace(Request.Form("Default_UserSetting0"), ",", "") & "," & Replace(Request.Form("Default_UserSetting1"), ",", "") & "," & Replace(Request.Form("Default_UserSetting2"), ",", "") & "," & Replace(Request.Form("Default_UserSetting3"), ",", "") & "," & Replace(Request.Form("Default_UserSetting4"), ",", "") & "," & Replace(Request.Form("Default_UserSetting5"), ",", "") & "," & Replace(Request.Form("Default_UserSetting6"), ",", "") & "," & Replace(Request.Form("Default_UserSetting7"), ",", "") & "," & Replace(Request.Form("Default_UserSetting8"), ",", "") & "," & Replace(Request.Form("Default_UserSetting9"), ",", "") & "," & Replace(Request.Form("Default_UserSetting10"), ",", "") & "," & Replace(Request.Form("Default_UserSetting11"), ",", "")
 
         ' Single quotes are doubled before the string is handed to ValviNix_UserWealth.
         ForumUserSetting = ForumUserSetting.Replace("'", "''")

@@ -95,6 +95,8 @@ Public Class AdminTests
         Assert.Contains("value=""fuck|shit|darn""", B.GetPage("ValviNix_BadWords.aspx"))
         B.GetPage("ValviNix_Wealth.aspx?ForumID=2")
         Assert.Contains("<option selected=""selected"" value=""2"">", B.Page)
+        B.Submit("ValviNix_Wealth.aspx?ForumID=2", "Default_UserSetting2", "1,000")
+        Assert.Contains("value=""1000"" name=""Default_UserSetting2""", B.GetPage("ValviNix_Wealth.aspx?ForumID=2"))
         Assert.Contains("论坛用户积分设置成功", B.Submit("ValviNix_Wealth.aspx?ForumID=2", "Default_UserSetting2", "7"))
         Assert.Contains("value=""7"" name=""Default_UserSetting2""", B.GetPage("ValviNix_Wealth.aspx?ForumID=2"))
         Assert.Contains("value=""2"" name=""Default_UserSetting2""", B.GetPage("ValviNix_Wealth.aspx"))
