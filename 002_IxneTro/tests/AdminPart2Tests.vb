@@ -149,10 +149,11 @@ Public Class AdminPart2Tests
         Assert.Contains("value=""0"" size=""5"" name=""MyValviNixUserModify$ctl00$UserTopicNum""", B.GetPage(Modify))
         Assert.Contains("找不到该用户", B.GetPage("ValviNix_User.aspx?ActionType=FixUserData&UserName=" & Name & "z"))
         ' A member with enough posts is given the grade for them when he logs in.
-        B.GetPage(Modify.Replace(Name & "a", Name & "b"))
-        B.Submit(Modify.Replace(Name & "a", Name & "b"), "UserTopicNum", "50", "Submit_Update", "修改资料")
+        Dim ModifyB As String = "ValviNix_User.aspx?ActionType=UserModify&UserName=" & Name & "b"
+        B.GetPage(ModifyB)
+        B.Submit(ModifyB, "UserTopicNum", "50", "Submit_Update", "修改资料")
         Call New Browser().Login(Name & "b", "secret12")
-        Assert.Contains("Selected>初级会员</Option>", B.GetPage(Modify.Replace(Name & "a", Name & "b")))
+        Assert.Contains("Selected>初级会员</Option>", B.GetPage(ModifyB))
         Assert.Contains(Name & "a 的版面权限", B.GetPage("ValviNix_User.aspx?ActionType=UserPermission&UserName=" & Name & "a&UserID=" & IDa))
         Assert.Contains("默认版面", B.Page)
         B.GetPage("ValviNix_User.aspx?ActionType=UserSearch&SearchType=1")
